@@ -1,0 +1,11 @@
+using System.Windows;
+
+namespace RENVATECServerSettings
+{
+    /// <summary>
+    /// Application
+    /// </summary>
+    public partial class App : Application
+    {
+    }
+}

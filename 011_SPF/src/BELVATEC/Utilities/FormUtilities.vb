@@ -1,0 +1,39 @@
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+
+Namespace BELVATEC.Utilities
+
+Public Class FormUtilities
+
+    ''' <summary>
+    ''' Only one window in the system can be locked at a time. Passing IntPtr.Zero unlocks whichever
+    ''' window is locked.
+    ''' </summary>
+    Private Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As IntPtr) As IntPtr
+
+    Public Declare Auto Function BitBlt Lib "GDI32.DLL" (ByVal hdcDest As IntPtr, _
+                        ByVal nXDest As Integer, _
+                        ByVal nYDest As Integer, _
+                        ByVal nWidth As Integer, _
+                        ByVal nHeight As Integer, _
+                        ByVal hdcSrc As IntPtr, _
+                        ByVal nXSrc As Integer, _
+                        ByVal nYSrc As Integer, _
+                        ByVal dwRop As Integer) As Boolean
+
+    ''' <summary>
+    ''' Every lock must be paired with an unlock, or the window stops repainting. Reading Handle
+    ''' creates the window handle if it does not exist yet.
+    ''' </summary>
+    Public Shared Sub LockWindowUpdate(ByVal pobjWindow As Form, ByVal pblnLock As Boolean)
+
+        If pblnLock Then
+            LockWindowUpdate(pobjWindow.Handle)
+        Else
+            LockWindowUpdate(IntPtr.Zero)
+        End If
+
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,10 @@
+Namespace SPF.Server.Perfmon.Interfaces
+
+    Public Interface ITotalsPerfmonCounter
+        Inherits IPerfmonCounter
+
+        Sub Increment()
+
+    End Interface
+
+End Namespace
