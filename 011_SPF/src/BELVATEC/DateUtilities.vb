@@ -1,4 +1,4 @@
-Namespace BELVATEC
+Namespace SPF
 ''' <summary>
 ''' Shows UTC date-time text in one client's time zone.
 ''' </summary>
@@ -6,7 +6,7 @@ Public Class DateUtilities
 
 #Region " Member Variables "
 
-    Private mobjClientTimeZoneInfo As BELVATECTimeZoneInformation = Nothing
+    Private mobjClientTimeZoneInfo As SPFTimeZoneInformation = Nothing
     Private mstrDateTimeFormat As String = String.Empty
 #End Region
 
@@ -22,7 +22,7 @@ Public Class DateUtilities
         ' DEFAULT CONSTRUCTOR
         '-------------------------------------------------------
         If String.IsNullOrWhiteSpace(pstrClientTimeZoneId) = False Then
-            mobjClientTimeZoneInfo = BELVATECTimeZoneInformation.SpecificTimeZone(pstrClientTimeZoneId)
+            mobjClientTimeZoneInfo = SPFTimeZoneInformation.SpecificTimeZone(pstrClientTimeZoneId)
             mstrDateTimeFormat = pstrDateTimeFormat
         End If
 
@@ -38,7 +38,7 @@ Public Class DateUtilities
         ' NON DATE FORMAT CONSTRUCTOR
         '-------------------------------------------------------
         If String.IsNullOrWhiteSpace(pstrClientTimeZoneId) = False Then
-            mobjClientTimeZoneInfo = BELVATECTimeZoneInformation.SpecificTimeZone(pstrClientTimeZoneId)
+            mobjClientTimeZoneInfo = SPFTimeZoneInformation.SpecificTimeZone(pstrClientTimeZoneId)
         End If
 
     End Sub
@@ -70,7 +70,7 @@ Public Class DateUtilities
             If String.IsNullOrWhiteSpace(pstrDateTimeValue) = False Then
 
                 ' CONVERT THE DATE TIME VALUE TO THE LOCAL TIME FOR THE CLIENT
-                strResult = BELVATECDate.CreateServer(pstrDateTimeValue).LocalDate(mobjClientTimeZoneInfo).ToString(pstrDateFormat)
+                strResult = SPFDate.CreateServer(pstrDateTimeValue).LocalDate(mobjClientTimeZoneInfo).ToString(pstrDateFormat)
 
             End If
 

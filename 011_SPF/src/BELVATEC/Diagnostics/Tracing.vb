@@ -5,7 +5,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Common.Configuration
 Imports System.Reflection
 Imports System.Threading
 
-Namespace BELVATEC.Diagnostics
+Namespace SPF.Diagnostics
 ''' <summary>
 ''' Facility to create a log file for use in tracing and debugging
 ''' </summary>
@@ -19,10 +19,10 @@ Public Class Tracing
 
         ''' <summary>
         ''' Matching is by substring of the full type name. Nested types of Tracing, and any type
-        ''' whose name contains an entry, such as another class in BELVATEC.Diagnostics whose name
+        ''' whose name contains an entry, such as another class in SPF.Diagnostics whose name
         ''' starts with "Tracing", are skipped too.
         ''' </summary>
-        Private mcolExlcudedNameSpaces As HashSet(Of String) = New HashSet(Of String)() From {"BELVATEC.Diagnostics.Tracing", "System.Timers", "BELVATEC.Server.Services.ConfigService.ServiceDefaults.BELVATECLoggerService"}
+        Private mcolExlcudedNameSpaces As HashSet(Of String) = New HashSet(Of String)() From {"SPF.Diagnostics.Tracing", "System.Timers", "BELVATEC.Server.Services.ConfigService.ServiceDefaults.BELVATECLoggerService"}
         Private mstrClassName As String = ""
         Private mstrMethodName As String = ""
 
@@ -375,9 +375,9 @@ Public Class Tracing
             lobjCalled = New CalledFromMethod
 
             lstrSQLCommand = "SQL: " &
-                BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
+                SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
 
-            BELVATEC.Utilities.SQLUtilities.WriteParams(pobjCommand)
+            SPF.Utilities.SQLUtilities.WriteParams(pobjCommand)
 
             lobjExtProperties = New Dictionary(Of String, Object)
 
@@ -391,7 +391,7 @@ Public Class Tracing
             ' above logs it with priority 4.
             If Not Tracing.CheckContinue(pobjType) >= 3 Then Exit Sub
             lobjCalled = New CalledFromMethod
-            lstrSQLCommand = "SQL: " & BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
+            lstrSQLCommand = "SQL: " & SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
             Write(pobjType, "INFO", lobjCalled.ClassName, lobjCalled.MethodName, lstrSQLCommand)
         End If
 
@@ -421,12 +421,12 @@ Public Class Tracing
             ' This branch logs only the parameters, while the trace-file branch below writes the
             ' full SQL text.
             WriteLoggingTrace("SQL: " &
-                       BELVATEC.Utilities.SQLUtilities.WriteParamsAsString(pobjCommand).Replace(vbCrLf, ""), pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
+                       SPF.Utilities.SQLUtilities.WriteParamsAsString(pobjCommand).Replace(vbCrLf, ""), pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
 
         ElseIf System.Configuration.ConfigurationManager.GetSection("tracesettings") IsNot Nothing Then
             If Not Tracing.CheckContinue(pobjType) >= 4 Then Exit Sub
             lobjCalled = New CalledFromMethod
-            Write(pobjType, "VERBOSE", lobjCalled.ClassName, lobjCalled.MethodName, BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, ""))
+            Write(pobjType, "VERBOSE", lobjCalled.ClassName, lobjCalled.MethodName, SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, ""))
         End If
 
     End Sub
@@ -457,7 +457,7 @@ Public Class Tracing
 
             If lintRowNumToDump Is Nothing Then
                 lstrSQLCommand = "SQL: " &
-                        BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
+                        SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
 
                 ' When an inner exception exists it replaces the outer one in the message, and the
                 ' outer exception's text is not written.
@@ -469,7 +469,7 @@ Public Class Tracing
             Else
                 For Each lintCurrentRow In lintRowNumToDump
                     lstrSQLCommand = "SQL: " &
-                        BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand, lintCurrentRow).Replace(vbCrLf, "")
+                        SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand, lintCurrentRow).Replace(vbCrLf, "")
 
                     If pobjException.InnerException Is Nothing Then
                         WriteLoggingTrace(pobjException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
@@ -485,11 +485,11 @@ Public Class Tracing
 
             lintRowNumToDump = ExtractErrorRows(pobjException, pobjCommand)
             If lintRowNumToDump Is Nothing Then
-                lstrSQLCommand = "SQL: " & BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
+                lstrSQLCommand = "SQL: " & SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand).Replace(vbCrLf, "")
                 Write(pobjType, lobjCalled.ClassName, lobjCalled.MethodName, pstrDescription, pobjException, lstrSQLCommand)
             Else
                 For Each lintCurrentRow In lintRowNumToDump
-                    lstrSQLCommand = "SQL: " & BELVATEC.Utilities.SQLUtilities.WriteSQL(pobjCommand, lintCurrentRow).Replace(vbCrLf, "")
+                    lstrSQLCommand = "SQL: " & SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand, lintCurrentRow).Replace(vbCrLf, "")
                     Write(pobjType, lobjCalled.ClassName, lobjCalled.MethodName, pstrDescription, pobjException, lstrSQLCommand)
                 Next
             End If

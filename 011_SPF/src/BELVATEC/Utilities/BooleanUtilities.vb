@@ -1,4 +1,4 @@
-Namespace BELVATEC.Utilities
+Namespace SPF.Utilities
 Public Class BooleanUtilities
 
     ''' <summary>

@@ -5,10 +5,10 @@ Imports System.Security
 Imports System.Security.Cryptography
 Imports System.Net
 Imports System.Configuration
-Imports BELVATEC.Common
-Imports BELVATEC.Diagnostics
+Imports SPF.Common
+Imports SPF.Diagnostics
 
-Namespace BELVATEC.Utilities
+Namespace SPF.Utilities
 Public Class FileUtilities
 
     Const HEADER_START As String = "#HEADER_START#"
@@ -31,7 +31,7 @@ Public Class FileUtilities
 
         ' download the file from the URL provided
         ' to the running servers temp directory
-        lstrTempFileSavePath = IO.Path.Combine(System.Environment.GetEnvironmentVariable("TEMP"), Guid.NewGuid.ToString & ".tmp")
+        lstrTempFileSavePath = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString & ".tmp")
         FileUtilities.DownloadFile(pobjFileURL.AbsoluteUri, lstrTempFileSavePath, True)
 
         ' once we have downloaded the file
@@ -102,7 +102,7 @@ Public Class FileUtilities
 
         ' set the temp file path to copy the binary data to 
         ' so we can give the file ALL permissions then decompress
-        lstrTempCompressedPath = IO.Path.Combine(System.Environment.GetEnvironmentVariable("TEMP"), Guid.NewGuid.ToString)
+        lstrTempCompressedPath = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString)
         lintChunkSize = 0
         lintPosition = 0
         lbinWriter = New IO.BinaryWriter(IO.File.Create(lstrTempCompressedPath))
@@ -157,7 +157,8 @@ Public Class FileUtilities
 
         End If
 
-        ' get hold of the files current security settings 
+        ' get hold of the files current security settings (file ACLs exist on Windows only)
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return
         FS = System.IO.File.GetAccessControl(pstrUnpackedFilePath)
 
         ' create new sid for 'Everyone' group
@@ -201,7 +202,7 @@ Public Class FileUtilities
         ' 1) check source and target files
         If File.Exists(pstrUnCompressedFileSourcePath) = False Then
             Tracing.Info(TracingTypes.Core, "File not found " & pstrUnCompressedFileSourcePath)
-            Throw New BELVATECException(6715, 1806, New String() {pstrUnCompressedFileSourcePath})
+            Throw New SPFException(6715, 1806, New String() {pstrUnCompressedFileSourcePath})
         End If
         If File.Exists(pstrCompressedFileTargetPath) = True Then
             File.Delete(pstrCompressedFileTargetPath)
@@ -349,7 +350,7 @@ Public Class FileUtilities
                     File.Delete(pstrUnCompressedFileSourcePath)
                 End If
             Catch ex As Exception
-                Throw New BELVATECException(6772, 1856, ex)
+                Throw New SPFException(6772, 1856, ex)
             Finally
                 Tracing.Info(TracingTypes.Core, "Clearing up streams.")
                 ' 9) clean the streams
@@ -485,7 +486,7 @@ Public Class FileUtilities
                         ' no header should be longer than 4k!
                         If lstrHeader.Length > 4096 Then
                             Tracing.Info(TracingTypes.Core, "Failed to read compressed file header, unable to continue.")
-                            Throw New BELVATECException(6769, 1857)
+                            Throw New SPFException(6769, 1857)
                         End If
 
                     End If
@@ -539,7 +540,7 @@ Public Class FileUtilities
 
             Catch ex As Exception
                 Tracing.Info(TracingTypes.Core, "File decompression failed.")
-                Throw New BELVATECException(6771, 1859, ex)
+                Throw New SPFException(6771, 1859, ex)
             Finally
                 ' clean up stream
                 Tracing.Info(TracingTypes.Core, "Cleaning up the streams.")
@@ -567,7 +568,7 @@ Public Class FileUtilities
         Dim lstrDeCompressFileSavePath As String
 
         lstrDeCompressFileSavePath = IO.Path.Combine( _
-                                         Environment.GetEnvironmentVariable("TEMP"), _
+                                         IO.Path.GetTempPath(), _
                                          IO.Path.Combine(Guid.NewGuid.ToString, (New FileInfo(pstrCompressedFilePath)).Name))
 
         DeCompressFile(pstrCompressedFilePath, lstrDeCompressFileSavePath)
@@ -590,7 +591,7 @@ Public Class FileUtilities
         Dim lstrCompressFileSavePath As String
 
         lstrCompressFileSavePath = IO.Path.Combine( _
-                                         Environment.GetEnvironmentVariable("TEMP"), _
+                                         IO.Path.GetTempPath(), _
                                          IO.Path.Combine(Guid.NewGuid.ToString, (New FileInfo(pstrUnCompressedFileSourcePath)).Name))
 
         CompressFile(pstrUnCompressedFileSourcePath, lstrCompressFileSavePath, pblnDeleteSourceFile)
@@ -741,7 +742,7 @@ Public Class FileUtilities
                             ' no header should be longer than 4k!
                             If lstrHeader.Length > 4096 Then
                                 Tracing.Info(TracingTypes.Core, "Failed to read compressed file header, unable to continue.")
-                                Throw New BELVATECException(6769, 1857)
+                                Throw New SPFException(6769, 1857)
                             End If
 
                         End If
@@ -765,7 +766,7 @@ Public Class FileUtilities
 
                 Catch ex As Exception
                     Tracing.Info(TracingTypes.Core, "File decompression failed.")
-                    Throw New BELVATECException(6771, 1859, ex)
+                    Throw New SPFException(6771, 1859, ex)
                 Finally
                     lbytFileContentChunk = Nothing
                 End Try
@@ -884,7 +885,7 @@ Public Class FileUtilities
         TransactionHelper.AcceptSSLCertificatePolicy(pstrFileDownloadURL)
         ' create a file download helper directory in the
         ' temp folder within the running instance
-        lstrHelperPath = System.IO.Path.Combine(System.Environment.GetEnvironmentVariable("TEMP"), Guid.NewGuid.ToString)
+        lstrHelperPath = System.IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString)
 
         Try
 
@@ -933,14 +934,14 @@ Public Class FileUtilities
                 Tracing.Warning(TracingTypes.Core, "No File Service available at specified address: " & pstrFileDownloadURL.ToLower)
 
                 'Current FileService is not available
-                Throw New BELVATECException(16104, 2243, _
+                Throw New SPFException(16104, 2243, _
                                        New String() {pstrFileDownloadURL.ToLower, "Web Exception Status: " & lwebStatus.ToString}, _
                                        New Exception("File download failed.", e))
 
             End If
 
             'There is a file service. The file does not exist or something went wrong.
-            Throw New BELVATECException(6717, 1855, _
+            Throw New SPFException(6717, 1855, _
                                    New String() {pstrFileDownloadURL.ToLower, "Web Exception Status: " & lwebStatus.ToString}, e)
 
         Catch ex As Exception
@@ -948,7 +949,7 @@ Public Class FileUtilities
             Tracing.Info(TracingTypes.Core, "DownloadFile: Failed to download file to server")
             Tracing.Error(TracingTypes.Core, ex)
 
-            Throw New BELVATECException(6717, 1855, ex)
+            Throw New SPFException(6717, 1855, ex)
 
         Finally
             If IO.Directory.Exists(lstrHelperPath) Then

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
-Namespace BELVATEC.Utilities
+Namespace SPF.Utilities
 
 Public Class FormUtilities
 

@@ -10,6 +10,14 @@ Namespace SPF.Common
 
         Private Shared mobjException As Exception
 
+        Public Sub New(ByVal pintClientNumber As Integer, ByVal pintServerNumber As Integer)
+            Me.New(pintClientNumber, pintServerNumber, Nothing, Nothing)
+        End Sub
+
+        Public Sub New(ByVal pintClientNumber As Integer, ByVal pintServerNumber As Integer, ByVal pstrParameters() As String)
+            Me.New(pintClientNumber, pintServerNumber, pstrParameters, Nothing)
+        End Sub
+
         Public Sub New(ByVal pintClientNumber As Integer, ByVal pintServerNumber As Integer, ByVal pobjInnerException As Exception)
             ' This overload passes no message parameters.
             Me.New(pintClientNumber, pintServerNumber, Nothing, pobjInnerException)

@@ -74,6 +74,22 @@ Namespace SPF.Diagnostics
         ''' Metering 
         ''' </summary>
         Metering = 16
+        ''' <summary>
+        ''' Network connection events (file transfers, pings).
+        ''' </summary>
+        Connectivity = 17
+        ''' <summary>
+        ''' Client side events: the client API, its user interface, file handling, processing,
+        ''' run time, debugging and application warnings.
+        ''' </summary>
+        Client = 18
+        COMMON_WIN_UI = 19
+        SPFClient = 20
+        FileHandling = 21
+        ClientProcessing = 22
+        runtime = 23
+        Debug = 24
+        ApplicationWarning = 25
     End Enum
 
 End Namespace

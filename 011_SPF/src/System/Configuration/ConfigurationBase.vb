@@ -1,6 +1,6 @@
 Imports System.Configuration
 Imports System.Reflection
-Imports BELVATEC.Utilities
+Imports SPF.Utilities
 Imports System.IO
 Imports System.Xml
 Namespace System.Configuration

@@ -1,4 +1,4 @@
-Imports BELVATEC.Diagnostics
+Imports SPF.Diagnostics
 Namespace System.Timers
 ''' <summary>
 ''' Adds up elapsed wall-clock time across Start and Pause cycles.

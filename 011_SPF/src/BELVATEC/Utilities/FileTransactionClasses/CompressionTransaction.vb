@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Namespace BELVATEC.Utilities.FileTransactionClasses
+Namespace SPF.Utilities.FileTransactionClasses
 
 <ProgId("BELVATECFileTransaction.CompressionTransaction"), _
  ClassInterface(ClassInterfaceType.None), _

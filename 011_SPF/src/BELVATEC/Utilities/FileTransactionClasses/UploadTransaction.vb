@@ -4,12 +4,12 @@ Imports System.Net
 Imports System.Net.Security
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
-Imports BELVATEC.Utilities
+Imports SPF.Utilities
 Imports System.Runtime.InteropServices
-Imports BELVATEC.Common
-Imports BELVATEC.Diagnostics
+Imports SPF.Common
+Imports SPF.Diagnostics
 
-Namespace BELVATEC.Utilities.FileTransactionClasses
+Namespace SPF.Utilities.FileTransactionClasses
 
 <ProgId("BELVATECFileTransaction.UploadTransaction"), _
  Guid("54e474d1-5a54-42f2-a63c-bde073aa5bd6"), _
@@ -136,7 +136,7 @@ Public Class UploadTransaction
         ' between.
         If Not File.Exists(pstrFilePath) Then
             Tracing.Info(Diagnostics.TracingTypes.Core, "File not found " & pstrFilePath)
-            Throw New BELVATECException(6715, 1806, New String() {pstrFilePath})
+            Throw New SPFException(6715, 1806, New String() {pstrFilePath})
         End If
 
         Dim lobjFile As New FileInfo(pstrFilePath)
@@ -343,14 +343,14 @@ Public Class UploadTransaction
             If lobjWebError.Message.Contains("(404) Not Found") Then
                 Tracing.Warning(Diagnostics.TracingTypes.Core, "No File Service available at specified address: " & mstrTargetURL.ToLower())
                 Dim lobjNewEx As New Exception("File upload failed.", lobjWebError)
-                Throw New BELVATECException(16104, 2243, New String() {mstrTargetURL.ToLower(), "Web Exception Status: " & lobjError.ToString()}, lobjNewEx)
+                Throw New SPFException(16104, 2243, New String() {mstrTargetURL.ToLower(), "Web Exception Status: " & lobjError.ToString()}, lobjNewEx)
             Else
-                Throw New BELVATECException(16121, 2246, New String() {"Web Exception Status: " & lobjError.ToString()}, lobjWebError)
+                Throw New SPFException(16121, 2246, New String() {"Web Exception Status: " & lobjError.ToString()}, lobjWebError)
             End If
         Catch lobjEx As Exception
             Tracing.Info(Diagnostics.TracingTypes.Core, "UploadFile: Failed to upload file to server")
             Tracing.[Error](Diagnostics.TracingTypes.Core, lobjEx)
-            Throw New BELVATECException(16121, 2246, lobjEx)
+            Throw New SPFException(16121, 2246, lobjEx)
         Finally
             ' Remove the temp file.
             If Not String.IsNullOrEmpty(lstrCompressedFile) Then

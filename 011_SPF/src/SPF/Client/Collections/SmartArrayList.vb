@@ -38,7 +38,7 @@ Public Class SmartArrayList
     ''' <remarks>
     ''' Loops through the items for the name and returns when found.
     ''' </remarks>
-    Default Public ReadOnly Property Item(ByVal name As String) As ISmartComponent
+    Default Public ReadOnly Property Item(ByVal name As String) As ISmartComponent Implements ISmartComponentCollection.Item
         Get
             ' This is a linear scan that returns the first element whose Name matches exactly,
             ' using an ordinal, case-sensitive comparison. Later duplicates cannot be reached by

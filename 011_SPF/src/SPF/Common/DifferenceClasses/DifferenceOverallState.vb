@@ -20,6 +20,10 @@ Namespace SPF.Common.DifferenceClasses
         Changed = 2
         Matched = 3
         Removed = 4
+        Unmodified = 5
+        Conflict = 6
+        Adding = 7
+        Removing = 8
     End Enum
 
 End Namespace

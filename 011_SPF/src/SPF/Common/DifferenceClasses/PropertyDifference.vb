@@ -182,7 +182,7 @@ Namespace SPF.Common.DifferenceClasses
 		''' Return the PropertyDifference with the specified PropertyDefinitionUID, returns nothing if the property is not under the interface
 		''' </summary>
 		''' <param name="pstrPropertyDefinitionUID">PropertyDefinitionUID of the property</param>
-		Public ReadOnly Property Item(ByVal pstrPropertyDefinitionUID As String) As SmartComponentModel.ISmartComponent _
+		Public Shadows ReadOnly Property Item(ByVal pstrPropertyDefinitionUID As String) As SmartComponentModel.ISmartComponent _
 			Implements SmartComponentModel.ISmartComponentCollection.Item
 
 			Get
