@@ -3,6 +3,8 @@ Imports Microsoft.Practices.Prism.Regions
 Namespace Regions
     Public Interface ISPERegionManagerHelper
 
+        ReadOnly Property RegionManager As IRegionManager
+
 #Region "Methods"
         ''' <summary>
         ''' Parameters are typed Object, so nothing at compile time ensures the instance implements

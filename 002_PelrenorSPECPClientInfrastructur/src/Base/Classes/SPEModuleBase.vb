@@ -399,7 +399,7 @@ Namespace Base.Classes
         ''' <summary>
         ''' Not part of either interface. Nothing in this class sets it.
         ''' </summary>
-        Public Property IsSelected As Boolean
+        Public Property IsSelected As Boolean Implements ISPEHomeModule.IsSelected
             Get
                 Return Me.mblnIsSelected
             End Get

@@ -8,7 +8,19 @@ Namespace Base.Interfaces
     ''' when loading the module.
     ''' </summary>
     Public Interface ISPEModule
-        Inherits IModule
+        Inherits IModule, ISPEHomeModule
+
+        ' Home-module members that SPEModuleBase implements through both interfaces.
+        Shadows ReadOnly Property ModuleHelpURL As String
+        Shadows ReadOnly Property ProductTitle() As String
+        Shadows ReadOnly Property ScreenTitle() As String
+        Shadows ReadOnly Property ScreenSubTitle() As String
+        Shadows ReadOnly Property WebHelpMainArticleID() As String
+        Shadows ReadOnly Property WebHelpMainArticleSubID() As String
+        Shadows ReadOnly Property WebHelpStartPageName() As String
+        Shadows ReadOnly Property AboutBox() As Global.Pelrenor.SPECP.Client.Infrastructure.AboutBox.Interfaces.ISPEAboutBox
+
+        Sub SelectModule()
 
 #Region " Properties "
 

@@ -11,5 +11,6 @@ Namespace Base.Interfaces
         ReadOnly Property EventAggregator() As IEventAggregator
         ReadOnly Property Logger() As ISPELogger
         ReadOnly Property SharedDialogServices() As ISPESharedDialogServices
+        Sub OnSubscribeToEvents()
     End Interface
 End Namespace

@@ -564,6 +564,13 @@ Namespace MessageBar.Services
 
         End Sub
 
+        ''' <summary>
+        ''' Clears the message bar, as Close does.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
+        End Sub
+
 #Region "Private Shadowed Methods"
         ''' <summary>
         ''' Shows message barItems.

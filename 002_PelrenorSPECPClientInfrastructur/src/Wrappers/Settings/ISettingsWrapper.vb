@@ -5,6 +5,7 @@ Namespace Wrappers.Settings
         ReadOnly Property Properties() As System.Configuration.SettingsPropertyCollection
         ReadOnly Property PropertyValues() As System.Configuration.SettingsPropertyValueCollection
         ReadOnly Property Provider() As System.Configuration.SettingsProvider
+        Default Property Item(ByVal pstrPropertyName As String) As Object
         Sub Reload()
         Sub Save()
 

@@ -91,7 +91,7 @@ Namespace Dialogs.SPEDialog.Classes
                 If tvwExceptions.Count <> 0 Then bolDocumentEmpty = True
             End If
 
-            If pobjException.GetType().Name.Contains("SPFServerException") OrElse pobjException.GetType().Name.Contains("SPF.Server.SerializableException") Then
+            If pobjException.GetType().Name.Contains("SPFServerException") OrElse pobjException.GetType().FullName.Contains("SPF.Server.SerializableException") Then
                 ' These exceptions carry their frames only as text. Splitting on CR and LF
                 ' separately leaves an empty entry between lines, which the check below skips.
                 Dim strExceptions As String() = pobjException.StackTrace.Trim().Split(System.Environment.NewLine.ToCharArray())

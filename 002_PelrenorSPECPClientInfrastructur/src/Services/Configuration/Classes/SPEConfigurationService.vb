@@ -205,7 +205,7 @@ Namespace Services.Configuration.Classes
             Return CType(HttpWebRequest.Create(pstrUrl), HttpWebRequest)
         End Function
 
-        Public Function RespondingTimeout() As Integer
+        Public Function RespondingTimeout() As Integer Implements ISPEConfigurationService.RespondingTimeout
 
             ' Reads the same key as GetRequestTimoutMilliseconds but has no 60000 fallback. A
             ' missing setting yields 0.

@@ -2,6 +2,8 @@ Imports Pelrenor.UX.WPF.Controls
 
 Namespace Services.MenuService.Interfaces
     Public Interface ISPEHomeMenuService
+        ReadOnly Property HomeMenuItems() As Global.Pelrenor.SPECP.Client.Infrastructure.Base.Controls.HomeMenuItems
+        ReadOnly Property HomeModuleTracker() As Global.Pelrenor.SPECP.Client.Infrastructure.ModuleHome.Interfaces.ISPEHomeModuleTracker
         Property HelpMenu() As HomeMenuItem
         Property PreferencesMenu() As HomeMenuItem
         Sub AddMenuItem(pobjMenuItem As HomeMenuItem)

@@ -1,0 +1,5 @@
+Namespace Dialogs.OSDialogs.Interfaces
+    Public Interface ISPESaveDialogService
+        Inherits ISPEBaseDialogService
+    End Interface
+End Namespace
