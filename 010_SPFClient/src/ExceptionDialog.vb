@@ -22,6 +22,10 @@ Partial Public Class ExceptionDialog
         Me.New(pobjExceptions, pobjWindowsClient, pstrPathToErrorFile, pblnDontShowMoreInformation, pintDialogMessage, Nothing)
 
     End Sub
+    Private Sub New()
+        InitializeComponent()
+    End Sub
+
     ''' <summary>
     ''' Initialize sets properties on the form's controls, so it runs only after the
     ''' parameterless constructor.
@@ -176,7 +180,7 @@ Partial Public Class ExceptionDialog
                 ' Yes opens the saved file in the program associated with its extension. The
                 ' default button is No.
                 If Forms.MessageDialog.Show(6784, True, MessageBoxButtons.YesNo, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly, objSaveFileDialog.FileName) = DialogResult.Yes Then
-                    Diagnostics.Process.Start(objSaveFileDialog.FileName)
+                    System.Diagnostics.Process.Start(objSaveFileDialog.FileName)
                 End If
 
             End If
@@ -210,7 +214,7 @@ Partial Public Class ExceptionDialog
     Private Sub cmdShowErrorInBrowser_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdShowErrorInBrowser.Click
 
         ' Process.Start with a file path opens it in its associated program.
-        If mstrPathToErrorFile <> "" Then Diagnostics.Process.Start(mstrPathToErrorFile)
+        If mstrPathToErrorFile <> "" Then System.Diagnostics.Process.Start(mstrPathToErrorFile)
 
         ' As in cmdSave_Click, cmdShowErrorInBrowser carries DialogResult.Cancel in the
         ' designer. The result is put back to None so the dialog stays open once the file has
@@ -229,7 +233,7 @@ Partial Public Class ExceptionDialog
         Set(ByVal value As Boolean)
             ' The panel, size and border changes sit between the two LockWindowUpdate calls.
             ' New layout steps belong inside that pair.
-            LockWindowUpdate(Me, True)
+            FormUtilities.LockWindowUpdate(Me, True)
 
             pnlMoreInformation.Visible = value
 
@@ -244,7 +248,7 @@ Partial Public Class ExceptionDialog
                 Me.CenterToScreen()
             End If
 
-            LockWindowUpdate(Me, False)
+            FormUtilities.LockWindowUpdate(Me, False)
 
         End Set
     End Property

@@ -285,7 +285,7 @@ Namespace Administration
         Property ShortcutLocation As String
 
 
-        ReadOnly Property AccessibleModules As IEnumerable(Of String)
+        ReadOnly Property AccessibleModules As List(Of String)
 
 
         ''' <summary>

@@ -73,7 +73,7 @@ Namespace Administration
             End Get
         End Property
 
-        Public ReadOnly Property IObjectDictionaryIntoContainer(ByVal pobjContainer As Schema.Collection.ContainerObjectDictionary) As Schema.Collection.IObjectDictionary
+        Public ReadOnly Property Item(ByVal pobjContainer As Schema.Collection.ContainerObjectDictionary) As Schema.Collection.IObjectDictionary
             Get
                 Dim objCollection As Schema.Collection.IObjectDictionary = Nothing
                 If mobjServerRequest.Response.SelectSingleNode("/Reply/Container") Is Nothing = False Then

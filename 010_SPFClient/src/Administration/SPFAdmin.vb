@@ -192,7 +192,7 @@ Namespace Administration
             ' The result is a new collection with the same connection. It holds the same Service
             ' instances, not copies.
             Dim objCol As New ServiceCollection(Me.SPFConnection)
-            Dim objEnum As Collections.IEnumerator
+            Dim objEnum As System.Collections.IEnumerator
 
             objEnum = Me.GetEnumerator
             Do While objEnum.MoveNext

@@ -308,7 +308,7 @@ Namespace Administration
         Private mobjSPFCoreDataService As ISPFCoreDataService
 
         <CLSCompliant(False)>
-        Public Property SPFCoreService As ISPFCoreDataService
+        Public Property SPFCoreService As ISPFCoreDataService Implements IDTCSPFSession.SPFCoreService
             Get
                 Return mobjSPFCoreDataService
             End Get
@@ -487,7 +487,7 @@ Namespace Administration
 #Region "Public Properties"
 
         Private mblnShowRelTimes As Boolean
-        Public ReadOnly Property ShowRelTimes As Boolean
+        Public ReadOnly Property ShowRelTimes As Boolean Implements IDTCSPFSession.ShowRelTimes
             Get
                 ' Recomputed from DebugLevel on every read: True only at level 2 or above, so
                 ' level 1 gives False.
@@ -503,7 +503,7 @@ Namespace Administration
         '''Property to store the Single Configuration Statuses which a 
         ''' user selected (This property will be used in Single End Point queries). 
         '''**************************************
-        Public Property SelectedConfigStatuses As String
+        Public Property SelectedConfigStatuses As String Implements IDTCSPFSession.SelectedConfigStatuses
             Get
                 Return Me.mstrSelectedConfigStatuses
             End Get
@@ -515,7 +515,7 @@ Namespace Administration
         End Property
 
 
-        Public ReadOnly Property InterfaceAccessLevels() As Hashtable
+        Public ReadOnly Property InterfaceAccessLevels() As Hashtable Implements IDTCSPFSession.InterfaceAccessLevels
             Get
                 ' Created on first access. Keys have the form "<interface UID>_<configuration
                 ' string>", as built by AddInterfaceAccessLevels.
@@ -527,7 +527,7 @@ Namespace Administration
             End Get
         End Property
 
-        Public ReadOnly Property SPFSessionCollection() As SPFSessionCollection
+        Public ReadOnly Property SPFSessionCollection() As SPFSessionCollection Implements IDTCSPFSession.SPFSessionCollection
             Get
                 Return mobjSPFSessionCollection
             End Get
@@ -537,7 +537,7 @@ Namespace Administration
         ''' All objects that are currently in memory and controlled by SPF.
         ''' </summary>
         ''' <value></value>
-        Public ReadOnly Property MasterCollection() As MasterObjectCollection
+        Public ReadOnly Property MasterCollection() As MasterObjectCollection Implements IDTCSPFSession.MasterCollection
             Get
                 Return mobjMasterCollection
             End Get
@@ -547,7 +547,7 @@ Namespace Administration
         ''' Gets the SPFConnection to which this SPFSession belongs
         ''' </summary>
         ''' <remarks>Is Read Only. </remarks>
-        Public ReadOnly Property SPFConnection() As SPFConnection
+        Public ReadOnly Property SPFConnection() As SPFConnection Implements IDTCSPFSession.SPFConnection
             Get
                 ' Reads the connection through the session collection, whereas Connection,
                 ' DebugLevel, DebugLogDirectory and CalledFrom use the connection passed to the
@@ -556,13 +556,13 @@ Namespace Administration
             End Get
         End Property
 
-        Public ReadOnly Property User() As ISPFLoginUser
+        Public ReadOnly Property User() As ISPFLoginUser Implements IDTCSPFSession.User
             Get
                 Return mobjUser
             End Get
         End Property
 
-        Public ReadOnly Property ConfigurationMultiQuery() As SPFConfigurationCollection
+        Public ReadOnly Property ConfigurationMultiQuery() As SPFConfigurationCollection Implements IDTCSPFSession.ConfigurationMultiQuery
             Get
                 Return mobjMultiConfigQuery
             End Get
@@ -575,7 +575,7 @@ Namespace Administration
         ''' changes are made in the actual configuration in the MultiConfigQueryCollection.
         ''' </summary>
         ''' <value></value>
-        Public Property ConfigurationQuery() As SPFConfiguration
+        Public Property ConfigurationQuery() As SPFConfiguration Implements IDTCSPFSession.ConfigurationQuery
             Get
                 Return mobjConfigurationQuery
             End Get
@@ -594,7 +594,7 @@ Namespace Administration
         ''' Gets the configuration object that represents the object configuration
         ''' on the objects that are currently being displayed in the window.
         ''' </summary>
-        Public Property ConfigurationCreate() As SPFConfiguration
+        Public Property ConfigurationCreate() As SPFConfiguration Implements IDTCSPFSession.ConfigurationCreate
             Get
                 Return mobjConfigurationCreate
             End Get
@@ -607,7 +607,7 @@ Namespace Administration
         '''Gets the unique identifier (Session ID) used while working in a connection. 
         ''' </summary>
         ''' <value></value>
-        Public Property SessionID() As String
+        Public Property SessionID() As String Implements IDTCSPFSession.SessionID
             Get
                 Return mstrSessionID
             End Get
@@ -620,7 +620,7 @@ Namespace Administration
         ''' Determines whether history is being used.
         ''' </summary>
         ''' <value></value>
-        Public Property ApplyEffectivity() As Boolean
+        Public Property ApplyEffectivity() As Boolean Implements IDTCSPFSession.ApplyEffectivity
             Get
                 Return mblnApplyEffectivity
             End Get
@@ -633,7 +633,7 @@ Namespace Administration
         ''' The Date being used when history is on
         ''' </summary>
         ''' <value></value>
-        Public Property EffectivityDate() As SPFDate
+        Public Property EffectivityDate() As SPFDate Implements IDTCSPFSession.EffectivityDate
             Get
                 Return mstrCurEffectivityDate
             End Get
@@ -646,7 +646,7 @@ Namespace Administration
         ''' The OBID of the last Change made to the database
         ''' </summary>
         ''' <value></value>
-        Public Property ChgOBID() As String
+        Public Property ChgOBID() As String Implements IDTCSPFSession.ChgOBID
             Get
                 Return mstrChgOBID
             End Get
@@ -655,7 +655,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property UseCreateConfigForQuery() As Boolean
+        Public Property UseCreateConfigForQuery() As Boolean Implements IDTCSPFSession.UseCreateConfigForQuery
             Get
                 Return mblnUseCreateConfigForQuery
             End Get
@@ -664,7 +664,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property IgnoreConfig() As Boolean
+        Public Property IgnoreConfig() As Boolean Implements IDTCSPFSession.IgnoreConfig
             Get
                 Return mblnIgnoreConfig
             End Get
@@ -673,7 +673,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property CascadeRHMenus() As Boolean
+        Public Property CascadeRHMenus() As Boolean Implements IDTCSPFSession.CascadeRHMenus
             Get
                 Return mblnCascadeRHM
             End Get
@@ -687,7 +687,7 @@ Namespace Administration
         ''' the session.
         ''' </summary>
         ''' <value></value>
-        Public Property LookAhead() As Boolean
+        Public Property LookAhead() As Boolean Implements IDTCSPFSession.LookAhead
             Get
                 Return mblnLookAhead
             End Get
@@ -701,7 +701,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property PopPropGridOnRHMClick() As Boolean
+        Public Property PopPropGridOnRHMClick() As Boolean Implements IDTCSPFSession.PopPropGridOnRHMClick
             Get
                 Return mblnPopPropertiesGridOnRHM
             End Get
@@ -710,7 +710,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property MenuStyle() As SPF.Client.Forms.VisualMenuStyle
+        Public Property MenuStyle() As SPF.Client.Forms.VisualMenuStyle Implements IDTCSPFSession.MenuStyle
             Get
                 Return mtypPlainMenus
             End Get
@@ -719,7 +719,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property InboxChecklists() As Boolean
+        Public Property InboxChecklists() As Boolean Implements IDTCSPFSession.InboxChecklists
             Get
                 Return mblnInboxChecklists
             End Get
@@ -727,12 +727,12 @@ Namespace Administration
                 mblnInboxChecklists = Value
             End Set
         End Property
-        Public ReadOnly Property AutoLogin() As Boolean
+        Public ReadOnly Property AutoLogin() As Boolean Implements IDTCSPFSession.AutoLogin
             Get
                 Return mblnAutoLogin
             End Get
         End Property
-        Public Property PicklistItemDisplay() As PicklistItemDisplayTypes
+        Public Property PicklistItemDisplay() As PicklistItemDisplayTypes Implements IDTCSPFSession.PicklistItemDisplay
             Get
                 Return mobjPicklistItemDisplay
             End Get
@@ -741,7 +741,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property ShowDescriptionInTreeview() As Boolean
+        Public Property ShowDescriptionInTreeview() As Boolean Implements IDTCSPFSession.ShowDescriptionInTreeview
             Get
                 Return mblnShowDescriptionInTreeview
             End Get
@@ -750,7 +750,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property HyperlinkDestination() As SPF.Client.Forms.SPFExpandRelType
+        Public Property HyperlinkDestination() As SPF.Client.Forms.SPFExpandRelType Implements IDTCSPFSession.HyperlinkDestination
             Get
                 Return mtypHyperlinkDestination
             End Get
@@ -758,7 +758,7 @@ Namespace Administration
                 mtypHyperlinkDestination = Value
             End Set
         End Property
-        Public Property UserInboxConfigurationFiltering() As Boolean
+        Public Property UserInboxConfigurationFiltering() As Boolean Implements IDTCSPFSession.UserInboxConfigurationFiltering
             Get
                 Return mblnUserInboxConfigurationFiltering
             End Get
@@ -767,7 +767,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property SPFShowAlwaysUpdateReferenceDialog() As Boolean
+        Public Property SPFShowAlwaysUpdateReferenceDialog() As Boolean Implements IDTCSPFSession.SPFShowAlwaysUpdateReferenceDialog
             Get
                 Return mblnShowAlwaysUpdateRefDialog
             End Get
@@ -783,7 +783,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property RoleCollection() As IObjectDictionary
+        Public Property RoleCollection() As IObjectDictionary Implements IDTCSPFSession.RoleCollection
             Get
                 Return mobjRoleCollection
             End Get
@@ -797,7 +797,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property ForceUcaseInToolbar() As Boolean
+        Public Property ForceUcaseInToolbar() As Boolean Implements IDTCSPFSession.ForceUcaseInToolbar
             Get
                 Return mblnForceUcaseInToolbar
             End Get
@@ -811,7 +811,7 @@ Namespace Administration
         ''' This spfoption shows if we need multiple file windows one for each config.
         ''' </summary>
         ''' ************************************************
-        Public Property DisplayWindowPerConfig() As Boolean
+        Public Property DisplayWindowPerConfig() As Boolean Implements IDTCSPFSession.DisplayWindowPerConfig
             Get
                 Return mblnDisplayWindowPerConfig
             End Get
@@ -825,7 +825,7 @@ Namespace Administration
         ''' This spfoption closes all the forms when a Configuration is referenced into the Working Configuration
         ''' </summary>
         ''' ************************************************
-        Public Property DestroyWindowsOnConfigChange() As Boolean
+        Public Property DestroyWindowsOnConfigChange() As Boolean Implements IDTCSPFSession.DestroyWindowsOnConfigChange
             Get
                 Return mblnDestroyWindowsOnConfigChange
             End Get
@@ -834,7 +834,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property QueryBySelectedConfigsOnly() As Boolean
+        Public Property QueryBySelectedConfigsOnly() As Boolean Implements IDTCSPFSession.QueryBySelectedConfigsOnly
             Get
                 Return mblnQueryBySelectedConfigsOnly
             End Get
@@ -844,7 +844,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property SPFOptions() As SPF.Client.Schema.Interface.IObject
+        Public Property SPFOptions() As SPF.Client.Schema.Interface.IObject Implements IDTCSPFSession.SPFOptions
             Get
                 Return mobjSPFOptions
             End Get
@@ -854,7 +854,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property PrintFormVisual() As Boolean
+        Public Property PrintFormVisual() As Boolean Implements IDTCSPFSession.PrintFormVisual
             Get
                 Return mblnPrintFormVisual
             End Get
@@ -872,45 +872,45 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property PropertiesScopedBy() As Dictionary(Of String, String)
+        Public ReadOnly Property PropertiesScopedBy() As Dictionary(Of String, String) Implements IDTCSPFSession.PropertiesScopedBy
             Get
                 Return mobjPropertiesScopedBy
             End Get
         End Property
 
-        Public ReadOnly Property PropertiesDisplayAs() As Dictionary(Of String, String)
+        Public ReadOnly Property PropertiesDisplayAs() As Dictionary(Of String, String) Implements IDTCSPFSession.PropertiesDisplayAs
             Get
                 Return mobjPropertiesDisplayAs
             End Get
         End Property
 
-        Public ReadOnly Property PropertiesScopedByUID() As Dictionary(Of String, String)  'Defect 1T-044DD2
+        Public ReadOnly Property PropertiesScopedByUID() As Dictionary(Of String, String) Implements IDTCSPFSession.PropertiesScopedByUID 'Defect 1T-044DD2
             Get
                 Return mobjPropertiesScopedByUID
             End Get
         End Property
 
         'Defect 1T-053D44
-        Public ReadOnly Property PropertiesInterfaceUID() As Dictionary(Of String, String)
+        Public ReadOnly Property PropertiesInterfaceUID() As Dictionary(Of String, String) Implements IDTCSPFSession.PropertiesInterfaceUID
             Get
                 Return mobjPropertiesInterfaceUID
             End Get
         End Property
 
         'Defect 1T-132920
-        Public ReadOnly Property PropertiesIsRequired() As Dictionary(Of String, Boolean)
+        Public ReadOnly Property PropertiesIsRequired() As Dictionary(Of String, Boolean) Implements IDTCSPFSession.PropertiesIsRequired
             Get
                 Return mobjPropertiesIsRequired
             End Get
         End Property
 
-        Public ReadOnly Property InterfacesDisplayAs() As Dictionary(Of String, String)
+        Public ReadOnly Property InterfacesDisplayAs() As Dictionary(Of String, String) Implements IDTCSPFSession.InterfacesDisplayAs
             Get
                 Return mobjInterfacesDisplayAs
             End Get
         End Property
 
-        Public ReadOnly Property SpecializedRelDefs() As Dictionary(Of String, Dictionary(Of String, String))
+        Public ReadOnly Property SpecializedRelDefs() As Dictionary(Of String, Dictionary(Of String, String)) Implements IDTCSPFSession.SpecializedRelDefs
             Get
                 Return mobjSpecializedRelDefs
             End Get
@@ -921,7 +921,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property OverrideMaxSQLLimit() As Boolean
+        Public Property OverrideMaxSQLLimit() As Boolean Implements IDTCSPFSession.OverrideMaxSQLLimit
             Get
                 Return mblnOverrideMaxSQLLimit
             End Get
@@ -934,7 +934,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property ToolSchemaName() As String
+        Public Property ToolSchemaName() As String Implements IDTCSPFSession.ToolSchemaName
             Get
                 Return mstrToolSchemaName
             End Get
@@ -948,7 +948,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property ToolSchemaDocument() As Xml.XmlDocument
+        Public Property ToolSchemaDocument() As Xml.XmlDocument Implements IDTCSPFSession.ToolSchemaDocument
             Get
                 Return mdomToolSchemaDocument
             End Get
@@ -1001,13 +1001,13 @@ Namespace Administration
             End Get
         End Property
         'Contains the ClientSchema that is to be used for this session.
-        Public ReadOnly Property ClientSchema() As ClientSchema
+        Public ReadOnly Property ClientSchema() As ClientSchema Implements IDTCSPFSession.ClientSchema
             Get
                 Return mobjClientSchema
             End Get
         End Property
 
-        Public Property AutoRefreshOnRHMClick() As Boolean
+        Public Property AutoRefreshOnRHMClick() As Boolean Implements IDTCSPFSession.AutoRefreshOnRHMClick
             Get
                 Return mblnAutoRefreshOnRHMClick
             End Get
@@ -1016,7 +1016,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property AutoRefreshInbox() As Boolean
+        Public Property AutoRefreshInbox() As Boolean Implements IDTCSPFSession.AutoRefreshInbox
             Get
                 Return mblnAutoRefreshInbox
             End Get
@@ -1030,7 +1030,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property EdgeLookAheadOff() As Boolean
+        Public Property EdgeLookAheadOff() As Boolean Implements IDTCSPFSession.EdgeLookAheadOff
             Get
                 Return mblnEdgeLookAheadOff
             End Get
@@ -1050,7 +1050,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property SuppressMultipleObjectQueryScope() As Boolean
+        Public Property SuppressMultipleObjectQueryScope() As Boolean Implements IDTCSPFSession.SuppressMultipleObjectQueryScope
             Get
                 Return mblnSuppressMultipleObjectQueryScope
             End Get
@@ -1059,7 +1059,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property CaseSensitive() As Boolean
+        Public Property CaseSensitive() As Boolean Implements IDTCSPFSession.CaseSensitive
             Get
                 Return mblnCaseSensitive
             End Get
@@ -1068,7 +1068,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property ApplyCaseSensitivity() As Boolean
+        Public Property ApplyCaseSensitivity() As Boolean Implements IDTCSPFSession.ApplyCaseSensitivity
             Get
                 Return mblnApplyCaseSensitivity
             End Get
@@ -1076,7 +1076,7 @@ Namespace Administration
                 mblnApplyCaseSensitivity = Value
             End Set
         End Property
-        Public Property GUIDisplayInternalNames() As Boolean
+        Public Property GUIDisplayInternalNames() As Boolean Implements IDTCSPFSession.GUIDisplayInternalNames
             Get
                 Return mblnGUIDisplayInternalNames
             End Get
@@ -1085,7 +1085,7 @@ Namespace Administration
             End Set
         End Property
         ' Defect 1T-102916: Want to disable auto tab if value is entered in To-Do list (search)
-        Public Property AutoTabToDoList() As Boolean
+        Public Property AutoTabToDoList() As Boolean Implements IDTCSPFSession.AutoTabToDoList
             Get
                 Return mblnAutoTabToDoList
             End Get
@@ -1094,7 +1094,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property DisplayInternalNames() As Boolean
+        Public Property DisplayInternalNames() As Boolean Implements IDTCSPFSession.DisplayInternalNames
             Get
                 Return mblnDisplayInternalNames
             End Get
@@ -1108,7 +1108,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property DomainContainers() As Common.Collections.StringArrayCollection
+        Public ReadOnly Property DomainContainers() As Common.Collections.StringArrayCollection Implements IDTCSPFSession.DomainContainers
             Get
                 ' Fetched once per session and cached. The cache object is created even when the
                 ' reply holds no items, so an empty result is not requested again.
@@ -1167,7 +1167,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property ClassDefsWithDomain() As Hashtable
+        Public ReadOnly Property ClassDefsWithDomain() As Hashtable Implements IDTCSPFSession.ClassDefsWithDomain
             Get
 
                 ' Fetched once per session and cached, even when the reply is empty.
@@ -1195,7 +1195,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property DomainDefaultContainers() As Common.Collections.StringCollection
+        Public Property DomainDefaultContainers() As Common.Collections.StringCollection Implements IDTCSPFSession.DomainDefaultContainers
             Get
                 ' The getter never returns Nothing. Setting Nothing, as ApplyDefaults does, yields
                 ' a fresh empty collection on the next read.
@@ -1215,7 +1215,7 @@ Namespace Administration
         ''' </summary>
         ''' <param name="pstrTargetIDefUID"></param>
         ''' <remarks></remarks>
-        Public ReadOnly Property ItemsForTargetInterface(ByVal pstrTargetIDefUID As String) As IObjectDictionary
+        Public ReadOnly Property ItemsForTargetInterface(ByVal pstrTargetIDefUID As String) As IObjectDictionary Implements IDTCSPFSession.ItemsForTargetInterface
             Get
                 Dim objTargetObjectsCollection As IObjectDictionary
                 Dim request As QueryRequest
@@ -1249,7 +1249,7 @@ Namespace Administration
             End Get
         End Property
 
-        Public ReadOnly Property Connection() As SPFConnection
+        Public ReadOnly Property Connection() As SPFConnection Implements IDTCSPFSession.Connection
             Get
                 Return mobjSPFConnection
             End Get
@@ -1257,7 +1257,7 @@ Namespace Administration
 
         <DefaultValue(GetType(Integer), "0")> _
         <Category("Debugging")> _
-        Public Property DebugLevel() As Integer
+        Public Property DebugLevel() As Integer Implements IDTCSPFSession.DebugLevel
             Get
                 ' Stored on the connection, so every session that shares the connection sees the
                 ' same level. The DefaultValue attribute is designer metadata only and sets
@@ -1272,7 +1272,7 @@ Namespace Administration
         End Property
         <DefaultValue(GetType(String), "C:\")> _
         <Category("Debugging")> _
-        Public Property DebugLogDirectory() As String
+        Public Property DebugLogDirectory() As String Implements IDTCSPFSession.DebugLogDirectory
             Get
                 Return mobjSPFConnection.DebugLogDirectory
             End Get
@@ -1290,7 +1290,7 @@ Namespace Administration
         ''' <value></value>
         ''' <remarks></remarks>
         <Category("SmartPlant Foundation")> _
-        Public Property CalledFrom() As String
+        Public Property CalledFrom() As String Implements IDTCSPFSession.CalledFrom
             Get
                 Return mobjSPFConnection.CalledFrom
             End Get
@@ -1305,7 +1305,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property IncludesRelDefs() As IObjectDictionary
+        Public ReadOnly Property IncludesRelDefs() As IObjectDictionary Implements IDTCSPFSession.IncludesRelDefs
             Get
                 If (mobjIncludesRelDefs Is Nothing) Then
                     mobjIncludesRelDefs = New ObjectDictionary(Me)
@@ -1315,7 +1315,7 @@ Namespace Administration
             End Get
         End Property
 
-        Public ReadOnly Property ClassDefDisplayColumnSets() As Dictionary(Of String, String)
+        Public ReadOnly Property ClassDefDisplayColumnSets() As Dictionary(Of String, String) Implements IDTCSPFSession.ClassDefDisplayColumnSets
             Get
                 If mobjClassDefDisplayColumnSets Is Nothing Then
                     mobjClassDefDisplayColumnSets = New Dictionary(Of String, String)
@@ -1325,7 +1325,7 @@ Namespace Administration
             End Get
         End Property
 
-        Public Property ModelessForms() As Boolean
+        Public Property ModelessForms() As Boolean Implements IDTCSPFSession.ModelessForms
             Get
                 Return mblnModelessForms
             End Get
@@ -1334,7 +1334,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public Property IsInitializing() As Boolean
+        Public Property IsInitializing() As Boolean Implements IDTCSPFSession.IsInitializing
             Get
                 Return mblnIsInitializing
             End Get
@@ -1343,7 +1343,7 @@ Namespace Administration
             End Set
         End Property
 
-        Public ReadOnly Property ConfigurationTop() As IObject
+        Public ReadOnly Property ConfigurationTop() As IObject Implements IDTCSPFSession.ConfigurationTop
             Get
                 ' Fetched by UID into a throwaway container on first access, and the first
                 ' returned object is cached.
@@ -1355,7 +1355,7 @@ Namespace Administration
             End Get
         End Property
 
-        Public ReadOnly Property ColumnHeaderCollectionGroup() As ISPFColumnSetDictionary
+        Public ReadOnly Property ColumnHeaderCollectionGroup() As ISPFColumnSetDictionary Implements IDTCSPFSession.ColumnHeaderCollectionGroup
             Get
                 If mobjColumnHeaderCollectionGroup Is Nothing Then
                     mobjColumnHeaderCollectionGroup = New ISPFColumnSetDictionary(Me)
@@ -1378,7 +1378,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public Property VisualStyle() As Integer
+        Public Property VisualStyle() As Integer Implements IDTCSPFSession.VisualStyle
             Get
                 Return mintVisualStyle
             End Get
@@ -1404,7 +1404,7 @@ Namespace Administration
         End Property
 
         Private mobjDynamicValues As Dictionary(Of String, String)
-        Public ReadOnly Property DynamicValues() As Dictionary(Of String, String)
+        Public ReadOnly Property DynamicValues() As Dictionary(Of String, String) Implements IDTCSPFSession.DynamicValues
             Get
                 ' Created on first access. It is filled only by ResolveDynamicValues, which never
                 ' replaces an existing key.
@@ -1420,7 +1420,7 @@ Namespace Administration
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property ImagesDir() As String
+        Public ReadOnly Property ImagesDir() As String Implements IDTCSPFSession.ImagesDir
             Get
                 ' The value is cached only once it is non-empty. If the file has no images
                 ' element, every access reads the file again. When the element is present, its dir
@@ -1445,7 +1445,7 @@ Namespace Administration
             End Get
 
         End Property
-        Public Property MaximizeFileWindow() As Boolean
+        Public Property MaximizeFileWindow() As Boolean Implements IDTCSPFSession.MaximizeFileWindow
             Get
                 Return mblnMaximizeFileWindow
             End Get
@@ -1458,7 +1458,7 @@ Namespace Administration
         ''' Contains shortcut methods for the user
         ''' </summary>
         ''' <remarks></remarks>
-        Public ReadOnly Property ShortcutMethods() As Dictionary(Of String, List(Of ShortcutMethod))
+        Public ReadOnly Property ShortcutMethods() As Dictionary(Of String, List(Of ShortcutMethod)) Implements IDTCSPFSession.ShortcutMethods
             Get
                 Return mobjShortcutMethods
             End Get
@@ -1468,7 +1468,7 @@ Namespace Administration
         ''' Relationship shortcuts for the user
         ''' </summary>
         ''' <remarks></remarks>
-        Public ReadOnly Property ShortcutRelations() As IDictionary(Of String, IList(Of ISPFShortcut))
+        Public ReadOnly Property ShortcutRelations() As IDictionary(Of String, IList(Of ISPFShortcut)) Implements IDTCSPFSession.ShortcutRelations
             Get
                 Return mobjShortcutRelations
             End Get
@@ -1478,7 +1478,7 @@ Namespace Administration
         ''' Determines if shortcuts are enabled for the user
         ''' </summary>
         ''' <remarks></remarks>
-        Public Property ShortcutsEnabled() As Boolean
+        Public Property ShortcutsEnabled() As Boolean Implements IDTCSPFSession.ShortcutsEnabled
             Get
                 Return mblnShortcutsEnabled
             End Get
@@ -1491,7 +1491,7 @@ Namespace Administration
         ''' Defines Shortcut Display Style
         ''' </summary>
         ''' <remarks></remarks>
-        Public Property ShortcutDisplayStyle() As Integer
+        Public Property ShortcutDisplayStyle() As Integer Implements IDTCSPFSession.ShortcutDisplayStyle
             Get
                 Return mintShortcutDisplayStyle
             End Get
@@ -1503,7 +1503,7 @@ Namespace Administration
         ''' Defines the shortcut location on RHM
         ''' </summary>
         ''' <remarks></remarks>
-        Public Property ShortcutLocation() As String
+        Public Property ShortcutLocation() As String Implements IDTCSPFSession.ShortcutLocation
             Get
                 Return mstrShortcutLocation
             End Get
@@ -1517,7 +1517,7 @@ Namespace Administration
         ''' <value></value>
         ''' <remarks></remarks>
         Private mobjAccessibleModules As List(Of String)
-        Public ReadOnly Property AccessibleModules() As IEnumerable(Of String)
+        Public ReadOnly Property AccessibleModules() As List(Of String) Implements IDTCSPFSession.AccessibleModules
             Get
                 Return mobjAccessibleModules
             End Get
@@ -1531,7 +1531,7 @@ Namespace Administration
         ''' </summary>
         ''' <param name="pstrName">The name of the user preference XmlElement to retrieve</param>
         ''' <returns>XmlNode containing te requested user preference. Nothing if the specified preference hasn't been stored yet.</returns>
-        Public Function GetUserPreference(ByVal pstrName As String) As Xml.XmlNode
+        Public Function GetUserPreference(ByVal pstrName As String) As Xml.XmlNode Implements IDTCSPFSession.GetUserPreference
             ' Returns Nothing only when the user has no SPFUserUserOptions relationship. Otherwise
             ' it returns the stored child of Root with this name, or a new element that is not
             ' attached to the document. Edits to such a new element are not kept;
@@ -1574,7 +1574,7 @@ Namespace Administration
         ''' <param name="pnodXmlElement">Contains the new user preference values to be set for the user.</param>
         ''' <remarks>It should contain the root node name the same as the stack path of it's root in Reply/Container.</remarks>
         ''' <exception cref="System.ArgumentNullException">If pnodXmlElement is a null reference.</exception>
-        Public Sub UpdateUserPreferences(ByVal pnodXmlElement As Xml.XmlElement)
+        Public Sub UpdateUserPreferences(ByVal pnodXmlElement As Xml.XmlElement) Implements IDTCSPFSession.UpdateUserPreferences
 
             ' Get the user preference record
             Dim objRel As IRel = User.IObject.GetEnd1Relationships().GetRel("SPFUserUserOptions", ExpandRelationSource.Auto)
@@ -1634,7 +1634,7 @@ Namespace Administration
         ''' Saves the user preferences that were updated, to the server.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub SaveUserPreferences()
+        Public Sub SaveUserPreferences() Implements IDTCSPFSession.SaveUserPreferences
             ' Save the user preference record.
             Dim objUserPref As IObject = User.IObject.GetEnd1Relationships().GetRel("SPFUserUserOptions", ExpandRelationSource.Auto).GetEnd2()
 
@@ -1653,7 +1653,7 @@ Namespace Administration
         ''' Resets the user options to the default values.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub ResetUserPreferences()
+        Public Sub ResetUserPreferences() Implements IDTCSPFSession.ResetUserPreferences
             ' Defaults are applied in memory first because the save that follows persists whatever
             ' the current values are.
             ApplyDefaults()
@@ -1678,7 +1678,7 @@ Namespace Administration
         ''' create configurations, Roles, ClientLocale and ClientMachineName. Booleans are written
         ''' as the text "True" or "False".
         ''' </summary>
-        Public Function GetNode(ByVal pblnQuerySelectedConfigsOnly As Boolean) As Xml.XmlNode
+        Public Function GetNode(ByVal pblnQuerySelectedConfigsOnly As Boolean) As Xml.XmlNode Implements IDTCSPFSession.GetNode
             Dim oSessionInfo As Xml.XmlNode
             Dim strApplyEffectivity As String
             Dim strUseCreateConfigForQuery As String
@@ -1730,9 +1730,10 @@ Namespace Administration
             nodRoles = CType(oSessionInfo.AppendChild(oSessionInfo.OwnerDocument.CreateElement("Roles")), Xml.XmlElement)
 
             ' Each role's object node is deep-copied under Roles.
-            For Each objRoleEnumerator As IObjectEnumerator In RoleCollection
+            Dim objRoleEnumerator As IObjectEnumerator = RoleCollection.GetEnumerator
+            While objRoleEnumerator.MoveNext
                 nodRoles.AppendChild(oSessionInfo.OwnerDocument.ImportNode(objRoleEnumerator.Value.GetObjectNode(), True))
-            Next
+            End While
 
 
             ' The current culture's name is sent, for example "en-US".
@@ -1747,7 +1748,7 @@ Namespace Administration
         ''' empty CalledFromDialog element and the user's SPFMaximumSQLLimit. All of these are
         ''' appended as children of the SessionInfo element itself.
         ''' </summary>
-        Public Function GetNode(ByVal pstrOriginalMethodName As String) As Xml.XmlNode
+        Public Function GetNode(ByVal pstrOriginalMethodName As String) As Xml.XmlNode Implements IDTCSPFSession.GetNode
             Dim oSessionInfo As Xml.XmlElement
             Dim node As Xml.XmlElement
 
@@ -1774,7 +1775,7 @@ Namespace Administration
         ''' Resolves Dynamic Values on the server
         ''' </summary>
         '''******************************************************************************
-        Public Sub ResolveDynamicValues(ByVal pobjValuesToResolve As List(Of String))
+        Public Sub ResolveDynamicValues(ByVal pobjValuesToResolve As List(Of String)) Implements IDTCSPFSession.ResolveDynamicValues
             ' A Nothing or empty list makes no server call.
             If pobjValuesToResolve IsNot Nothing AndAlso pobjValuesToResolve.Count > 0 Then
 
@@ -1820,7 +1821,7 @@ Namespace Administration
         ''' <param name="pstrConfig"></param>
         ''' <returns></returns>
         '''******************************************************************************
-        Public Function GetUsersAccessToInterfaceDef(ByVal pstrInterfaceDef As String, ByVal pstrConfig As String) As InterfaceAccessLevel
+        Public Function GetUsersAccessToInterfaceDef(ByVal pstrInterfaceDef As String, ByVal pstrConfig As String) As InterfaceAccessLevel Implements IDTCSPFSession.GetUsersAccessToInterfaceDef
             Dim lngInterfaceAccessLevel As Object
 
             ' The key joins interface and configuration: "IPart" in configuration "CFG1" gives
@@ -1840,7 +1841,7 @@ Namespace Administration
         ''' </summary>
         ''' <param name="pelemInterfaces"></param>
         '''******************************************************************************
-        Public Sub AddInterfaceAccessLevels(ByVal pelemInterfaces As Xml.XmlElement, ByVal pstrConfig As String)
+        Public Sub AddInterfaceAccessLevels(ByVal pelemInterfaces As Xml.XmlElement, ByVal pstrConfig As String) Implements IDTCSPFSession.AddInterfaceAccessLevels
             Dim nodInterface As Xml.XmlElement
             Dim lngAccessLevel As InterfaceAccessLevel
 
@@ -1917,7 +1918,7 @@ Namespace Administration
         ''' Forces a repaint.
         ''' </summary>
         '''******************************************************************************
-        Public Sub OnDoParentRepaint()
+        Public Sub OnDoParentRepaint() Implements IDTCSPFSession.OnDoParentRepaint
             RaiseEvent DoParentRepaint()
         End Sub
         '''******************************************************************************
@@ -1930,7 +1931,7 @@ Namespace Administration
         ''' <param name="pobjQueryConfig"></param>
         ''' <param name="pblnApplyWorkflowFilter"></param>
         '''******************************************************************************
-        Public Sub GetMethodsAndRelations(ByVal pobjBaseObject As Schema.Interface.IObject, ByVal pobjQueryConfig As SPFConfiguration, ByVal pblnApplyWorkflowFilter As Boolean)
+        Public Sub GetMethodsAndRelations(ByVal pobjBaseObject As Schema.Interface.IObject, ByVal pobjQueryConfig As SPFConfiguration, ByVal pblnApplyWorkflowFilter As Boolean) Implements IDTCSPFSession.GetMethodsAndRelations
             ' Set first so that this call's requests use pobjQueryConfig. Nothing installs an
             ' empty query configuration, and the access-level keys then use an empty configuration
             ' string.
@@ -2016,7 +2017,8 @@ Namespace Administration
 
             ' Every listed object gets the whole list, itself included, as its includes set. The
             ' set is cleared first so earlier results do not accumulate.
-            For Each objEnumerator As IObjectEnumerator In objNewObjects
+            Dim objEnumerator As IObjectEnumerator = objNewObjects.GetEnumerator
+            While objEnumerator.MoveNext
 
                 'Defect 1T-116D3C and Defect 1T-15F374
 
@@ -2024,11 +2026,11 @@ Namespace Administration
 
                 objEnumerator.Value.IObject.GetIncludesObjects().AddRange(objNewObjects)
 
-            Next
+            End While
 
         End Sub
 
-        Public Function IsObjectInCreateConfig(ByVal pobjObject As Schema.Interface.IObject) As Boolean
+        Public Function IsObjectInCreateConfig(ByVal pobjObject As Schema.Interface.IObject) As Boolean Implements IDTCSPFSession.IsObjectInCreateConfig
             Dim blnIsInCreateConfig As Boolean = False
             Dim strObjectConfig As String
             Dim objConfigLevel As SPF.Client.Configuration.SPFConfigurationLevel
@@ -2051,7 +2053,7 @@ Namespace Administration
             Return blnIsInCreateConfig
         End Function
 
-        Public Function GetQueryConfigBehaviourFromString(ByVal pstrString As String) As QueryRequest.ConfigBehaviour
+        Public Function GetQueryConfigBehaviourFromString(ByVal pstrString As String) As QueryRequest.ConfigBehaviour Implements IDTCSPFSession.GetQueryConfigBehaviourFromString
             Dim configBehaviour As QueryRequest.ConfigBehaviour = QueryRequest.ConfigBehaviour.NullConfigQuery
             If String.IsNullOrEmpty(pstrString) Then
                 pstrString = String.Empty
@@ -2097,7 +2099,7 @@ Namespace Administration
         ''' Closes the Session  
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub [Close]()
+        Public Sub [Close]() Implements IDTCSPFSession.Close
             ' Closing handlers may set Cancel. Only if none does are the temp folder deleted, the
             ' whole session collection cleared and Closed raised, in that order.
             Dim args As New System.ComponentModel.CancelEventArgs(False)
@@ -2149,14 +2151,14 @@ Namespace Administration
         ''' </summary>
         ''' <param name="pobjBaseObjects"></param>
         '''******************************************************************************
-        Public Sub ShowNewObjects(ByVal pobjBaseObjects As SPF.Client.Schema.Collection.IObjectDictionary)
+        Public Sub ShowNewObjects(ByVal pobjBaseObjects As SPF.Client.Schema.Collection.IObjectDictionary) Implements IDTCSPFSession.ShowNewObjects
             Dim args As SPF.Client.Schema.Model.BaseObjectsEventArgs
 
             args = New SPF.Client.Schema.Model.BaseObjectsEventArgs(pobjBaseObjects)
             OnNewObjects(args)
         End Sub
 
-        Public Function GetRelationshipDefinition(ByVal pstrRelDefUID As String) As IRelDef
+        Public Function GetRelationshipDefinition(ByVal pstrRelDefUID As String) As IRelDef Implements IDTCSPFSession.GetRelationshipDefinition
             Dim robjRelDef As IRelDef = Nothing
             Dim objRelDef As IObject
 
@@ -2186,7 +2188,7 @@ Namespace Administration
             Return robjRelDef
         End Function
 
-        Public Sub DeleteCurrentSessionTempFolders()
+        Public Sub DeleteCurrentSessionTempFolders() Implements IDTCSPFSession.DeleteCurrentSessionTempFolders
             ' The session's temporary files live in a folder named after the session ID, under the
             ' user's temp path.
             Dim oTempFolder As New System.IO.DirectoryInfo(System.IO.Path.Combine(System.IO.Path.GetTempPath, SessionID))
@@ -2240,14 +2242,14 @@ Namespace Administration
         End Sub
 
 
-        Public Function CreateRequest(ByVal pstrServerAPI As String) As ServerRequest
+        Public Function CreateRequest(ByVal pstrServerAPI As String) As ServerRequest Implements IDTCSPFSession.CreateRequest
             Return New ServerRequest(Me, pstrServerAPI)
         End Function
         ''' <summary>
         ''' Creates the request with the caller context, component type None and False for the last
         ''' argument.
         ''' </summary>
-        Public Function CreateRequest(ByVal pstrServerAPI As String, ByVal pstrCalledFrom As String) As ServerRequest
+        Public Function CreateRequest(ByVal pstrServerAPI As String, ByVal pstrCalledFrom As String) As ServerRequest Implements IDTCSPFSession.CreateRequest
             Return New ServerRequest(Me, pstrServerAPI, pstrCalledFrom, SPF.Client.Forms.SPFComponentType.None, False)
         End Function
 
@@ -2264,15 +2266,15 @@ Namespace Administration
         '''   pstrOBID &lt;&gt; ""
         ''' </remarks>
         '''******************************************************************************
-        Public Function GetObjectByOBID(ByVal pstrOBID As String) As Schema.Interface.IObject
+        Public Function GetObjectByOBID(ByVal pstrOBID As String) As Schema.Interface.IObject Implements IDTCSPFSession.GetObjectByOBID
             Return GetObjectByOBID(pstrOBID, "")
         End Function
 
-        Public Function GetObjectByOBID(ByVal pstrOBID As String, ByVal pstrDomainUID As String) As Schema.Interface.IObject
+        Public Function GetObjectByOBID(ByVal pstrOBID As String, ByVal pstrDomainUID As String) As Schema.Interface.IObject Implements IDTCSPFSession.GetObjectByOBID
             Return GetObjectByOBID(pstrOBID, pstrDomainUID, Nothing)
         End Function
 
-        Public Function GetObjectByOBID(ByVal pstrOBID As String, ByVal pstrDomainUID As String, ByVal pobjContainer As ContainerObjectDictionary) As Schema.Interface.IObject
+        Public Function GetObjectByOBID(ByVal pstrOBID As String, ByVal pstrDomainUID As String, ByVal pobjContainer As ContainerObjectDictionary) As Schema.Interface.IObject Implements IDTCSPFSession.GetObjectByOBID
             Return GetObjectByOBID(pstrOBID, pstrDomainUID, True, pobjContainer)
         End Function
 
@@ -2280,7 +2282,7 @@ Namespace Administration
         ''' The shorter overloads default to no domain, a new container and icon retrieval on.
         ''' DomainUID is sent only when non-empty.
         ''' </summary>
-        Public Function GetObjectByOBID(ByVal pstrOBID As String, ByVal pstrDomainUID As String, ByVal pblnGetIconName As Boolean, ByVal pobjContainer As ContainerObjectDictionary) As Schema.Interface.IObject
+        Public Function GetObjectByOBID(ByVal pstrOBID As String, ByVal pstrDomainUID As String, ByVal pblnGetIconName As Boolean, ByVal pobjContainer As ContainerObjectDictionary) As Schema.Interface.IObject Implements IDTCSPFSession.GetObjectByOBID
             Dim robjReturnObject As Schema.Interface.IObject = Nothing
 
             'Build the server request
@@ -2320,7 +2322,7 @@ Namespace Administration
 
         End Function
 
-        Public Function ExecuteQueryByOBIDs(ByRef pobjQueryResult As QueryResult, ByVal pobjQueryConfig As SPFConfiguration) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function ExecuteQueryByOBIDs(ByRef pobjQueryResult As QueryResult, ByVal pobjQueryConfig As SPFConfiguration) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.ExecuteQueryByOBIDs
             Dim objObjColl As New SPF.Client.Schema.Collection.ObjectDictionary(Me)
             Dim objServerRequest As ServerRequest
             Dim docXML As Xml.XmlDocument
@@ -2402,7 +2404,7 @@ Namespace Administration
         '''   The result must belong to the interface defintion.
         ''' </remarks>
         '''******************************************************************************
-        Public Function GetObjectByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String) As Schema.Interface.IObject
+        Public Function GetObjectByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String) As Schema.Interface.IObject Implements IDTCSPFSession.GetObjectByName
 
             Return GetObjectByName(pstrName, pstrInterfaceDefUID, Nothing)
 
@@ -2421,7 +2423,7 @@ Namespace Administration
         '''   The result must belong to the interface defintion.
         ''' </remarks>
         '''******************************************************************************
-        Public Function GetObjectByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pobjContainer As ContainerObjectDictionary) As Schema.Interface.IObject
+        Public Function GetObjectByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pobjContainer As ContainerObjectDictionary) As Schema.Interface.IObject Implements IDTCSPFSession.GetObjectByName
             Dim robjObject As Schema.Interface.IObject = Nothing
             Dim objResults As SPF.Client.Schema.Collection.IObjectDictionary
 
@@ -2445,13 +2447,14 @@ Namespace Administration
             End If
 
             If objResults IsNot Nothing AndAlso objResults.Count > 0 Then
-                For Each objChildObject As IObjectEnumerator In objResults
+                Dim objChildObject As IObjectEnumerator = objResults.GetEnumerator
+                While objChildObject.MoveNext
 
                     If objChildObject.Value.IObject.Interfaces.Contains(pstrInterfaceDefUID) Then
                         robjObject = objChildObject.Value.IObject
-                        Exit For
+                        Exit While
                     End If
-                Next
+                End While
             End If
 
             Return robjObject
@@ -2464,7 +2467,7 @@ Namespace Administration
         ''' <param name="pstrInterfaceDefUID">UID of the interface definition from which the results belong.</param>
         ''' <returns>Returns IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByName
             Return GetObjectsByName(pstrName, pstrInterfaceDefUID, Nothing)
         End Function
 
@@ -2477,7 +2480,7 @@ Namespace Administration
         ''' <param name="pobjContainer">Existing container into which the retrieved objects are placed.</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByName
             Return GetObjectsByName(pstrName, pstrInterfaceDefUID, "", "", pobjContainer)
         End Function
 
@@ -2489,7 +2492,7 @@ Namespace Administration
         ''' <param name="pstrColumnSetName">Name of the column set for the interface on the server.</param>
         ''' <param name="pstrMethodUID">UID of the server method executed to get the results.</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
-        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByName
             Return GetObjectsByName(pstrName, pstrInterfaceDefUID, pstrColumnSetName, pstrMethodUID, Nothing)
         End Function
 
@@ -2504,7 +2507,7 @@ Namespace Administration
         ''' <param name="pobjContainer">Existing container into which the retrieved objects are placed.</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByName
             Return GetObjectsByName(pstrName, pstrInterfaceDefUID, pstrColumnSetName, pstrMethodUID, "", False, pobjContainer)
         End Function
 
@@ -2519,7 +2522,7 @@ Namespace Administration
         ''' <param name="pblnRestrictToMaxLimit">If True, results will not be restricted by the query limit.</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pstrQueryPropComparison As String, ByVal pblnRestrictToMaxLimit As Boolean) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pstrQueryPropComparison As String, ByVal pblnRestrictToMaxLimit As Boolean) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByName
             Return GetObjectsByName(pstrName, pstrInterfaceDefUID, pstrColumnSetName, pstrMethodUID, pstrQueryPropComparison, pblnRestrictToMaxLimit, Nothing)
         End Function
 
@@ -2535,7 +2538,7 @@ Namespace Administration
         ''' <param name="pobjContainer">Existing container into which the retrieved objects are placed.</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pstrQueryPropComparison As String, ByVal pblnRestrictToMaxLimit As Boolean, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByName(ByVal pstrName As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pstrQueryPropComparison As String, ByVal pblnRestrictToMaxLimit As Boolean, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByName
             Dim robjObjects As SPF.Client.Schema.Collection.IObjectDictionary
 
             Dim request As QueryRequest
@@ -2577,7 +2580,7 @@ Namespace Administration
         ''' <param name="pobjContainer">The existing container into which the retrieved objects are palced..</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByNameAndDescription(ByVal pstrName As String, ByVal pstrDescription As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByNameAndDescription(ByVal pstrName As String, ByVal pstrDescription As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByNameAndDescription
             Return Me.GetObjectsByNameAndDescription(pstrName, pstrDescription, pstrInterfaceDefUID, pstrColumnSetName, pstrMethodUID, String.Empty, False, pobjContainer)
         End Function
 
@@ -2592,7 +2595,7 @@ Namespace Administration
         ''' <param name="pstrMethodUID"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetObjectsByNameAndDescription(ByVal pstrName As String, ByVal pstrDescription As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByNameAndDescription(ByVal pstrName As String, ByVal pstrDescription As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByNameAndDescription
             Return Me.GetObjectsByNameAndDescription(pstrName, pstrDescription, pstrInterfaceDefUID, pstrColumnSetName, pstrMethodUID, String.Empty, False, Nothing)
         End Function
         ''' <summary>
@@ -2608,7 +2611,7 @@ Namespace Administration
         ''' <param name="pobjContainer">The existing container into which the retrieved objects are palced.</param>
         ''' <returns>IObjectDictionary, containing the query output</returns>
         ''' <remarks>Preconditions: The result must belong to the interface defintion.</remarks>
-        Public Function GetObjectsByNameAndDescription(ByVal pstrName As String, ByVal pstrDescription As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pstrQueryPropComparison As String, ByVal pblnRestrictToMaxLimit As Boolean, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByNameAndDescription(ByVal pstrName As String, ByVal pstrDescription As String, ByVal pstrInterfaceDefUID As String, ByVal pstrColumnSetName As String, ByVal pstrMethodUID As String, ByVal pstrQueryPropComparison As String, ByVal pblnRestrictToMaxLimit As Boolean, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByNameAndDescription
             Dim robjObjects As SPF.Client.Schema.Collection.IObjectDictionary
 
             Dim request As QueryRequest
@@ -2664,7 +2667,7 @@ Namespace Administration
                                                     ByVal pstrQueryPropComparison As String, _
                                                     ByVal pblnRestrictToMaxLimit As Boolean, _
                                                     ByVal pobjConfigBehaviour As QueryRequest.ConfigBehaviour, _
-                                                    ByVal pobjGUIItem As ISPFGUIAccessControl) As MultiConfigQueryResult
+                                                    ByVal pobjGUIItem As ISPFGUIAccessControl) As MultiConfigQueryResult Implements IDTCSPFSession.MultiConfigGetObjectsByName
             Dim request As QueryRequest
             Dim result As MultiConfigQueryResult
 
@@ -2702,7 +2705,7 @@ Namespace Administration
                                                     ByVal pblnRestrictToMaxLimit As Boolean, _
                                                     ByVal pobjConfigBehaviour As QueryRequest.ConfigBehaviour, _
                                                     ByVal pobjGUIItem As ISPFGUIAccessControl, _
-                                                    ByVal pblnApplyCaseSensitivity As Boolean) As MultiConfigQueryResult
+                                                    ByVal pblnApplyCaseSensitivity As Boolean) As MultiConfigQueryResult Implements IDTCSPFSession.MultiConfigGetObjectsByName
 
             ' ApplyCaseSensitivity is a session-wide flag read while the query runs. It is
             ' therefore overridden only for this call and restored in Finally, even when the query
@@ -2746,7 +2749,7 @@ Namespace Administration
                                                                ByVal pblnRestrictToMaxLimit As Boolean, _
                                                                ByVal pobjConfigBehaviour As QueryRequest.ConfigBehaviour, _
                                                                ByVal pobjGUIItem As ISPFGUIAccessControl, _
-                                                               ByVal pblnApplyCaseSensitivity As Boolean) As MultiConfigQueryResult
+                                                               ByVal pblnApplyCaseSensitivity As Boolean) As MultiConfigQueryResult Implements IDTCSPFSession.MultiConfigGetObjectsByNameAndDescription
 
             ' Overrides and restores ApplyCaseSensitivity around the query, exactly as in
             ' MultiConfigGetObjectsByName.
@@ -2779,11 +2782,11 @@ Namespace Administration
             End Try
         End Function
 
-        Public Sub ExecuteMulticonfigQueryByOBIDs(ByRef pobjQueryResult As MultiConfigQueryResult)
+        Public Sub ExecuteMulticonfigQueryByOBIDs(ByRef pobjQueryResult As MultiConfigQueryResult) Implements IDTCSPFSession.ExecuteMulticonfigQueryByOBIDs
             Me.ExecuteMulticonfigQueryByOBIDs(pobjQueryResult, Nothing)
         End Sub
 
-        Public Sub ExecuteMulticonfigQueryByOBIDs(ByRef pobjQueryResult As MultiConfigQueryResult, ByVal pstrColumnSetUID As String)
+        Public Sub ExecuteMulticonfigQueryByOBIDs(ByRef pobjQueryResult As MultiConfigQueryResult, ByVal pstrColumnSetUID As String) Implements IDTCSPFSession.ExecuteMulticonfigQueryByOBIDs
             Dim request As ServerRequest
             Dim docXML As Xml.XmlDocument
             Dim requestElement As Xml.XmlElement
@@ -2862,7 +2865,7 @@ Namespace Administration
                 End If
             End If
         End Sub
-        Public Sub ExecuteMultiConfigQueryByOBIDsLookdown(ByRef pobjQueryResult As TerminatedItemsQueryResult)
+        Public Sub ExecuteMultiConfigQueryByOBIDsLookdown(ByRef pobjQueryResult As TerminatedItemsQueryResult) Implements IDTCSPFSession.ExecuteMultiConfigQueryByOBIDsLookdown
             Dim request As ServerRequest
             Dim docXML As Xml.XmlDocument
             Dim requestElement As Xml.XmlElement
@@ -2957,7 +2960,7 @@ Namespace Administration
                                                              ByVal pobjGUIItem As ISPFGUIAccessControl, _
                                                              ByVal pintPageCount As Integer, _
                                                              ByVal pblnDisplayInOneWindow As Boolean, _
-                                                             ByVal pblnHonourQueryLimit As Boolean) As MultiConfigPageQueryResult
+                                                             ByVal pblnHonourQueryLimit As Boolean) As MultiConfigPageQueryResult Implements IDTCSPFSession.PageQueryMultiConfigGetObjectsByName
             ' This overload defaults pblnDisplayInLightView to False.
             Return Me.PageQueryMultiConfigGetObjectsByName(pstrName, pstrInterfaceName, pstrColumnSetName, pstrMethodUID, pstrQueryPropComparison, pobjConfigBehaviour, _
                                                            pobjGUIItem, pintPageCount, pblnDisplayInOneWindow, pblnHonourQueryLimit, False)
@@ -2989,7 +2992,7 @@ Namespace Administration
                                                              ByVal pintPageCount As Integer, _
                                                              ByVal pblnDisplayInOneWindow As Boolean, _
                                                              ByVal pblnHonourQueryLimit As Boolean, _
-                                                             ByVal pblnDisplayInLightView As Boolean) As MultiConfigPageQueryResult
+                                                             ByVal pblnDisplayInLightView As Boolean) As MultiConfigPageQueryResult Implements IDTCSPFSession.PageQueryMultiConfigGetObjectsByName
             Dim request As QueryRequest
             Dim result As MultiConfigPageQueryResult
 
@@ -3014,7 +3017,7 @@ Namespace Administration
                                                                            ByVal pintPageCount As Integer, _
                                                                            ByVal pblnDisplayInOneWindow As Boolean, _
                                                                            ByVal pblnHonourQueryLimit As Boolean, _
-                                                                           ByVal pblnDisplayInLightView As Boolean) As MultiConfigPageQueryResult
+                                                                           ByVal pblnDisplayInLightView As Boolean) As MultiConfigPageQueryResult Implements IDTCSPFSession.PageQueryMultiConfigGetObjectsByNameAndDescription
 
             Dim request As QueryRequest
             Dim result As MultiConfigPageQueryResult
@@ -3049,7 +3052,7 @@ Namespace Administration
         ''' Preconditions:
         '''   pstrUID &lt;&gt; ""
         ''' </remarks>
-        Public Function GetObjectsByUID(ByVal pstrUID As String) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByUID(ByVal pstrUID As String) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByUID
             Return GetObjectsByUID(pstrUID, Nothing)
         End Function
 
@@ -3064,7 +3067,7 @@ Namespace Administration
         ''' Preconditions:
         '''   pstrUID &lt;&gt; ""
         ''' </remarks>
-        Public Function GetObjectsByUID(ByVal pstrUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary
+        Public Function GetObjectsByUID(ByVal pstrUID As String, ByVal pobjContainer As ContainerObjectDictionary) As SPF.Client.Schema.Collection.IObjectDictionary Implements IDTCSPFSession.GetObjectsByUID
             Dim robjObjects As SPF.Client.Schema.Collection.IObjectDictionary
             Dim objRequest As ServerRequest
 
@@ -3097,12 +3100,12 @@ Namespace Administration
         ''' <param name="pstrDomain"></param>
         ''' <returns></returns>
         '''******************************************************************************
-        Public Function GetObjectByUIDAndDomain(ByVal pstrUID As String, ByVal pstrDomain As String) As IObject
+        Public Function GetObjectByUIDAndDomain(ByVal pstrUID As String, ByVal pstrDomain As String) As IObject Implements IDTCSPFSession.GetObjectByUIDAndDomain
             Return GetObjectByUIDAndDomain(pstrUID, pstrDomain, Nothing)
         End Function
 
 
-        Public Function GetObjectByUIDAndDomain(ByVal pstrUID As String, ByVal pstrDomain As String, ByVal pobjContainer As ContainerObjectDictionary) As IObject
+        Public Function GetObjectByUIDAndDomain(ByVal pstrUID As String, ByVal pstrDomain As String, ByVal pobjContainer As ContainerObjectDictionary) As IObject Implements IDTCSPFSession.GetObjectByUIDAndDomain
             Dim robjObject As Schema.Interface.IObject
 
             Dim objRequest As ServerRequest = New ServerRequest(Me, "GetObjByUIDAndDomain")
@@ -3197,11 +3200,11 @@ Namespace Administration
         End Function
 
 
-        Public Function MultiConfigExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration, ByRef rintSortColumnIndex As Integer) As StructuredObjectCollection
+        Public Function MultiConfigExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration, ByRef rintSortColumnIndex As Integer) As StructuredObjectCollection Implements IDTCSPFSession.MultiConfigExpandRelation
             Return Me.MultiConfigExpandRelation(pobjObject, pstrRelation, pstrColumnSetName, pobjQueryConfig, Nothing, rintSortColumnIndex)
         End Function
 
-        Public Function MultiConfigExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration) As StructuredObjectCollection
+        Public Function MultiConfigExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration) As StructuredObjectCollection Implements IDTCSPFSession.MultiConfigExpandRelation
             ' Receives the sort index that this overload discards. It starts at 0, as the
             ' sort-column search requires.
             Dim lngDummy As Integer
@@ -3210,7 +3213,7 @@ Namespace Administration
 
         End Function
 
-        Public Function MultiConfigExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration, ByVal pobjContainer As IObjectDictionary, ByRef rintSortColumnIndex As Integer) As StructuredObjectCollection
+        Public Function MultiConfigExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration, ByVal pobjContainer As IObjectDictionary, ByRef rintSortColumnIndex As Integer) As StructuredObjectCollection Implements IDTCSPFSession.MultiConfigExpandRelation
             Return MultiConfigExpandRelation(pobjObject, pstrRelation, pstrColumnSetName, pobjQueryConfig, pobjContainer, rintSortColumnIndex, False, False)
         End Function
 
@@ -3221,7 +3224,7 @@ Namespace Administration
                                                   ByVal pobjContainer As IObjectDictionary, _
                                                   ByRef rintSortColumnIndex As Integer, _
                                                   ByVal pblnByPassAccessControl As Boolean, _
-                                                  ByVal pblnRestrictedQuery As Boolean) As StructuredObjectCollection
+                                                  ByVal pblnRestrictedQuery As Boolean) As StructuredObjectCollection Implements IDTCSPFSession.MultiConfigExpandRelation
             Dim robjObjects As IObjectDictionary
             Dim objRequest As ServerRequest
             Dim pstrRelationUpdate As String = pstrRelation
@@ -3288,7 +3291,7 @@ Namespace Administration
 
 
         End Function
-        Public Function RHMExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pobjEdgeDef As IEdgeDef, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration, ByRef rintSortColumnIndex As Integer, ByVal pblnSuppressWarnings As Boolean) As StructuredObjectCollection
+        Public Function RHMExpandRelation(ByVal pobjObject As Schema.Interface.IObject, ByVal pstrRelation As String, ByVal pobjEdgeDef As IEdgeDef, ByVal pstrColumnSetName As String, ByVal pobjQueryConfig As SPFConfiguration, ByRef rintSortColumnIndex As Integer, ByVal pblnSuppressWarnings As Boolean) As StructuredObjectCollection Implements IDTCSPFSession.RHMExpandRelation
             Dim robjObjects As IObjectDictionary
             Dim objRequest As ServerRequest
             Dim pstrRelationUpdate As String = pstrRelation
@@ -3422,7 +3425,7 @@ Namespace Administration
         ''' collection in either case.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Function RHMExpandAllRelations(ByVal pobjObject As Schema.Interface.IObject, ByVal pobjQueryConfig As SPFConfiguration) As ExpandAllRelsResults
+        Public Function RHMExpandAllRelations(ByVal pobjObject As Schema.Interface.IObject, ByVal pobjQueryConfig As SPFConfiguration) As ExpandAllRelsResults Implements IDTCSPFSession.RHMExpandAllRelations
             Dim objOBIDsWithRels As Dictionary(Of String, List(Of EdgeDefForRole))
             Dim objRels As EdgeDefForRole
             Dim pstrEdgeID As String
@@ -3621,7 +3624,7 @@ Namespace Administration
             Return objNewContainer
         End Function
 
-        Public Function InstantiateContainer(ByVal pnodContainer As Xml.XmlNode) As ObjectDictionary
+        Public Function InstantiateContainer(ByVal pnodContainer As Xml.XmlNode) As ObjectDictionary Implements IDTCSPFSession.InstantiateContainer
             ' A missing container node gives Nothing, so callers that chain GetStructure need the
             ' reply to contain one.
             If pnodContainer Is Nothing Then
@@ -3647,7 +3650,7 @@ Namespace Administration
         ''' returned.
         ''' </remarks>
         '''******************************************************************************
-        Public Function InstantiateObjects(ByVal pnodObjects As Xml.XmlNodeList) As ObjectDictionary
+        Public Function InstantiateObjects(ByVal pnodObjects As Xml.XmlNodeList) As ObjectDictionary Implements IDTCSPFSession.InstantiateObjects
             ' Scoped-by data for interfaces new to the session is fetched in one call before any
             ' object is built.
             OnEnsureWeHaveScopedByForItems(pnodObjects)
@@ -3715,7 +3718,7 @@ Namespace Administration
 
         End Function
 
-        Public Function InstantiateObject(ByVal pnodObject As Xml.XmlElement) As Schema.Interface.IObject
+        Public Function InstantiateObject(ByVal pnodObject As Xml.XmlElement) As Schema.Interface.IObject Implements IDTCSPFSession.InstantiateObject
             OnEnsureWeHaveScopedByForItem(pnodObject)
             Dim robjObject As Schema.Interface.IObject = Nothing
             Dim strOBID As String
@@ -3749,7 +3752,7 @@ Namespace Administration
         ''' <returns>SharedObject</returns>
         ''' <remarks></remarks>
         '''******************************************************************************
-        Public Function InstantiateObject(ByVal pnodObject As Xml.XmlElement, ByVal pblnFromXMLFile As Boolean) As Schema.Interface.IObject
+        Public Function InstantiateObject(ByVal pnodObject As Xml.XmlElement, ByVal pblnFromXMLFile As Boolean) As Schema.Interface.IObject Implements IDTCSPFSession.InstantiateObject
             OnEnsureWeHaveScopedByForItem(pnodObject)
             Dim robjObject As SPF.Client.Schema.Interface.IObject = Nothing
             ' With pblnFromXMLFile True, the master-collection lookup is skipped and a new object
@@ -3805,12 +3808,13 @@ Namespace Administration
                     ' OBID.
                     If objchildobject Is Nothing Then
                         If Not pobjObjects Is Nothing AndAlso pobjObjects.Count > 0 Then
-                            For Each objEnumerator As IObjectEnumerator In pobjObjects
+                            Dim objEnumerator As IObjectEnumerator = pobjObjects.GetEnumerator
+                            While objEnumerator.MoveNext
                                 If objEnumerator.Value.OBID = strObjID Then
                                     objchildobject = objEnumerator.Value
-                                    Exit For
+                                    Exit While
                                 End If
-                            Next
+                            End While
                         End If
                         If objchildobject Is Nothing Then
                             Throw New SPFException(6953, New String() {strObjID})
@@ -4263,7 +4267,7 @@ Namespace Administration
         ''' </summary>
         ''' <param name="pnodObjects"></param>
         ''' <returns></returns>
-        Public Function InstantiateObjectsInToContainer(ByVal pnodObjects As Xml.XmlNodeList) As ContainerObjectDictionary
+        Public Function InstantiateObjectsInToContainer(ByVal pnodObjects As Xml.XmlNodeList) As ContainerObjectDictionary Implements IDTCSPFSession.InstantiateObjectsInToContainer
             ' Builds into a new container, not the master collection.
             Dim robjObjects As New ContainerObjectDictionary(Me)
 
@@ -4272,7 +4276,7 @@ Namespace Administration
             Return robjObjects
         End Function
 
-        Public Function InstantiateObjectsInToContainer(ByVal pobjContainer As IObjectDictionary, ByVal pnodObjects As Xml.XmlNodeList) As SPF.Client.Schema.Collection.ObjectDictionary
+        Public Function InstantiateObjectsInToContainer(ByVal pobjContainer As IObjectDictionary, ByVal pnodObjects As Xml.XmlNodeList) As SPF.Client.Schema.Collection.ObjectDictionary Implements IDTCSPFSession.InstantiateObjectsInToContainer
             OnEnsureWeHaveScopedByForItems(pnodObjects)
 
             Dim robjObjects As SPF.Client.Schema.Collection.ObjectDictionary
@@ -4376,7 +4380,7 @@ Namespace Administration
             End If
         End Sub
 
-        Public Function InstantiateObjectIntoContainer(ByVal pobjContainer As IObjectDictionary, ByVal pnodObject As Xml.XmlElement) As Schema.Interface.IObject
+        Public Function InstantiateObjectIntoContainer(ByVal pobjContainer As IObjectDictionary, ByVal pnodObject As Xml.XmlElement) As Schema.Interface.IObject Implements IDTCSPFSession.InstantiateObjectIntoContainer
             OnEnsureWeHaveScopedByForItem(pnodObject)
 
             Dim robjObject As Schema.Interface.IObject = Nothing
@@ -4426,7 +4430,7 @@ Namespace Administration
 
         End Sub
 
-        Public Sub GetSchemaForPropertyDef(ByVal pobjPDef As IObject)
+        Public Sub GetSchemaForPropertyDef(ByVal pobjPDef As IObject) Implements IDTCSPFSession.GetSchemaForPropertyDef
 
             'Exposes Rel to PDef
             Dim objRelDict As IRelDictionary = pobjPDef.GetEnd2Relationships().GetRels("Exposes")
@@ -4434,7 +4438,7 @@ Namespace Administration
             ' Uses only the first Exposes relationship in which the given object is end 2, and
             ' requests scoped-by data for the UID at its end 1.
             If objRelDict.Count > 0 Then
-                Dim objPDef As IObject = objRelDict(0).GetEnd1
+                Dim objPDef As IObject = CType(objRelDict(0), IRel).GetEnd1
 
                 If objPDef Is Nothing = False Then
                     Dim objInterfaceDefs As New List(Of String)
@@ -4451,7 +4455,7 @@ Namespace Administration
         ''' Refresh the ShortcutMethods and ShortcutRelations when accessing the Shortcut Property in Action Handler 
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub RefreshShortcuts()
+        Public Sub RefreshShortcuts() Implements IDTCSPFSession.RefreshShortcuts
             ' The keys are copied before the collections are cleared, because Clear empties the
             ' key collection being read.
             Dim parrIDef As New List(Of String)
@@ -4471,7 +4475,7 @@ Namespace Administration
         ''' <summary>
         ''' Call server method to Replace/Evaluate Conditions
         ''' </summary>
-        Public Function ReplaceConditions(pstrString As String, pstrOBID As String, pstrDomainUID As String) As String
+        Public Function ReplaceConditions(pstrString As String, pstrOBID As String, pstrDomainUID As String) As String Implements IDTCSPFSession.ReplaceConditions
             ' Only strings containing "&" are sent to the server. All other strings, and any
             ' string whose evaluation fails, are returned unchanged.
             Dim strFinalString As String = pstrString
@@ -4540,6 +4544,8 @@ Namespace Administration
             Name = 0
             Description = 1
             Both = 2
+            AutoForNLF = Name
+            DescriptionFirst = Description
         End Enum
 
         ''' <summary>
@@ -4551,6 +4557,8 @@ Namespace Administration
             None = 1
             Read = 2
             ReadWrite = 3
+            READ_ACCESS = Read
+            TERMINATE_ACCESS = ReadWrite
         End Enum
         Public Enum SearchBy As Integer
             Id = 0

@@ -537,7 +537,7 @@ Namespace Administration
 			objDeleteRefObject = Session.MasterCollection.GetByUID(strRefUID)
 
 			If Not objDeleteRefObject Is Nothing Then
-				objDeleteRefObject.Refresh(Nothing, Nothing)
+				objDeleteRefObject.Refresh(CType(Nothing, XmlElement), Nothing)
 			End If
 			If (Not String.IsNullOrEmpty(strClassDefUID)) AndAlso (strClassDefUID = "Rel") Then
 				If Not pnodDeleteInstruction.SelectSingleNode("IRefObject/@RefUID1") Is Nothing Then
@@ -1040,12 +1040,13 @@ Namespace Administration
 			If objNamedSPFColumnSet IsNot Nothing Then
 
 				Dim objColumnItems As ISPFColumnItemDictionary = objNamedSPFColumnSet.GetColumnItems()
-				For Each objColumnSetColumn As ObjectDictionaryEntry In objColumnItems
+				Dim objColumnSetColumn As IObjectEnumerator = objColumnItems.GetEnumerator
+				While objColumnSetColumn.MoveNext
 					Dim objSPFColumnItem As Schema.Interface.ISPFColumnItem = objColumnSetColumn.Value.Interfaces("ISPFColumnItem")
 					If Not String.IsNullOrEmpty(objSPFColumnItem.SPFCIEdgeDefUID) AndAlso Not lstSPFCIEdgeDefUIDs.Contains(objSPFColumnItem.SPFCIEdgeDefUID) Then
 						lstSPFCIEdgeDefUIDs.Add(objSPFColumnItem.SPFCIEdgeDefUID)
 					End If
-				Next
+				End While
 			End If
 			Return lstSPFCIEdgeDefUIDs
 

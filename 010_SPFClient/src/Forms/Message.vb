@@ -188,7 +188,7 @@ Public Class MessageDialog
                           ByVal ptypIcon As MessageBoxIcon, _
                           ByVal ptypDefaultButton As MessageBoxDefaultButton, _
                           ByVal ptypOptions As MessageBoxOptions, _
-                          ByVal pstrParamArray() As String) As DialogResult
+                          ByVal ParamArray pstrParamArray() As String) As DialogResult
 
         Dim strMessage As String = CreateMessage(pstrParamArray, pintNumber)
         ' MessageBox.Show throws InvalidEnumArgumentException for undefined buttons, icon, default
@@ -206,7 +206,7 @@ Public Class MessageDialog
                               ByVal ptypButtons As MessageBoxButtons, _
                               ByVal ptypIcon As MessageBoxIcon, _
                               ByVal ptypDefaultButton As MessageBoxDefaultButton, _
-                              ByVal pstrParamArray() As String) As DialogResult
+                              ByVal ParamArray pstrParamArray() As String) As DialogResult
 
         Dim strMessage As String = CreateMessage(pstrParamArray, pintNumber)
         Return Windows.Forms.MessageBox.Show(strMessage, _

@@ -2,6 +2,7 @@ Imports System.ComponentModel
 
 Imports SPF.Client.Administration.SPFServer
 Imports SPF.Client.Resources.SPFResources
+Imports SPF.Client.Resources.ArgusMessages
 
 Namespace Forms
 Public Class ServerForm

@@ -4,6 +4,7 @@ Imports SPF.Client.Schema.Interface
 Imports SPF.Client.Schema.Model
 Imports SPF.Client.Configuration
 Imports SPF.Client.Schema.Collection
+Imports SPF.Client.Schema.Utilities
 
 Namespace Schema.Collection
 ''' <summary>

@@ -32,6 +32,12 @@ Namespace Schema.Collection
         Default Overloads Property Item(ByVal searchType As SPF.Client.Schema.Collection.QueryTypes, ByVal searchValue As Object) As SPF.Client.Schema.Interface.IObject
         Overloads ReadOnly Property Items(ByVal pstrInterfaceDef As String) As IObjectDictionary
         Overloads ReadOnly Property Items(ByVal searchType As SPF.Client.Schema.Collection.QueryTypes, ByVal searchValue As Object) As IObjectDictionary
+        Property Comparer() As System.Collections.IComparer
+        Property Sorted() As Boolean
+        ReadOnly Property SPFSession() As Administration.SPFSession
+        Property CompSchema() As String
+        Property Scope() As String
+        Property SoftwareVersion() As String
 #End Region
 
 #Region "Interface Methods"
@@ -92,9 +98,9 @@ Namespace Schema.Collection
 #Region "Facade Methods"
         Sub Delete()
         Sub Terminate()
-        Sub SetStructure(ByVal value As SPF.Client.Schema.Model.StructuredObjectCollection)
-        Function GetStructure() As SPF.Client.Schema.Model.StructuredObjectCollection
-        Function GetStructure(ByVal pstrColumnSetUID As String) As SPF.Client.Schema.Model.StructuredObjectCollection
+        Sub SetStructure(ByVal value As SPF.Client.Schema.Collection.StructuredObjectCollection)
+        Function GetStructure() As SPF.Client.Schema.Collection.StructuredObjectCollection
+        Function GetStructure(ByVal pstrColumnSetUID As String) As SPF.Client.Schema.Collection.StructuredObjectCollection
         Sub InValidate()
         Sub Commit()
         Sub CommitAsync()

@@ -11,6 +11,7 @@ Namespace Schema.Collection
         ''' AddRange(IObjectDictionary).
         ''' </summary>
         Overloads Sub AddRange(ByVal value As IRelDictionary)
+        ReadOnly Property Parent() As SPF.Client.Schema.Interface.IObject
 
         ''' <summary>
         ''' Shadows limits Add to IRel only through an IRelDictionary reference. Through

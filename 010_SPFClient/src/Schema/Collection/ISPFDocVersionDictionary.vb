@@ -150,7 +150,7 @@ Public Class ISPFDocVersionDictionary
                     ' Only the first end-1 relationship is checked. When it is an
                     ' SPFFileComposition, its node is nested under the file node so the caller
                     ' gets the composition with the file.
-                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso lobjIRRelDict(0).DefUID = "SPFFileComposition" Then
+                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso CType(lobjIRRelDict(0), IRel).DefUID = "SPFFileComposition" Then
                         lxmlAddedNode.AppendChild(lxmlRetReply.ImportNode(lobjIRRelDict(0).IObject.GetNode().Clone, True))
                     End If
                 Next
@@ -161,7 +161,7 @@ Public Class ISPFDocVersionDictionary
                     lobjIObj = lobjSPFFileDictionary.GetStructure().Item(CInt(lxmlTempDocNode.InnerText)).IObject
                     lxmlAddedNode = lxmlDelFilesNode.AppendChild(lxmlRetReply.ImportNode(lobjIObj.GetNode().Clone, True))
                     lobjIRRelDict = lobjIObj.GetEnd1Relationships()
-                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso lobjIRRelDict(0).DefUID = "SPFFileComposition" Then
+                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso CType(lobjIRRelDict(0), IRel).DefUID = "SPFFileComposition" Then
                         lxmlAddedNode.AppendChild(lxmlRetReply.ImportNode(lobjIRRelDict(0).IObject.GetNode().Clone, True))
                     End If
                 Next
@@ -172,7 +172,7 @@ Public Class ISPFDocVersionDictionary
                     lobjIObj = lobjSPFFileDictionary.GetStructure().Item(CInt(lxmlTempDocNode.InnerText)).IObject
                     lxmlAddedNode = lxmlUnableToDelNode.AppendChild(lxmlRetReply.ImportNode(lobjIObj.GetNode().Clone, True))
                     lobjIRRelDict = lobjIObj.GetEnd1Relationships()
-                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso lobjIRRelDict(0).DefUID = "SPFFileComposition" Then
+                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso CType(lobjIRRelDict(0), IRel).DefUID = "SPFFileComposition" Then
                         lxmlAddedNode.AppendChild(lxmlRetReply.ImportNode(lobjIRRelDict(0).IObject.GetNode().Clone, True))
                     End If
                 Next
@@ -183,7 +183,7 @@ Public Class ISPFDocVersionDictionary
                     lobjIObj = lobjSPFFileDictionary.GetStructure().Item(CInt(lxmlTempDocNode.InnerText)).IObject
                     lxmlAddedNode = lxmlDontCopyNode.AppendChild(lxmlRetReply.ImportNode(lobjIObj.GetNode().Clone, True))
                     lobjIRRelDict = lobjIObj.GetEnd1Relationships()
-                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso lobjIRRelDict(0).DefUID = "SPFFileComposition" Then
+                    If Not lobjIRRelDict Is Nothing AndAlso lobjIRRelDict.Count > 0 AndAlso CType(lobjIRRelDict(0), IRel).DefUID = "SPFFileComposition" Then
                         lxmlAddedNode.AppendChild(lxmlRetReply.ImportNode(lobjIRRelDict(0).IObject.GetNode().Clone, True))
                     End If
                 Next

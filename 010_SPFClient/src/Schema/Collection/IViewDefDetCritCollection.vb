@@ -17,7 +17,7 @@ Namespace Schema.Collection
 				Return CType(MyBase.Item(uid).Interfaces("IViewDefDetCrit"), IViewDefDetCrit)
 			End Get
 			Set(ByVal Value As IViewDefDetCrit)
-				MyBase.Item(uid) = Value
+				MyBase.Item(uid) = Value.IObject
 			End Set
 		End Property
 
@@ -26,7 +26,7 @@ Namespace Schema.Collection
 				Return CType(MyBase.Item(index).Interfaces("IViewDefDetCrit"), IViewDefDetCrit)
 			End Get
 			Set(ByVal Value As IViewDefDetCrit)
-				MyBase.Item(index) = Value
+				MyBase.Item(index) = Value.IObject
 			End Set
 		End Property
 
@@ -35,7 +35,7 @@ Namespace Schema.Collection
 				Return CType(MyBase.ItemByObid(obid).Interfaces("IViewDefDetCrit"), IViewDefDetCrit)
 			End Get
 			Set(ByVal Value As IViewDefDetCrit)
-				MyBase.ItemByOBID(obid) = Value
+				MyBase.ItemByOBID(obid) = Value.IObject
 			End Set
 		End Property
 

@@ -24,6 +24,7 @@ Namespace Schema.Collection
         End1s
         End2s
         Unknown
+        Relation
     End Enum
 
     ''' <summary>
@@ -40,6 +41,10 @@ Namespace Schema.Collection
         ''' </summary>
         ''' <remarks>This change was created to reduce the size of the dataset originally flooded from the server, to prevent node limit issues.</remarks>
         InternalLoader
+        ' The names the data layer (004) uses for its WizardProcessor commits.
+        LightWeight = InternalLoader
+        Full = InternalLoader
+        XmlBasic = InternalLoader
     End Enum
 
 #End Region

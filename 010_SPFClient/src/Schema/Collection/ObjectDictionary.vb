@@ -2012,9 +2012,7 @@ Namespace Schema.Collection
             End Property
 
             ''' <summary>
-            ''' Returns the current element of the inner enumerator, it will be a dictionary entry keyed by obid if the objdictionary is not sorted
-            ''' and the object itself if it is, this is why the value property exists, the user will know what the value it is holding
-            ''' at any time since they are in control of when the objdictionary is sorted.
+            ''' Returns the current object, the same as Value.
             ''' Get only--- no setter
             ''' </summary>
             ''' <value></value>
@@ -2022,9 +2020,8 @@ Namespace Schema.Collection
             ''' <remarks></remarks>
             Public ReadOnly Property Current() As Object Implements IEnumerator.Current
                 Get
-                    ' Gives the raw element of the inner enumerator: a DictionaryEntry while
-                    ' unsorted, the object while sorted.
-                    Return mobjEnumerator.Current
+                    ' Gives the object, sorted or not, so For Each yields the objects.
+                    Return Me.Value
 
                 End Get
 

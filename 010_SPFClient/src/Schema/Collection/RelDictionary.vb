@@ -42,7 +42,7 @@ Namespace Schema.Collection
          End Get
       End Property
 
-      Public ReadOnly Property Parent As IObject
+      Public ReadOnly Property Parent As IObject Implements IRelDictionary.Parent
          Get
             Return mobjParent
          End Get
@@ -92,6 +92,19 @@ Namespace Schema.Collection
                 Return CType(MyBase.Item(index).Interfaces("IRel"), IRel)
             End Get
         End Property
+
+      ''' <summary>
+      ''' For Each over a RelDictionary gives the IRel interface of each relationship, from a
+      ''' snapshot, so the loop may change the dictionary.
+      ''' </summary>
+      Public Shadows Function GetEnumerator() As IEnumerator
+         Dim lstRels As New List(Of IRel)
+         Dim objEnumerator As IObjectEnumerator = MyBase.GetEnumerator()
+         While objEnumerator.MoveNext
+            lstRels.Add(objEnumerator.Value)
+         End While
+         Return lstRels.GetEnumerator()
+      End Function
 
       Public Overridable Overloads Function GetEnd1s() As IObjectDictionary Implements IRelDictionary.GetEnd1s
 
@@ -360,7 +373,7 @@ Namespace Schema.Collection
             ' The arguments are Like patterns, so "*" matches any value and "?" matches one
             ' character. For example, GetRel("*", uid) returns the first Rel to uid of any def.
             If objIRel.DefUID Like pstrDefUID And objIRel.UID2 Like pstrEnd2UID Then
-               Return CType(objIRel.Interfaces("IRel"), Schema.Interface.IRel)
+               Return objIRel
             End If
          Next
 
@@ -373,7 +386,7 @@ Namespace Schema.Collection
          For Each objIRel As IRel In Me
             ' The same Like pattern rules apply to all three arguments.
             If objIRel.UID1 Like pstrEnd1UID And objIRel.DefUID Like pstrDefUID And objIRel.UID2 Like pstrEnd2UID Then
-               Return CType(objIRel.Interfaces("IRel"), Schema.Interface.IRel)
+               Return objIRel
             End If
          Next
 

@@ -23,7 +23,7 @@ Namespace Schema.Interface
             ' GetCreateClassDefs returns Nothing when the server request fails or the reply holds
             ' no container, and that result is passed on to CreateComplexObjects as it is.
             objR = GetCreateClassDefs()
-            objDict = SPF.Client.Schema.Model.Utilities.CreateComplexObjects(Me.IObject.SPFSession, objR)
+            objDict = SPF.Client.Schema.Utilities.CreateComplexObjects(Me.IObject.SPFSession, objR)
             Return objDict
         End Function
 
@@ -37,7 +37,7 @@ Namespace Schema.Interface
             Dim objIObject As IObject
             ' The object is built locally from this ClassDef's UID. Nothing is sent to the server
             ' here.
-            objIObject = SPF.Client.Schema.Model.Utilities.CreateObject(Me.IObject.SPFSession, Me.IObject.UID)
+            objIObject = SPF.Client.Schema.Utilities.CreateObject(Me.IObject.SPFSession, Me.IObject.UID)
             If pblnAddRequired = True Then
                 AddRequiredIDefs(objIObject)
             End If
@@ -108,7 +108,7 @@ Namespace Schema.Interface
             Dim objColl As New SPF.Client.Schema.Collection.ObjectDictionary(Me.IObject.SPFSession)
             ' Only client-side relationships are read. Unlike AddRequiredIDefs there is no server
             ' fallback, so Realizes relationships not yet loaded give an empty result.
-            For Each objIRel As IRel In Me.IObject.GetEnd1Relationships.GetRels("Realizes", SPF.Client.Schema.Collection.ExpandRelationSource.Client)
+            For Each objIRel As IRel In CType(Me.IObject.GetEnd1Relationships.GetRels("Realizes", SPF.Client.Schema.Collection.ExpandRelationSource.Client), SPF.Client.Schema.Collection.RelDictionary)
                 If objIRel.IsRequired = False Then
                     objColl.Add(objIRel.GetEnd2)
                 End If
@@ -128,7 +128,7 @@ Namespace Schema.Interface
             ' The server is queried only when the client holds no Realizes relationships at all. A
             ' partial client-side set is used as it is.
             If objReln.Count = 0 Then objReln = Me.IObject.GetEnd1Relationships.GetRels("Realizes", SPF.Client.Schema.Collection.ExpandRelationSource.Server)
-            For Each objIDefRel In objReln
+            For Each objIDefRel In CType(objReln, SPF.Client.Schema.Collection.RelDictionary)
                 If objIDefRel.IsRequired = True Then
                     ' Indexing Interfaces with True adds the InterfaceDef to the object when it is
                     ' missing, before its required properties are added.

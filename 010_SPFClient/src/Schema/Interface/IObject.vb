@@ -1194,7 +1194,7 @@ Namespace Schema.Interface
 
 #Region "Relationship Expansion Methods"
 
-        Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String) As SmartComponentModel.ISmartComponentCollection
+        Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String) As SmartComponentModel.ISmartComponentCollection Implements SmartComponentModel.ISmartComponent.GetRelatedSmartComponents
             Return GetRelatedSmartComponents(pstrEdgeDefUID, False)
         End Function
 
@@ -1205,7 +1205,7 @@ Namespace Schema.Interface
         ''' <param name="pblnCacheOnly">Default value is false</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String, pblnCacheOnly As Boolean) As SmartComponentModel.ISmartComponentCollection
+        Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String, pblnCacheOnly As Boolean) As SmartComponentModel.ISmartComponentCollection Implements SmartComponentModel.ISmartComponent.GetRelatedSmartComponents
 
             Dim pcolObjects As Collection.ObjectDictionary = Nothing
             'Default value for when looking at getting the data from the server
@@ -2241,7 +2241,7 @@ Namespace Schema.Interface
 
                 Case Else
 
-                    pstrExistingScope = Linq.Enumerable.FirstOrDefault(Of System.Collections.Generic.KeyValuePair(Of String, String))(Me.SPFSession.PropertiesScopedByUID, Function(x) x.Value = pstrScopeTypeUID).Key
+                    pstrExistingScope = System.Linq.Enumerable.FirstOrDefault(Of System.Collections.Generic.KeyValuePair(Of String, String))(Me.SPFSession.PropertiesScopedByUID, Function(x) x.Value = pstrScopeTypeUID).Key
                     If Not String.IsNullOrWhiteSpace(pstrExistingScope) Then
                         ' The reverse lookup takes the first key whose value equals the scope UID
                         ' exactly.

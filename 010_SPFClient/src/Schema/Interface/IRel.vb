@@ -23,6 +23,14 @@ Namespace Schema.Interface
             MyBase.New("IRel", pobjParent)
         End Sub
 
+        ''' <summary>
+        ''' An object taken as a relationship gives its IRel interface; Nothing when it has none.
+        ''' </summary>
+        Public Shared Widening Operator CType(ByVal pobjObject As IObject) As IRel
+            If pobjObject Is Nothing Then Return Nothing
+            Return CType(pobjObject.Interfaces.Item("IRel", False), IRel)
+        End Operator
+
         Protected Overrides Sub OnInitialiseProperties()
 
         End Sub

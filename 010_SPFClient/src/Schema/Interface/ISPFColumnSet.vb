@@ -45,7 +45,8 @@ Public Class ISPFColumnSet
         ' Items are collected first and removed in a second loop, so objRels is not changed while
         ' it is being enumerated.
         Dim objColumnItemsToRemove As New Collection.ObjectDictionary(IObject.SPFSession)
-        For Each objColumnItemRel As Collection.IObjectEnumerator In objRels
+        Dim objColumnItemRel As Collection.IObjectEnumerator = objRels.GetEnumerator
+        While objColumnItemRel.MoveNext
             If objColumnItemRel.Value.Interfaces.Contains("ISPFColumnSetColumnItem") Then
                 If objColumnItemRel.Value.Interfaces("ISPFColumnSetColumnItem").Properties.Contains(strDisablePropertyName) Then
                     If objColumnItemRel.Value.Interfaces("ISPFColumnSetColumnItem").Properties(strDisablePropertyName).ToBoolean Then
@@ -53,10 +54,11 @@ Public Class ISPFColumnSet
                     End If
                 End If
             End If
-        Next
-        For Each objColumnItemToRemove As Collection.IObjectEnumerator In objColumnItemsToRemove
+        End While
+        Dim objColumnItemToRemove As Collection.IObjectEnumerator = objColumnItemsToRemove.GetEnumerator
+        While objColumnItemToRemove.MoveNext
             objRels.Remove(objColumnItemToRemove.Value)
-        Next
+        End While
 
         objRels.Sort("IRel", "OrderValue")
         Return objRels
@@ -69,7 +71,8 @@ Public Class ISPFColumnSet
                     New Forms.ColumnHeader(objColumnItems.Count - 1) {}
 
         Dim intIndex As Integer = 0
-        For Each objColumnItem As Collection.IObjectEnumerator In objColumnItems
+        Dim objColumnItem As Collection.IObjectEnumerator = objColumnItems.GetEnumerator
+        While objColumnItem.MoveNext
             Dim objISPFColumnItem As ISPFColumnItem = objColumnItem.Value.Interfaces("ISPFColumnItem")
             ' The relationship between this set and the item carries the per-set column settings
             ' passed to the header.
@@ -77,7 +80,7 @@ Public Class ISPFColumnSet
             Dim objISPFColumnSetColumnItem As ISPFColumnSetColumnItem = objIRel.IObject.Interfaces("ISPFColumnSetColumnItem")
             objColumnHeaders(intIndex) = New Forms.ColumnHeader(objISPFColumnItem, objISPFColumnSetColumnItem)
             intIndex += 1
-        Next
+        End While
         If objColumnHeaders.Length > 0 Then
 
             objColumnHeaders(objColumnHeaders.Length - 1).Width = -2
@@ -92,13 +95,14 @@ Public Class ISPFColumnSet
     Public Function IsSortingConfigured() As Boolean
         Dim blnSorted As Boolean = False
         Dim objRels As IRelDictionary = IObject.GetEnd1Relationships.GetRels("SPFColumnSetColumnItem", ExpandRelationSource.Client)
-        For Each objColumnItemRel As Collection.IObjectEnumerator In objRels
+        Dim objColumnItemRel As Collection.IObjectEnumerator = objRels.GetEnumerator
+        While objColumnItemRel.MoveNext
             Dim objColumnSetColumnItem As ISPFColumnSetColumnItem = objColumnItemRel.Value.Interfaces("ISPFColumnSetColumnItem")
             If objColumnSetColumnItem.SPFSortSequence > 0 Then
                 blnSorted = True
-                Exit For
+                Exit While
             End If
-        Next
+        End While
         Return blnSorted
     End Function
 
@@ -110,7 +114,8 @@ Public Class ISPFColumnSet
     Public Sub ResolveDynamicValues()
         Dim lstDynamicValues As New System.Collections.Generic.List(Of String)
         Dim objRels As IRelDictionary = IObject.GetEnd1Relationships.GetRels("SPFColumnSetColumnItem", ExpandRelationSource.Client)
-        For Each objColumnItemRel As Collection.IObjectEnumerator In objRels
+        Dim objColumnItemRel As Collection.IObjectEnumerator = objRels.GetEnumerator
+        While objColumnItemRel.MoveNext
             Dim objColumnSetColumnItem As ISPFColumnSetColumnItem = objColumnItemRel.Value.Interfaces("ISPFColumnSetColumnItem")
             If Not String.IsNullOrWhiteSpace(objColumnSetColumnItem.SPFCellDefaultCreateValue) Then
                 If objColumnSetColumnItem.SPFCellDefaultCreateValue.StartsWith("ENV.") OrElse
@@ -131,7 +136,7 @@ Public Class ISPFColumnSet
                     End If
                 End If
             End If
-        Next
+        End While
         If lstDynamicValues.Count > 0 Then
             IObject.SPFSession.ResolveDynamicValues(lstDynamicValues)
         End If

@@ -101,7 +101,7 @@ Namespace Schema.Interface
             End If
             objServerRequest.Execute()
             ' Exceptions are checked before failures, and only the first exception is rethrown.
-            If objServerRequest.HasExceptions Then Throw objServerRequest.GetExceptions(0)
+            If objServerRequest.HasExceptions Then Throw CType(objServerRequest.GetExceptions(0), Exception)
             If objServerRequest.HasFailures Then Throw objServerRequest.GetFailureException
 
             objXmlDoc = objServerRequest.Response
@@ -110,7 +110,7 @@ Namespace Schema.Interface
                 objDictionary = GetClass.SPFSession.InstantiateContainer(objContainerNode)
 
                 If objDictionary.Count > 0 Then
-                    objIObject = objDictionary.GetStructure(0).IObject
+                    objIObject = objDictionary.GetStructure()(0).IObject
                 End If
             End If
             Return objIObject

@@ -110,7 +110,7 @@ Public Class ISPFToolbar
     Public Function GetMethod() As ISPFMethod
         ' Only the client relationship source is searched. A relationship the client does not have
         ' is not found, and the result is Nothing. StepType instead falls back to the server.
-        Dim objISPFSPFGUIAccessControlMethod As SPF.Client.Schema.Model.IRel = _
+        Dim objISPFSPFGUIAccessControlMethod As SPF.Client.Schema.Interface.IRel = _
               Me.IObject.GetEnd1Relationships.GetRel("SPFGUIAccessControlMethod", SPF.Client.Schema.Collection.ExpandRelationSource.Client)
 
         If Not objISPFSPFGUIAccessControlMethod Is Nothing Then

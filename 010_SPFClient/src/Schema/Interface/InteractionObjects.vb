@@ -28,6 +28,7 @@ Namespace Schema.Interface
         DESCRIPTION
         NAMEANDDESCRIPTION
         NOTSET
+        [Default] = NOTSET
     End Enum
 
 

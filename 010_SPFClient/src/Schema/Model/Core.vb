@@ -12,6 +12,8 @@ Namespace Schema.Model
     Public Interface IInterface
 
         ReadOnly Property InterfaceDefDisplayAs() As String
+        ReadOnly Property InterfaceDefinitionUID() As String
+        ReadOnly Property Properties() As PropertyDictionary
         Overloads Function ContainsProperty(ByVal pstrInterfaceDefinitionUID As String) As Boolean
         Overloads Function AddProperty(ByVal pstrInterfaceDefinitionUID As String) As [Property]
         Overloads Sub SetClass(ByVal value As ClassBase)
@@ -60,6 +62,10 @@ Namespace Schema.Model
         Updated
         Deleted
         Terminated
+        ' The names the data layer (004) uses.
+        Add = Created
+        [Default] = None
+        Invalid = Deleted
     End Enum
 
     ''' <summary>

@@ -110,7 +110,7 @@ Namespace Schema.Model
             If value = mstrValue And mblnReplacedValue = False Then
                 Exit Sub
             End If
-            Dim objContainer As SPF.Client.Schema.Collection.ContainerObjectDictionary = Me.GetInterface().IObject.Container
+            Dim objContainer As SPF.Client.Schema.Collection.ContainerObjectDictionary = DirectCast(Me.GetInterface().IObject.Container, SPF.Client.Schema.Collection.ContainerObjectDictionary)
             If objContainer Is Nothing Then
                 MyBase.SetValue(value)
             End If

@@ -249,7 +249,7 @@ Namespace Schema.Model
             If Me.mblnIsLoading Then
                 Exit Sub
             End If
-            Dim objContainer As SPF.Client.Schema.Collection.ContainerObjectDictionary = Me.GetInterface().IObject.Container
+            Dim objContainer As SPF.Client.Schema.Collection.ContainerObjectDictionary = DirectCast(Me.GetInterface().IObject.Container, SPF.Client.Schema.Collection.ContainerObjectDictionary)
             ' Need to account for deselecting an item, means remove the relationship OR re-add a relationship that has been removed. 
             Dim objObjFlag As SPF.Client.Schema.Interface.IObject = CType(pobjControl.Items(pobjCheckEventArgs.Index), SPF.Client.Forms.SPFComboListObject).IObject
             Dim iObjRels As New SPF.Client.Schema.Collection.ObjectDictionary(objObjFlag.SPFSession)

@@ -25,11 +25,11 @@ Namespace Schema.Model
 #End Region
 
 #Region "Events"
-		Public Event AttributeValueChanged(ByVal source As SmartComponentModel.ISmartComponent, ByVal type As SmartComponentModel.ISmartAttribute) Implements SmartComponentModel.ISmartComponent.AttributeValueChanged
+		Public Event AttributeValueChanged(ByVal type As SmartComponentModel.ISmartAttribute) Implements SmartComponentModel.ISmartComponent.AttributeValueChanged
 
-		Public Event AttributeBackColorChanged(ByVal source As SmartComponentModel.ISmartComponent, ByVal type As SmartComponentModel.ISmartAttribute) Implements SmartComponentModel.ISmartComponent.AttributeBackColorChanged
+		Public Event AttributeBackColorChanged(ByVal type As SmartComponentModel.ISmartAttribute) Implements SmartComponentModel.ISmartComponent.AttributeBackColorChanged
 
-		Public Event AttributeReadOnlyChanged(ByVal type As SmartComponentModel.ISmartAttribute, ByVal [readOnly] As Boolean) Implements SmartComponentModel.ISmartComponent.AttributeReadOnlyChanged
+		Public Event AttributeReadOnlyChanged(ByVal type As SmartComponentModel.ISmartAttribute) Implements SmartComponentModel.ISmartComponent.AttributeReadOnlyChanged
 #End Region
 
 #Region "Constructors"
@@ -109,7 +109,7 @@ Namespace Schema.Model
 		''' children collection of the parent object.  If the requested relationship is defined
 		''' then retrieve only the in progress child objects that fulfill that relationship.
 		''' </summary>
-		Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String) As SmartComponentModel.ISmartComponentCollection
+		Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String) As SmartComponentModel.ISmartComponentCollection Implements SmartComponentModel.ISmartComponent.GetRelatedSmartComponents
 			' Delegates straight to the wrapped IObject; mobjChildren is not consulted here.
 			Return (mobjIObject.GetRelatedSmartComponents(pstrEdgeDefUID))
 		End Function
@@ -119,7 +119,7 @@ Namespace Schema.Model
 		''' children collection of the parent object.  If the requested relationship is defined
 		''' then retrieve only the in progress child objects that fulfill that relationship.
 		''' </summary>
-		Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String, ByVal pblnCacheOnly As Boolean) As SmartComponentModel.ISmartComponentCollection
+		Public Function GetRelatedSmartComponents(ByVal pstrEdgeDefUID As String, ByVal pblnCacheOnly As Boolean) As SmartComponentModel.ISmartComponentCollection Implements SmartComponentModel.ISmartComponent.GetRelatedSmartComponents
 			Return mobjIObject.GetRelatedSmartComponents(pstrEdgeDefUID, pblnCacheOnly)
 		End Function
 

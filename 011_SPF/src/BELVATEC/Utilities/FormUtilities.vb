@@ -27,11 +27,15 @@ Public Class FormUtilities
     ''' </summary>
     Public Shared Sub LockWindowUpdate(ByVal pobjWindow As Form, ByVal pblnLock As Boolean)
 
-        If pblnLock Then
-            LockWindowUpdate(pobjWindow.Handle)
-        Else
-            LockWindowUpdate(IntPtr.Zero)
-        End If
+        ' Where the platform has no user32 (Mono), the window simply repaints as it changes.
+        Try
+            If pblnLock Then
+                LockWindowUpdate(pobjWindow.Handle)
+            Else
+                LockWindowUpdate(IntPtr.Zero)
+            End If
+        Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+        End Try
 
     End Sub
 

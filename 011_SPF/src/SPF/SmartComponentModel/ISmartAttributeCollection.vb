@@ -12,6 +12,9 @@ Namespace SPF.SmartComponentModel
         Inherits ICollection
 
 
+        Default ReadOnly Property Item(ByVal index As Integer) As ISmartAttribute
+        Default ReadOnly Property Item(ByVal name As String) As ISmartAttribute
+
 #Region " Methods... "
 
 #Region " Enumerator related... "

@@ -14,6 +14,10 @@ Namespace SPF.SmartComponentModel
         YesNoNull
         Links
         Enumerated
+        Checkbox
+        Number
+        Discrete
+        sptString
     End Enum
 
 End Namespace

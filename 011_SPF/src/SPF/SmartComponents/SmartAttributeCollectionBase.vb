@@ -25,7 +25,7 @@ Namespace SPF.SmartComponents
 	''' <summary>
 	''' Linear search using exact, case-sensitive name comparison. The first match wins.
 	''' </summary>
-	Public ReadOnly Property Item(ByVal pstrName As String) As ISmartAttribute
+	Public ReadOnly Property Item(ByVal pstrName As String) As ISmartAttribute Implements ISmartAttributeCollection.Item
 		Get
 			Dim lobjEnumerator As ISmartAttributeEnumerator = Me.GetEnumerator
 
@@ -41,7 +41,7 @@ Namespace SPF.SmartComponents
 	''' <summary>
 	''' An index outside 0 to Count - 1 makes CollectionBase.List throw ArgumentOutOfRangeException.
 	''' </summary>
-	Public ReadOnly Property Item(ByVal index As Integer) As ISmartAttribute
+	Public ReadOnly Property Item(ByVal index As Integer) As ISmartAttribute Implements ISmartAttributeCollection.Item
 		Get
 			Return List(index)
 		End Get
