@@ -176,7 +176,7 @@ namespace RENVATEC.Data
             }
 
             IRelDictionary objRels = null;
-            // Directions other than End1 or End2 leave the set empty, so nothing is removed.
+            // Both is the End1 direction, so it removes the object's End1 relationships.
             if (relDirection == ExpandRelationDirection.End1)
             {
                 objRels = objRENVATECObject.GetEnd1Relationships().GetRels(strRelDefUID);
@@ -479,10 +479,15 @@ namespace RENVATEC.Data
         {
             string className = GetClassName(obj);
             // Plants keep their own model interface, e.g. RENVATECFactory gives "IMMSFactory" rather
-            // than "ISPFPlant"; every other type gets "I" plus its schema class name.
+            // than "ISPFPlant"; every other type gets "I" plus its schema class name, where a
+            // RENVATEC class's interface has the MMS name (RENVATECMachine gives "IMMSMachine").
             if (string.Equals("SPFPlant", className))
             {
                 className = obj.GetType().Name;
+            }
+            if (className.StartsWith("RENVATEC"))
+            {
+                className = "MMS" + className.Substring("RENVATEC".Length);
             }
 
             return "I" + className;
@@ -851,7 +856,7 @@ namespace RENVATEC.Data
             // before looking up the file type.
             string fileExt = fileInfo.Extension.Replace(".", "").Trim().ToUpper();
             ISPFFileType fileType = _spfObjects.FileTypes.GetFileTypeForFileExtension(fileExt);
-            IObject objFile = _spfSessionData.ClientSchema.Item(fileClassName).Instantiate(true);
+            IObject objFile = _spfSessionData.ClientSchema[fileClassName].Instantiate(true);
             objFile.Name = "RENVATECFile" + Guid.NewGuid().ToString();
             objFile.Description = "Type is " + fileExt;
 

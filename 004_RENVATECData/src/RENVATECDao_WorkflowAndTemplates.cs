@@ -226,7 +226,7 @@ namespace RENVATEC.Data
         {
             var retVal = string.Empty;
             var allRels = objectData.GetEnd2Relationships().GetRels(definition, ExpandRelationSource.Definition);
-            foreach (var entry in allRels.GetEnd1s())
+            foreach (IObject entry in allRels.GetEnd1s())
             {
                 retVal = entry.Properties["UID"].ToDisplayString();
             }
@@ -242,7 +242,7 @@ namespace RENVATEC.Data
         {
             var retVal = string.Empty;
             var allRels = objectData.GetEnd1Relationships().GetRels(definition, ExpandRelationSource.Definition);
-            foreach (var entry in allRels.GetEnd2s())
+            foreach (IObject entry in allRels.GetEnd2s())
             {
                 retVal = entry.Properties["UID"].ToDisplayString();
             }
@@ -257,7 +257,7 @@ namespace RENVATEC.Data
         {
             var retVal = new List<IObjectRel>();
             var rels = obj.GetEnd2Relationships().GetRels(i_RelDef);
-            foreach(var entry in rels)
+            foreach(IObject entry in rels)
             {
                 var entryToAdd = (IRel)entry.Interfaces["IRel"];
                 retVal.Add(new IObjectRel(){IObject = entryToAdd.GetEnd1(), IRel = entryToAdd});
@@ -272,7 +272,7 @@ namespace RENVATEC.Data
         {
             var retVal = new List<IObjectRel>();
             var rels = obj.GetEnd1Relationships().GetRels(i_RelDef, ExpandRelationSource.Both);
-            foreach(var entry in rels)
+            foreach(IObject entry in rels)
             {
                 var entryToAdd = (IRel)entry.Interfaces["IRel"];
                 retVal.Add(new IObjectRel(){IObject = entryToAdd.GetEnd2(), IRel = entryToAdd});

@@ -1,5 +1,7 @@
 using SPF.Client.Schema.Collection;
 using SPF.Client.Schema.Interface;
+using IEnd2Rel = SPF.Client.Schema.Collection.IRelDictionary;
+using IRels = SPF.Client.Schema.Collection.IRelDictionary;
 
 namespace RENVATEC.Data.SPFHelper {
 

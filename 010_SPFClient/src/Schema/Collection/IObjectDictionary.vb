@@ -114,7 +114,7 @@ Namespace Schema.Collection
 
 #Region "Relationship Methods"
 
-        Function ExpandRelation(ByVal pstrPathDefn As String, ByVal pstrColumnSetName As String, ByVal pobjContainer As IObjectDictionary) As IObjectDictionary
+        Function ExpandRelation(ByVal pstrPathDefn As String, Optional ByVal pstrColumnSetName As String = "", Optional ByVal pobjContainer As IObjectDictionary = Nothing) As IObjectDictionary
         Function ExpandRelationClientOnly(ByVal pstrPathDefn As String) As IObjectDictionary
 
 

@@ -1948,8 +1948,8 @@ Namespace Schema.Collection
 
         Public Function ExpandRelation( _
                 ByVal pstrPathDefn As String, _
-                ByVal pstrColumnSetName As String, _
-                ByVal pobjContainer As IObjectDictionary) As IObjectDictionary Implements IObjectDictionary.ExpandRelation
+                Optional ByVal pstrColumnSetName As String = "", _
+                Optional ByVal pobjContainer As IObjectDictionary = Nothing) As IObjectDictionary Implements IObjectDictionary.ExpandRelation
 
             Return SPFSession.ExpandRelation(Me, pstrPathDefn, pstrColumnSetName, pobjContainer)
 
