@@ -73,8 +73,15 @@ namespace SPFServerStandIn
         }
     }
 
-    static class Methods
+    static partial class Methods
     {
+        /// <summary>The RENVATEC methods, kept by subject in the other Methods.*.cs files.</summary>
+        static Methods()
+        {
+            foreach (var more in new[] { FactoryHandlers, ReportHandlers, ProductHandlers, WorkflowHandlers })
+                foreach (var entry in more) Handlers[entry.Key] = entry.Value;
+        }
+
         /// <summary>Methods a caller may send before it has a session.</summary>
         static readonly HashSet<string> Open = new HashSet<string>(StringComparer.OrdinalIgnoreCase) { "Login", "ValidateUser", "RENVATECIsAuthenticated" };
 

@@ -1,0 +1,15 @@
+// Stand-in for the SPF server: the RENVATEC server methods for factories, computed from the store.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Xml;
+
+namespace SPFServerStandIn
+{
+    static partial class Methods
+    {
+        static readonly Dictionary<string, Action<Ctx>> FactoryHandlers = new Dictionary<string, Action<Ctx>>(StringComparer.OrdinalIgnoreCase)
+        {
+        };
+    }
+}
