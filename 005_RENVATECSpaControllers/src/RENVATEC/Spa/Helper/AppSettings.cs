@@ -1,3 +1,4 @@
+using System;
 using System.Configuration;
 using System.Web.Configuration;
 using System.Web.Hosting;
@@ -6,39 +7,52 @@ namespace RENVATEC.Spa.Helper
 {
     /// <summary>
     /// The web application's settings: the appSettings of its Web.config (of the application
-    /// domain's configuration file when it does not run in ASP.NET).
+    /// domain's configuration file when it does not run in ASP.NET). The file is read once and
+    /// kept; a setting written is saved to the file and read back from then on.
     /// </summary>
     public static class AppSettings
     {
+        private static readonly object writing = new object();
+        private static Configuration configuration;
+
+        private static Configuration Configuration
+        {
+            get
+            {
+                return configuration ?? (configuration = HostingEnvironment.IsHosted
+                    ? WebConfigurationManager.OpenWebConfiguration("~")
+                    : ConfigurationManager.OpenMappedExeConfiguration(
+                        new ExeConfigurationFileMap { ExeConfigFilename = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile }, ConfigurationUserLevel.None));
+            }
+        }
+
         /// <summary>
         /// Returns the value of the key, or null when the key is not set.
         /// </summary>
         public static string GetAppSetting(string key)
         {
-            return ConfigurationManager.AppSettings[key];
+            KeyValueConfigurationElement setting = Configuration.AppSettings.Settings[key];
+            return setting == null ? null : setting.Value;
         }
 
         /// <summary>
-        /// Writes the value of the key into the configuration file, adding the key when it is new,
-        /// and reloads the settings so that the next read sees it.
+        /// Writes the value of the key into the configuration file, adding the key when it is new.
         /// </summary>
         public static void SetAppSetting(string key, string value)
         {
-            Configuration config = HostingEnvironment.IsHosted
-                ? WebConfigurationManager.OpenWebConfiguration("~")
-                : ConfigurationManager.OpenMappedExeConfiguration(
-                    new ExeConfigurationFileMap { ExeConfigFilename = System.AppDomain.CurrentDomain.SetupInformation.ConfigurationFile }, ConfigurationUserLevel.None);
-            KeyValueConfigurationCollection settings = config.AppSettings.Settings;
-            if (settings[key] == null)
+            lock (writing)
             {
-                settings.Add(key, value);
+                KeyValueConfigurationCollection settings = Configuration.AppSettings.Settings;
+                if (settings[key] == null)
+                {
+                    settings.Add(key, value);
+                }
+                else
+                {
+                    settings[key].Value = value;
+                }
+                Configuration.Save(ConfigurationSaveMode.Modified);
             }
-            else
-            {
-                settings[key].Value = value;
-            }
-            config.Save(ConfigurationSaveMode.Modified);
-            ConfigurationManager.RefreshSection("appSettings");
         }
     }
 }
