@@ -859,7 +859,10 @@ Partial Public Class ExceptionDialog
         ''' </summary>
         Private Function GetMethodName(ByVal pobjStackFrame As System.Diagnostics.StackFrame) As String
 
-            If pobjStackFrame.GetMethod.Name = ".ctor" Then
+            ' A frame may carry no method (Mono gives such frames for runtime wrappers).
+            If pobjStackFrame.GetMethod Is Nothing Then
+                Return "Unknown"
+            ElseIf pobjStackFrame.GetMethod.Name = ".ctor" Then
                 Return "New"
             Else
                 Return pobjStackFrame.GetMethod.Name

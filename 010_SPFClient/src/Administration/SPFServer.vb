@@ -371,7 +371,9 @@ Namespace Administration
                     mintAuthorisationAttemptCnt = 1
                     Tracing.Info(TracingTypes.ApplicationWarning, Date.Now.ToString & ": ServerClasses.SPFServer.IsAuthenticated.5 -  Successfully authenticated server " & Me.Name & ". URL identifying server and ping.html page is " & StartURL)
 
-                    ' True here, since GetResponse returned.
+                    ' True here, since GetResponse returned. The response is closed so that its
+                    ' connection goes back to the pool; open ones block later requests.
+                    objHttpWebResponse.Close()
                     Return objHttpWebRequest.HaveResponse
 
                     'If it is a WebException - derive the message and throw a custom SPFException ....
