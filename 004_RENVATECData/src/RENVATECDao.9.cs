@@ -671,7 +671,6 @@ namespace RENVATEC.Data
             {
                 ServerRequest loWFServerRequest = _spfSessionData.CreateRequest("PutWorkflowOnHold");
                 loWFServerRequest.AddQueryElement(i_ObjectInWorkflow.GetObjectsNode());
-                loWFServerRequest.Execute();
                 ServerRequestExecute(loWFServerRequest);
             }
             catch (Exception e)

@@ -365,6 +365,28 @@ namespace SPFServerStandIn
             var reached = new List<SpfObject>();
             var rels = new List<SpfObject>();
             c.S.Expand(sources, relation, reached, rels);
+            // An edge is read by its own name: a relationship of that definition from each
+            // source to each object its path reaches (made for the reply, not stored).
+            if (relation.StartsWith("EDG_", StringComparison.Ordinal))
+                foreach (var src in sources)
+                {
+                    var ends = new List<SpfObject>();
+                    c.S.Expand(new[] { src }, relation, ends, new List<SpfObject>());
+                    foreach (var end in ends)
+                    {
+                        var edge = new SpfObject { ClassDef = "Rel" };
+                        foreach (var p in new[] { "CreationDate", "LastUpdatedDate", "TerminationDate", "DomainUID" }) edge.Set("IObject", p, src.Get("IObject", p));
+                        edge.Set("IObject", "OBID", src.OBID + "." + relation + "." + end.OBID);
+                        edge.Set("IObject", "UID", src.UID + "." + relation + "." + end.UID);
+                        edge.Set("IObject", "Name", "");
+                        edge.Set("IRel", "DefUID", relation);
+                        edge.Set("IRel", "UID1", src.UID);
+                        edge.Set("IRel", "OBID1", src.OBID);
+                        edge.Set("IRel", "UID2", end.UID);
+                        edge.Set("IRel", "OBID2", end.OBID);
+                        rels.Add(edge);
+                    }
+                }
             c.Add("Count", reached.Count.ToString());
             c.Container(reached.Concat(rels));
         }

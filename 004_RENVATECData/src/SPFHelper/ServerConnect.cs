@@ -762,7 +762,7 @@ namespace RENVATEC.Data.SPFHelper {
                     throw _serverRequest.GetFailureException();
                 }
                 if (_serverRequest.HasExceptions()) {
-                    throw (System.Exception) _serverRequest.GetFailureExceptions()[0];
+                    throw (System.Exception) _serverRequest.GetExceptions()[0];
                 }
                 logger.LogExit(methodName);
             } catch (System.Exception exception) {
