@@ -372,7 +372,9 @@ namespace RENVATEC.Spa.Controllers
                 string copyrightInfo = RENVATECAssemblyInfo.GetObj().EntryAssemblyAttrib("copyright");
 
                 bool isdomain = false;
-                var user = System.Web.HttpContext.Current.Request.LogonUserIdentity;
+                System.Security.Principal.WindowsIdentity user = null;
+                try { user = System.Web.HttpContext.Current.Request.LogonUserIdentity; }
+                catch (NotImplementedException) { } // Mono's ASP.NET has no Windows logon: not a domain account
                 if (user != null)
                 {
                     isdomain = user.IsAuthenticated && !user.IsAnonymous;

@@ -127,6 +127,7 @@ namespace SPFServerStandIn
             ["ValidateUser"] = ValidateUser,
             ["RENVATECGetRolesForUserInFactory"] = RolesForUserInFactories,
             ["RENVATECGetRolesForUserInFactories"] = RolesForUserInFactories,
+            ["RENVATECGetClientMethods"] = ClientMethods,
         };
 
         public static XmlElement Process(Store store, XmlElement query, string baseUrl)
@@ -198,6 +199,11 @@ namespace SPFServerStandIn
             if (c.Text("ConfigUID") != null) factories.Add(c.S.ByUID(c.Text("ConfigUID")));
             c.Container(RolesOf(c.S, user, factories));
         }
+
+        /// <summary>RENVATECGetClientMethods: the SPFMethod objects related to the user's roles, the methods they allow.</summary>
+        static void ClientMethods(Ctx c) => c.Container(RolesOf(c.S, c.User).Distinct()
+            .SelectMany(r => c.S.RelsOf(r, null, true).Select(x => c.S.OtherEnd(x, true)).Concat(c.S.RelsOf(r, null, false).Select(x => c.S.OtherEnd(x, false))))
+            .Where(o => o != null && o.ClassDef == "SPFMethod").Distinct());
 
         static readonly Dictionary<string, string> TypeUIDs = new Dictionary<string, string>
         { ["string"] = "StringType", ["boolean"] = "BooleanType", ["spfdatetime"] = "DateTimeType", ["int"] = "IntegerType", ["double"] = "DoubleType", ["yesno"] = "YesNoType", ["url"] = "UrlType" };
