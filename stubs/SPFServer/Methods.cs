@@ -78,7 +78,7 @@ namespace SPFServerStandIn
         /// <summary>The RENVATEC methods, kept by subject in the other Methods.*.cs files.</summary>
         static Methods()
         {
-            foreach (var more in new[] { FactoryHandlers, ReportHandlers, ProductHandlers, WorkflowHandlers })
+            foreach (var more in new[] { FactoryHandlers, ReportHandlers, ProductHandlers, WorkflowHandlers, SaveHandlers })
                 foreach (var entry in more) Handlers[entry.Key] = entry.Value;
         }
 
