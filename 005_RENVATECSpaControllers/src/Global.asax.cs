@@ -1,4 +1,5 @@
 using System.Linq;
+using System.Threading.Tasks;
 using System.Web;
 using System.Web.Http;
 using System.Web.Http.Controllers;
@@ -63,6 +64,36 @@ namespace RENVATEC.Spa
     {
         public SessionControllerHandler(RouteData routeData) : base(routeData)
         {
+        }
+
+        /// <summary>
+        /// An action that sends its reply itself ends it with Response.End, which under Mono stops
+        /// the request only on the thread that began it; after an asynchronous step the action
+        /// returns, and Web API's own empty reply then fails on the headers already sent. That
+        /// failure is dropped, since the action's reply has gone out.
+        /// </summary>
+        public override async Task ProcessRequestAsync(HttpContext context)
+        {
+            try
+            {
+                await base.ProcessRequestAsync(context);
+            }
+            catch (HttpException) when (HeadersSent(context.Response))
+            {
+            }
+        }
+
+        private static bool HeadersSent(HttpResponse response)
+        {
+            try
+            {
+                response.StatusCode = response.StatusCode;
+                return false;
+            }
+            catch (HttpException)
+            {
+                return true;
+            }
         }
     }
 }

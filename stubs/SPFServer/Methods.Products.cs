@@ -3,7 +3,8 @@
 // to (a product without one is public), RENVATECAssemblyPart to the parts of its assembly,
 // SPFDocumentRevisions to its revisions. A revision relates to its inspection plans
 // (RENVATECRevisionInspectionPlan), product documents (RENVATECRevisionProdDocument) and CAD file
-// (RENVATECRevisionCadFile). Tree replies carry a Structure element (obj elements by obid).
+// (RENVATECRevisionCadFile) and its dimensions (RENVATECRevisionDimension). Tree replies carry a
+// Structure element (obj elements by obid).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -19,6 +20,7 @@ namespace SPFServerStandIn
             ["RENVATECGetProductsFiltered"] = GetProductsFiltered,
             ["RENVATECGetAssemblyLine"] = GetAssemblyLine,
             ["RENVATECGetPartInfoForProductView"] = GetPartInfoForProductView,
+            ["RENVATECGetPartsInfoWithUIDs"] = GetPartsInfoWithUIDs,
         };
 
         /// <summary>A tree node for a reply's Structure element.</summary>
@@ -156,6 +158,33 @@ namespace SPFServerStandIn
                 var revision = (XmlElement)e.SelectSingleNode("IMMSExternalProductRevision") ?? (XmlElement)e.AppendChild(c.Doc.CreateElement("IMMSExternalProductRevision"));
                 revision.SetAttribute("RENVATECCadFileURL", url);
             });
+        }
+
+        /// <summary>
+        /// Parts/Part (RevisionUID) per RevisionUID asked for, each with a Dimension (UID, Name,
+        /// Type) per dimension of that revision; an unknown revision is an exception.
+        /// </summary>
+        static void GetPartsInfoWithUIDs(Ctx c)
+        {
+            var parts = c.Add("Parts");
+            foreach (string uid in c.Texts("RevisionUID"))
+            {
+                var revision = c.S.ByUID(uid);
+                if (revision == null || !revision.Ifaces.ContainsKey("ISPFDocumentRevision"))
+                {
+                    c.Exception(6953, "No revision with UID '" + uid + "'.");
+                    continue;
+                }
+                var part = c.Add("Part", null, parts);
+                part.SetAttribute("RevisionUID", uid);
+                foreach (var d in Related(c.S, revision, "RENVATECRevisionDimension", true))
+                {
+                    var e = c.Add("Dimension", null, part);
+                    e.SetAttribute("UID", d.UID);
+                    e.SetAttribute("Name", d.Name);
+                    e.SetAttribute("Type", d.Get("IMMSDimension", "RENVATECDimensionType") ?? "");
+                }
+            }
         }
 
         /// <summary>
