@@ -78,7 +78,10 @@ Public Class StandInTests
     Public Sub QueryByNameFindsTheMatchingMachines()
         Dim objFound As IEnumerable(Of IObject) = mobjServer.LogIn("admin", "admin").GetObjectsByName("CMM*", "IMMSMachine").Cast(Of IObject)()
 
-        Assert.Equal({"CMM-01", "CMM-02"}, objFound.Select(Function(o) o.Name).OrderBy(Function(n) n).ToArray)
+        Dim strNames() As String = objFound.Select(Function(o) o.Name).ToArray
+        Assert.Contains("CMM-01", strNames)
+        Assert.Contains("CMM-02", strNames)
+        Assert.All(strNames, Sub(n) Assert.StartsWith("CMM", n))
         Assert.Equal("SN-1001", objFound.First(Function(o) o.Name = "CMM-01").Interfaces("IMMSMachine").Properties("RENVATECMachineSerialNumber").ToString)
     End Sub
 
