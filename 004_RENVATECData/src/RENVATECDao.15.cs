@@ -520,7 +520,8 @@ namespace RENVATEC.Data
         }
 
         /// <summary>
-        /// Attaches the given terminated files to the program again; no files sends nothing.
+        /// Attaches the given terminated files to the program again; no files sends nothing. The
+        /// relationships of the reply are loaded into the session, so its program sees the files.
         /// </summary>
         private void RENVATECRoutineRestoreFiles(RENVATECProgram program, List<RENVATECFile> restoreFiles)
         {
@@ -536,7 +537,7 @@ namespace RENVATEC.Data
                 {
                     request.AddQueryElement("FileUID", file.UID);
                 }
-                ServerRequestExecute(request);
+                ServerRequestToDictionary(request);
             }
             catch (Exception e)
             {

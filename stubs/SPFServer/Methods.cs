@@ -432,7 +432,8 @@ namespace SPFServerStandIn
             foreach (var e in items)
             {
                 var obj = existing(e);
-                if (e.Name == "DeleteInstruction") processed.AppendChild(DeleteInstruction(c, c.S.ByUID(e.SelectSingleNode("IRefObject/@RefUID").Value)));
+                if (e.Name == "DeleteInstruction") processed.AppendChild(DeleteInstruction(c, c.S.ByUID(e.SelectSingleNode("IRefObject/@RefUID").Value),
+                    e.SelectSingleNode("IRefRel/@DeleteTransition")?.Value == "Terminated"));
                 else if (obj != null)
                 {
                     obj.Merge(e, true);
@@ -453,7 +454,8 @@ namespace SPFServerStandIn
             return obj;
         }
 
-        static XmlElement DeleteInstruction(Ctx c, SpfObject target)
+        /// <summary>Deletes the target, or with the transition Terminated terminates it (it stays, ended).</summary>
+        static XmlElement DeleteInstruction(Ctx c, SpfObject target, bool terminate)
         {
             var done = c.Doc.CreateElement("DeleteInstruction");
             var r = (XmlElement)done.AppendChild(c.Doc.CreateElement("IRefObject"));
@@ -461,7 +463,7 @@ namespace SPFServerStandIn
             r.SetAttribute("RefUID", target.UID);
             if (target.IsRel)
                 foreach (var p in new[] { "DefUID", "UID1", "UID2" }) r.SetAttribute("Ref" + p, target.Get("IRel", p));
-            Remove(c.S, target, false);
+            Remove(c.S, target, terminate);
             return done;
         }
 

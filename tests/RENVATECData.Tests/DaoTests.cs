@@ -48,12 +48,6 @@ namespace RENVATECData.Tests
 
     public class DaoTests : IClassFixture<StandInServer>
     {
-        // Not yet in the SPF stand-in, which these two need: the class RENVATECLinkedIn, a
-        // configuration top (CF_ConfigurationTop) with an SPFConfigurationTree relationship to
-        // the factory, and the methods LoadConfigRoleSelectionData and
-        // RENVATECGetAllMachinesInFactoryTrees (the machines of the factory's tree, flat).
-        private const string NotYetInStandIn = "the SPF stand-in lacks RENVATECLinkedIn, the factory's configuration tree, LoadConfigRoleSelectionData and RENVATECGetAllMachinesInFactoryTrees";
-
         private readonly StandInServer server;
 
         public DaoTests(StandInServer server)
@@ -78,19 +72,19 @@ namespace RENVATECData.Tests
             Assert.Equal(RENVATECStrings.Properties.Resources.Client_InvalidUserOrPsd, e.Message);
         }
 
-        [Fact(Skip = NotYetInStandIn)]
+        [Fact]
         public void AFactoryIsReadWithItsMachines()
         {
             RENVATECDao dao = server.Login("admin", "admin");
             dao.SetCurrentFactory("Factory A");
             RENVATECFactory factory = dao.RefreshFactoryData(null, false);
-            Assert.Equal(new[] { "CMM-01", "CMM-02", "Gauge-01" }, factory.RENVATECMachines.Select(m => m.Name));
+            Assert.Equal(new[] { "CMM-01", "CMM-02", "CMM-03", "Gauge-01" }, factory.RENVATECMachines.Select(m => m.Name));
             // A machine's data is read again by its name in the factory's tree, with its programs.
             string uid = factory.RENVATECMachines.Single(m => m.Name == "CMM-02").UID;
             Assert.Equal("Shaft check", dao.GetMachineData(uid).RENVATECPrograms.Single().Name);
         }
 
-        [Fact(Skip = NotYetInStandIn)]
+        [Fact]
         public void AMachineStatusIsSetAndReadBack()
         {
             RENVATECDao dao = server.Login("admin", "admin");
