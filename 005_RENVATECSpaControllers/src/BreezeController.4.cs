@@ -600,6 +600,8 @@ namespace RENVATEC.Spa.Controllers
                     int length;
                     while ((length = responseStream.Read(bytes, 0, bytes.Length)) > 0)
                         ms.Write(bytes, 0, length);
+                    // Closing the stream frees its connection; left open, it holds one of the few allowed per host.
+                    responseStream.Close();
                     byte[] buffer = ms.ToArray();
                     ms.Close();
 
