@@ -60,6 +60,24 @@ namespace RENVATECWeb.Tests
         }
 
         [Fact]
+        public void TimelineAndOeeOfTheFactoryCoverItsMachinesOnceItsDataIsLoaded()
+        {
+            var browser = LoggedIn();
+            browser.Get("RefreshFactoryData", ("factoryUID", "FAC_A"), ("isRefreshStatus", false));
+            // CMM-01's day: powered down, the runs with their idle times and the probe crash, powered down again.
+            JToken timeline = browser.Get("CreateMachineStatusTimeLineData", From, To);
+            Assert.Equal(new[] { "CMM-01", "CMM-02", "CMM-03", "Gauge-01" }, timeline.Select(t => (string)t["Name"]).OrderBy(n => n));
+            Assert.Equal("Powered down;Idle;Idle;Idle;Busy;Idle;Busy;Idle;Busy;Exception;Busy;Idle;Powered down", (string)timeline.Single(t => (string)t["Name"] == "CMM-01")["DataList1"]);
+            Assert.Equal("48", (string)timeline.Single(t => (string)t["Name"] == "CMM-03")["DataList"]);
+            // Availability is work time over 8 standard hours on each of the two working days.
+            JToken cmm1 = browser.Get("CreateMachinesOeeData", ("machinesJson", "[]"), From, To).Single(o => (string)o["Name"] == "CMM-01");
+            Assert.Equal(new[] { 14.0, 93.0 }, new[] { (double)cmm1["Availablity"], (double)cmm1["Performance"] });
+            JToken factory = browser.Get("CreateFactoryOeeData", ("factoryUid", "FAC_A"), From, To);
+            Assert.Equal(new[] { 13.0, 92.0 }, new[] { (double)factory["Availablity"], (double)factory["Performance"] });
+            Assert.Equal(0, (double)browser.Get("CreateFactoryOeeData", ("factoryUid", "FAC_B"), From, To)["Availablity"]);
+        }
+
+        [Fact]
         public void MeasurementAndCalibrationSearchesFindTheSeededReportsAndFiles()
         {
             var browser = LoggedIn();
