@@ -232,19 +232,29 @@ namespace RENVATEC.Data
 
         #region Report and routine server methods
         /// <summary>
+        /// A request of a report method: one element of the name given for each item uid, then
+        /// the start and end of the date range.
+        /// </summary>
+        private ServerRequest RangeRequest(string method, string uidElement, IEnumerable<string> uids, DateTime startDate, DateTime endDate)
+        {
+            ServerRequest request = new ServerRequest(_spfSessionData, method);
+            foreach (var uid in uids)
+            {
+                request.AddQueryElement(uidElement, uid);
+            }
+            request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
+            request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+            return request;
+        }
+
+        /// <summary>
         /// The reports of the machines created in the range, sorted on the server.
         /// </summary>
         private StructuredObjectCollection RENVATECWebGetReportData(List<RENVATECMachine> machines, DateTime startDate, DateTime endDate, string sortProperty, string sortOrder)
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECWebGetReportData");
-                foreach (var machine in machines)
-                {
-                    request.AddQueryElement("MachineUID", machine.UID);
-                }
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+                ServerRequest request = RangeRequest("RENVATECWebGetReportData", "MachineUID", machines.Select(item => item.UID), startDate, endDate);
                 request.AddQueryElement("SortProperty", sortProperty);
                 request.AddQueryElement("SortOrder", sortOrder);
                 return ServerRequestToList(request);
@@ -310,10 +320,7 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetCalibrationResult");
-                request.AddQueryElement("MachineUID", machineUid);
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+                ServerRequest request = RangeRequest("RENVATECGetCalibrationResult", "MachineUID", new[] { machineUid }, startDate, endDate);
                 request.AddQueryElement("SortProperty", sortProperty);
                 request.AddQueryElement("SortOrder", sortOrder);
                 return ServerRequestToList(request);
@@ -332,13 +339,7 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetMachinesUtilization");
-                foreach (var machine in machines)
-                {
-                    request.AddQueryElement("MachineUID", machine.UID);
-                }
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+                ServerRequest request = RangeRequest("RENVATECGetMachinesUtilization", "MachineUID", machines.Select(item => item.UID), startDate, endDate);
                 return ServerRequestToList(request);
             }
             catch (Exception e)
@@ -356,11 +357,8 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetMachineUsingReportData");
+                ServerRequest request = RangeRequest("RENVATECGetMachineUsingReportData", "MachineUID", new[] { machineUid }, startDate, endDate);
                 request.AddQueryElement("ClassDefUID", className);
-                request.AddQueryElement("MachineUID", machineUid);
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
                 return ServerRequestToList(request);
             }
             catch (Exception e)
@@ -377,14 +375,8 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetMachinesUsingReportData");
+                ServerRequest request = RangeRequest("RENVATECGetMachinesUsingReportData", "MachineUID", machines.Select(item => item.UID), startDate, endDate);
                 request.AddQueryElement("ClassDefUID", className);
-                foreach (var machine in machines)
-                {
-                    request.AddQueryElement("MachineUID", machine.UID);
-                }
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
                 return ServerRequestToList(request);
             }
             catch (Exception e)
@@ -401,13 +393,7 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetUsersUtilization");
-                foreach (var user in users)
-                {
-                    request.AddQueryElement("UserUID", user.UID);
-                }
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+                ServerRequest request = RangeRequest("RENVATECGetUsersUtilization", "UserUID", users.Select(item => item.UID), startDate, endDate);
                 return ServerRequestToList(request);
             }
             catch (Exception e)
@@ -424,13 +410,7 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetUsersReportData");
-                foreach (var user in users)
-                {
-                    request.AddQueryElement("UserUID", user.UID);
-                }
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+                ServerRequest request = RangeRequest("RENVATECGetUsersReportData", "UserUID", users.Select(item => item.UID), startDate, endDate);
                 return ServerRequestToList(request);
             }
             catch (Exception e)
@@ -447,10 +427,7 @@ namespace RENVATEC.Data
         {
             try
             {
-                ServerRequest request = new ServerRequest(_spfSessionData, "RENVATECGetMachineTemperatureData");
-                request.AddQueryElement("MachineUID", machineUid);
-                request.AddQueryElement("StartDate", DateTimeToSPFString(startDate));
-                request.AddQueryElement("EndDate", DateTimeToSPFString(endDate));
+                ServerRequest request = RangeRequest("RENVATECGetMachineTemperatureData", "MachineUID", new[] { machineUid }, startDate, endDate);
                 return ServerRequestToDictionary(request);
             }
             catch (Exception e)
