@@ -172,7 +172,9 @@ namespace RENVATEC.Data
 
         /// <summary>
         /// The machine of that name in the factory's tree, bound to the current factory; with
-        /// isLoadPrograms also its programs and batch programs. Null when there is none.
+        /// isLoadPrograms also its programs and batch programs, read from the server: a machine
+        /// object the session made anew when it linked a program is marked as expanded with that
+        /// link alone. Null when there is none.
         /// </summary>
         private RENVATECMachine GetMachineDataByName(string machineName, string factoryName, bool isLoadPrograms)
         {
@@ -194,8 +196,8 @@ namespace RENVATEC.Data
                 RENVATECMachine machine = CreateRENVATECMachine(objMachine, _currentRENVATECFactory);
                 if (isLoadPrograms)
                 {
-                    machine.RENVATECMachineProgramRels = GetMachineProgramRels(objMachine, machine) ?? new List<RENVATECMachineProgramRel>();
-                    machine.RENVATECBatchPrograms = GetMachineBatchPrograms(objMachine, machine) ?? new List<RENVATECBatchProgram>();
+                    machine.RENVATECMachineProgramRels = GetMachineProgramRels(objMachine, machine, ExpandRelationSource.Server) ?? new List<RENVATECMachineProgramRel>();
+                    machine.RENVATECBatchPrograms = GetMachineBatchPrograms(objMachine, machine, ExpandRelationSource.Server) ?? new List<RENVATECBatchProgram>();
                 }
                 return machine;
             }

@@ -77,10 +77,11 @@ namespace RENVATECWeb.Tests
             Assert.Equal("PRG_2", (string)browser.Get("GetProgramData", ("programUidOrName", "Shaft check"), ("programVersion", "2"))["UID"]);
             Assert.Equal(JTokenType.Null, browser.Get("GetProgramData", ("programUidOrName", "PRG_X"), ("programVersion", "")).Type);
 
-            Assert.True((bool)browser.Get("SetProgramMachineRel", ("programUID", "PRG_2"), ("machineUID", "MAC_3"))["IsSuccess"]);
-            Assert.Equal(new[] { "PRG_2" }, Of(browser.Get("GetMachineData", ("factoryUID", "FAC_A"), ("machineUID", "MAC_3"))));
-            Assert.True((bool)browser.Get("SetProgramMachineRel", ("programUID", "PRG_2"), ("machineUID", "MAC_3"), ("isAddRelationship", false))["IsSuccess"]);
-            Assert.Equal(JTokenType.Null, browser.Get("GetMachineData", ("factoryUID", "FAC_A"), ("machineUID", "MAC_3")).Type);
+            // A second program on a machine that runs one, read back at once, then taken off.
+            Assert.True((bool)browser.Get("SetProgramMachineRel", ("programUID", "PRG_2"), ("machineUID", "MAC_1"))["IsSuccess"]);
+            Assert.Equal(new[] { "PRG_1", "PRG_2" }, Of(browser.Get("GetMachineData", ("factoryUID", "FAC_A"), ("machineUID", "MAC_1"))));
+            Assert.True((bool)browser.Get("SetProgramMachineRel", ("programUID", "PRG_2"), ("machineUID", "MAC_1"), ("isAddRelationship", false))["IsSuccess"]);
+            Assert.Equal(new[] { "PRG_1" }, Of(browser.Get("GetMachineData", ("factoryUID", "FAC_A"), ("machineUID", "MAC_1"))));
 
             Assert.Equal(1, (int)browser.Get("GetProgramScheduler")["RENVATECSchedulerTaskFrequency"]);
             Assert.Empty(browser.Get("GetProgramTerminatedFiles", ("programUID", "PRG_X")));
@@ -126,6 +127,26 @@ namespace RENVATECWeb.Tests
             Assert.Equal(new[] { "ROLE_Author", "ROLE_Viewer" }, Of(browser.Get("GetUserRENVATECRoles", ("userUid", "USR_operator"))));
             browser.Get("SaveUserRENVATECRole", ("userUid", "USR_operator"), ("renvatecRoleJson", Json("ROLE_Viewer")));
             Assert.Equal(new[] { "ROLE_Viewer" }, Of(browser.Get("GetUserRENVATECRoles", ("userUid", "USR_operator"))));
+
+            // The operator restricted to Factory B (the user saved as the client saves it), read
+            // back and seen at the operator's login; then unrestricted, which keeps no factory links.
+            JToken Restrict(bool restricted, string factoryUid)
+            {
+                var user = (JObject)browser.Get("GetUserData", ("userUidOrName", "operator"));
+                user.Properties().Where(p => p.Value.Type == JTokenType.Array).ToList().ForEach(p => p.Remove());
+                user["RENVATECUserFactoryRestriction"] = restricted;
+                browser.Post("SaveChanges", SaveAndUploadTests.Bundle("Modified", "RENVATECUser:#RENVATEC.Data", user));
+                Assert.True((bool)browser.Get("SaveUserFactoryRestrict", ("userUID", "USR_operator"), ("facotoriesJson", Json(factoryUid)))["IsSuccess"]);
+                return browser.Get("GetUserData", ("userUidOrName", "operator"));
+            }
+            JToken operatorUser = Restrict(true, "FAC_B");
+            Assert.True((bool)operatorUser["RENVATECUserFactoryRestriction"]);
+            Assert.Equal("operator@example.com", (string)operatorUser["SPFEmailAddress"]);
+            Assert.Equal(new[] { "FAC_B" }, Of(operatorUser["RENVATECUserFactoryRels"], "RENVATECFactoryUID"));
+            var operatorBrowser = new Browser(app);
+            operatorBrowser.Login("operator", "operator");
+            Assert.Equal(new[] { "Factory B" }, Of(operatorBrowser.Get("GetFactories"), "Name"));
+            Assert.Empty(Restrict(false, "FAC_A")["RENVATECUserFactoryRels"]);
 
             // An unknown user is passed over.
             Assert.True((bool)browser.Get("SaveUserFactoryRestrict", ("userUID", "USR_X"), ("facotoriesJson", Json("FAC_A")))["IsSuccess"]);
