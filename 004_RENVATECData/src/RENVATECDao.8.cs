@@ -800,9 +800,8 @@ namespace RENVATEC.Data
             if (fileType != RENVATECFileType.None)
             {
                 // A role is only written for typed files; files of type None keep an empty role,
-                // which is what the lookups below treat as None. The lookups compare the role with
-                // the type's name, so the name is written.
-                fileResult.File.Interfaces["IMMSFile"].Properties["RENVATECFileFileRole"].SetValue(fileType.ToString());
+                // which is what the lookups below treat as None.
+                fileResult.File.Interfaces["IMMSFile"].Properties["RENVATECFileFileRole"].SetValue(RENVATECDataHelper.RENVATECFileRole[fileType]);
             }
 
             // The file object and its file-type relationship go into the container before the

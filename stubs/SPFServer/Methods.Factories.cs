@@ -67,12 +67,17 @@ namespace SPFServerStandIn
                 c.Exception(6953, "No machine '" + c.Text("MachineUID") + "' or factory '" + c.Text("NewFactoryUID") + "'.");
                 return;
             }
+            // The client applies the change: the old links as DeletedItems, the new one as NewItems.
+            var ch = new WfChanges();
             foreach (var rel in c.S.RelsOf(machine, "RENVATECFactoryMachines", false).Concat(c.S.RelsOf(machine, "RENVATECSubFactoryMachines", false)).ToList())
+            {
                 c.S.Remove(rel);
-            c.S.NewRel(target.ClassDef == "SPFPlant" ? "RENVATECFactoryMachines" : "RENVATECSubFactoryMachines", target, machine);
+                ch.Deleted.Add(rel);
+            }
+            ch.New.Add(c.S.NewRel(target.ClassDef == "SPFPlant" ? "RENVATECFactoryMachines" : "RENVATECSubFactoryMachines", target, machine));
             if (!string.IsNullOrEmpty(c.Text("NewMachineName"))) machine.Set("IObject", "Name", c.Text("NewMachineName"));
-            machine.Set("IObject", "LastUpdatedDate", Store.Now());
-            c.Container(new[] { machine });
+            ch.Touch(machine);
+            ch.Reply(c);
         }
 
         /// <summary>The files once composed into the program (their SPFFileComposition terminated) and not composed now.</summary>

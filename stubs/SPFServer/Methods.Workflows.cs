@@ -25,6 +25,7 @@ namespace SPFServerStandIn
             ["GetWorkflowForView"] = WorkflowOf,
             ["GetWorkflowForEdit"] = WorkflowOf,
             ["GetLatestWorkflowForView"] = WorkflowOf,
+            ["@GetLatestWorkflowForView"] = WorkflowOf,
             ["GetLatestWorkflowForEdit"] = WorkflowOf,
             ["GetWorkflowStepsForLoginUser"] = StepsForLoginUser,
             ["RENVATECGetWorkflowsReport"] = WorkflowsReport,

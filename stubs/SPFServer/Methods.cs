@@ -205,10 +205,10 @@ namespace SPFServerStandIn
             .SelectMany(r => c.S.RelsOf(r, null, true).Select(x => c.S.OtherEnd(x, true)).Concat(c.S.RelsOf(r, null, false).Select(x => c.S.OtherEnd(x, false))))
             .Where(o => o != null && o.ClassDef == "SPFMethod").Distinct());
 
-        static readonly Dictionary<string, string> TypeUIDs = new Dictionary<string, string>
+        internal static readonly Dictionary<string, string> TypeUIDs = new Dictionary<string, string>
         { ["string"] = "StringType", ["boolean"] = "BooleanType", ["spfdatetime"] = "DateTimeType", ["int"] = "IntegerType", ["double"] = "DoubleType", ["yesno"] = "YesNoType", ["url"] = "UrlType" };
 
-        /// <summary>Each interface's properties as found on the stored objects; types from the data file, else spfdatetime for names ending in "Date", else string.</summary>
+        /// <summary>Each interface's properties as found on the stored objects; types from the data file (an enum list's UID: an EnumListType scope), else spfdatetime for names ending in "Date", else string.</summary>
         static void GetScopedBysForIDefs(Ctx c)
         {
             var idefs = c.Add("IDefs");
@@ -223,7 +223,7 @@ namespace SPFServerStandIn
                     var sby = c.Add("SBy", null, e);
                     string type = c.S.PropertyTypes.TryGetValue(p, out var t) ? t : p.EndsWith("Date") ? "spfdatetime" : "string";
                     sby.SetAttribute("UID", p);
-                    sby.SetAttribute("TUID", TypeUIDs.TryGetValue(type, out var tuid) ? tuid : type);
+                    sby.SetAttribute("TUID", TypeUIDs.TryGetValue(type, out var tuid) ? tuid : c.S.IsEnumList(type) ? "EnumListType" : type);
                     sby.SetAttribute("DAs", p);
                     sby.SetAttribute("SUID", type);
                     sby.SetAttribute("IUID", idef);
@@ -429,6 +429,8 @@ namespace SPFServerStandIn
             var created = c.Add("CreatedItems", null, success);
             var updated = c.Add("UpdatedItems", null, success);
             var processed = c.Add("ProcessedInstructions", null, success);
+            var sent = new List<SpfObject>();
+            var ends = new List<SpfObject>();
             foreach (var e in items)
             {
                 var obj = existing(e);
@@ -439,9 +441,19 @@ namespace SPFServerStandIn
                     obj.Merge(e, true);
                     obj.Set("IObject", "LastUpdatedDate", Store.Now());
                     updated.AppendChild(c.S.ToXml(c.Doc, obj));
+                    sent.Add(obj);
                 }
-                else created.AppendChild(c.S.ToXml(c.Doc, Create(c.S, e)));
+                else
+                {
+                    sent.Add(obj = Create(c.S, e));
+                    created.AppendChild(c.S.ToXml(c.Doc, obj));
+                    if (obj.IsRel) ends.AddRange(new[] { "UID1", "UID2" }.Select(u => c.S.ByUID(obj.Get("IRel", u))));
+                }
             }
+            // The ends of the new relationships go back to be refreshed, so that the client
+            // holds both ends when it links a new relationship to them.
+            var refresh = ends.Where(o => o != null && !sent.Contains(o)).Distinct().ToList();
+            if (refresh.Count > 0) c.Container(refresh, "RefreshItems");
         }
 
         static SpfObject Create(Store s, XmlElement e)

@@ -233,9 +233,31 @@ namespace SPFServerStandIn
             foreach (var iface in obj.Ifaces)
             {
                 var i = (XmlElement)e.AppendChild(doc.CreateElement(iface.Key));
-                foreach (var p in iface.Value) i.SetAttribute(p.Key, p.Value);
+                foreach (var p in iface.Value)
+                {
+                    i.SetAttribute(p.Key, p.Value);
+                    // An enum value (an entry's UID) comes with a value record that gives the entry's name.
+                    string name = EnumEntryName(p.Key, p.Value);
+                    if (name == null) continue;
+                    var v = (XmlElement)i.AppendChild(doc.CreateElement(p.Key)).AppendChild(doc.CreateElement("V"));
+                    v.SetAttribute("DisplayName", name);
+                    v.SetAttribute("CreationDate", obj.Get("IObject", "CreationDate") ?? Now());
+                    v.SetAttribute("CreationUser", "");
+                }
             }
             return e;
+        }
+
+        /// <summary>Whether a property type (PropertyTypes) is an enum list: an IEnumListType object of that UID.</summary>
+        public bool IsEnumList(string type) => !Methods.TypeUIDs.ContainsKey(type) && ByUID(type)?.Ifaces.ContainsKey("IEnumListType") == true;
+
+        /// <summary>The name of the entry of the property's enum list (+Contains) whose UID is the value, else null.</summary>
+        public string EnumEntryName(string prop, string value)
+        {
+            if (string.IsNullOrEmpty(value) || !PropertyTypes.TryGetValue(prop, out var type) || !IsEnumList(type)) return null;
+            var entries = new List<SpfObject>();
+            Expand(new[] { ByUID(type) }, "+Contains", entries, new List<SpfObject>());
+            return entries.FirstOrDefault(o => o.UID == value)?.Name;
         }
 
         /// <summary>Compresses bytes into 011's compressed file format, through 011's own FileUtilities.</summary>

@@ -50,6 +50,11 @@ namespace RENVATECWeb.Tests
             Assert.Equal(new[] { "CMM-B1", "Gauge-B" }, Of(browser.Get("GetMachinesInFactoryTree", ("factoryUid", "FAC_B")), "Name"));
             Assert.True((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_3"), ("factoryUid", "SUB_A1"), ("newMachineName", "Gauge-01"))["IsSuccess"]);
             Assert.Equal(new[] { "MAC_2", "MAC_3" }, Of(browser.Get("GetMachinesInFactoryTree", ("factoryUid", "FAC_A"))).Where(m => m == "MAC_2" || m == "MAC_3"));
+            // The session that moved a machine reads its new place at once.
+            Assert.True((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_4"), ("factoryUid", "SUB_A1"), ("newMachineName", "CMM-03"))["IsSuccess"]);
+            Assert.Equal(new[] { "SUB_A1" }, Of(browser.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_4"))));
+            Assert.True((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_4"), ("factoryUid", "SUB_A1a"), ("newMachineName", "CMM-03"))["IsSuccess"]);
+            Assert.Equal(new[] { "SUB_A1", "SUB_A1a" }, Of(browser.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_4"))));
             Assert.False((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_X"), ("factoryUid", "FAC_A"), ("newMachineName", "x"))["IsSuccess"]);
 
             Assert.Equal(new[] { "", "CMM", "Gauge" }, browser.Get("GetMachineCategories").ToObject<string[]>());
@@ -105,6 +110,16 @@ namespace RENVATECWeb.Tests
             Assert.Equal(new[] { "FAC_A", "FAC_B" }, Of(browser.Get("GetProgramData", ("programUidOrName", "PRG_1"), ("programVersion", ""))["RENVATECFactoryProgramRels"], "RENVATECFactoryUID"));
             Assert.True((bool)SetFactories("[]", "FAC_A")["IsSuccess"]);
             Assert.Equal(new[] { "FAC_A" }, Of(browser.Get("GetProgramData", ("programUidOrName", "PRG_1"), ("programVersion", ""))["RENVATECFactoryProgramRels"], "RENVATECFactoryUID"));
+
+            // An uploaded file attached to a program (its role written as the role's id) is found by its role.
+            var form = new System.Net.Http.MultipartFormDataContent { { new System.Net.Http.StringContent("G1 X5"), "Filedata", "extra.prg" } };
+            string path = (string)JObject.Parse(Browser.Text(browser.Send("HotTowel/Upload", form)))["path"];
+            JToken SetFiles(JArray list) => browser.Get("SetProgramData", ("programUID", "PRG_2"), ("programsFilesJson", list.ToString()), ("restoreFilesJson", "[]"), ("facotoriesJson", Factories("FAC_A", "FAC_B")));
+            var shaft = new JObject { ["FileName"] = "shaft.prg", ["IsNew"] = false };
+            Assert.True((bool)SetFiles(new JArray(shaft, new JObject { ["FileName"] = "extra.prg", ["IsNew"] = true, ["FilePathOnRENVATECServer"] = path }))["IsSuccess"]);
+            Assert.Equal(new[] { "extra.prg", "shaft.prg" }, Of(browser.Get("GetProgramData", ("programUidOrName", "PRG_2"), ("programVersion", ""))["RENVATECFiles"], "FileName"));
+            Assert.True((bool)SetFiles(new JArray(shaft))["IsSuccess"]);
+            Assert.Equal(new[] { "shaft.prg" }, Of(browser.Get("GetProgramData", ("programUidOrName", "PRG_2"), ("programVersion", ""))["RENVATECFiles"], "FileName"));
         }
 
         [Fact]

@@ -135,11 +135,11 @@ namespace RENVATEC.Data.SPFHelper
         {
             string strRequsetType = "GetWorkflowForView";
 
-            // Workflow items use a different request name to fetch their latest workflow. Other
-            // objects, such as a workflow itself, use the plain request.
+            // Workflow items use a different request name, prefixed with '@', to fetch their
+            // latest workflow. Other objects, such as a workflow itself, use the plain request.
             if (pobjWFIObject.Interfaces.Contains("ISPFWorkflowItem"))
             {
-                strRequsetType = "GetLatestWorkflowForView";
+                strRequsetType = "@GetLatestWorkflowForView";
             }
 
             ServerRequest objServerRequest = new ServerRequest(pobjWFIObject.SPFSession, strRequsetType);

@@ -703,13 +703,13 @@ Namespace Schema.Interface
             'are out of date..
             If Me.ClassDefinitionUID = "Rel" Then
                 ' Invalidating a relationship detaches it from its ends' cached collections and
-                ' removes the "-" entry for its definition from each end's expanded list.
+                ' removes its definition's entry from each end's expanded list ("+" at End 1, "-" at End 2).
                 Dim pobjRelInterface As IRel
                 pobjRelInterface = CType(Me.Interfaces.Item("IRel"), IRel)
                 If Not pobjRelInterface.GetEnd1() Is Nothing Then
                     Dim pobjEnd1 As IObject = pobjRelInterface.GetEnd1()
                     pobjEnd1.GetEnd1Relationships().Remove(pobjRelInterface)
-                    pobjEnd1.ExpandedPathDefs.Remove("-" & pobjRelInterface.DefUID)
+                    pobjEnd1.ExpandedPathDefs.Remove("+" & pobjRelInterface.DefUID)
                 End If
                 If Not pobjRelInterface.GetEnd2() Is Nothing Then
                     Dim pobjEnd2 As IObject = pobjRelInterface.GetEnd2()

@@ -107,9 +107,10 @@ Namespace Schema.Model
         ''' </summary>
         Public Function ToDisplayString() As String
             If mstrValue Is Nothing Then Return Nothing
+            ' A value record's display name (an enum entry's) is shown whether or not the scope is known here.
+            If Not String.IsNullOrEmpty(mstrEnumDisplayName) Then Return mstrEnumDisplayName
             Select Case ScopedBy
                 Case ScopedByTypes.Enum
-                    If Not String.IsNullOrEmpty(mstrEnumDisplayName) Then Return mstrEnumDisplayName
                     If mstrValue.IndexOf(":"c) > -1 Then Return mstrValue.Substring(mstrValue.IndexOf(":"c) + 1)
                 Case ScopedByTypes.Date
                     If mstrValue <> "" Then Return ToDate.ToDateTimeDisplayString
