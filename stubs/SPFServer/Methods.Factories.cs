@@ -13,8 +13,8 @@ namespace SPFServerStandIn
         static readonly Dictionary<string, Action<Ctx>> FactoryHandlers = new Dictionary<string, Action<Ctx>>(StringComparer.OrdinalIgnoreCase)
         {
             ["RENVATECGetAllMachinesInFactoryTrees"] = AllMachinesInFactoryTrees,
-            // Sets the default query and create configuration with the roles: this stand-in keeps no defaults.
-            ["LoadConfigRoleSelectionData"] = c => { },
+            // Sets the user's default query and create configuration (the roles sent with them are not kept).
+            ["LoadConfigRoleSelectionData"] = c => c.S.DefaultConfigs[c.User.OBID] = (c.Text("QueryConfigs/Object/@OBID"), c.Text("CreateConfig/Object/@OBID")),
             ["RENVATECMoveMachine"] = MoveMachine,
             ["RENVATECFactoryGetRoutines"] = c => c.Container(c.S.ByUID(c.Text("FactoryUID")) is SpfObject f ? Related(c.S, f, "RENVATECFactoryPrograms", true) : new List<SpfObject>()),
             ["RENVATECRoutineGetTerminatedFiles"] = c => c.Container(TerminatedFiles(c.S, c.S.ByUID(c.Text("ProgramUID")))),

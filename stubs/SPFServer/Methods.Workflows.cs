@@ -1,7 +1,7 @@
 // Stand-in for the SPF server: the RENVATEC server methods for workflows, computed from the store.
 // A template (ISPFWorkflowTemplate) is offered for the interfaces related to it by
 // SPFInterfaceDefWorkflowTemplate. Attaching it to an item copies it into a running workflow
-// (ISPFObjectWorkflow: SPFWorkflowStatus WF-A, or WF-C when completed; SPFWorkflowOnHoldInd)
+// (ISPFObjectWorkflow: SPFWorkflowStatus WF-A, or WF-C when completed, which ends it; SPFWorkflowOnHoldInd)
 // related to the item by SPFItemWorkflow: its steps (ISPFObjectWorkflowStep: SPFStepStatus NR
 // not ready, RS ready, CO completed, RJ rejected), their routes, recipients and checklists.
 // Step actions check that the workflow runs, the step is ready, the caller is a recipient (or
@@ -343,7 +343,8 @@ namespace SPFServerStandIn
         {
             bool completed = c.Text("WorkflowName") != null;
             string from = c.Text("CompletedStartDate") ?? "", to = c.Text("CompletedEndDate") ?? Store.EndOfTime;
-            var workflows = c.S.Live.Where(o => o.Ifaces.ContainsKey("ISPFObjectWorkflow") && Running(o) != completed);
+            // A completed workflow ends (is terminated) when it completes.
+            var workflows = (completed ? c.S.All : c.S.Live).Where(o => o.Ifaces.ContainsKey("ISPFObjectWorkflow") && Running(o) != completed);
             if (completed)
                 workflows = workflows.Where(w => Store.Matches(w.Name, c.Text("WorkflowName"), c.CaseSensitive) &&
                     string.CompareOrdinal(w.Get("ISPFObjectWorkflow", "SPFWorkflowCompletedDate") ?? "", from) >= 0 &&
@@ -409,6 +410,7 @@ namespace SPFServerStandIn
                         {
                             workflow.Set("ISPFObjectWorkflow", "SPFWorkflowStatus", "WF-C");
                             workflow.Set("ISPFObjectWorkflow", "SPFWorkflowCompletedDate", Store.Now());
+                            workflow.Set("IObject", "TerminationDate", workflow.Get("ISPFObjectWorkflow", "SPFWorkflowCompletedDate"));
                             ch.Touch(workflow);
                             foreach (var item in Related(c.S, workflow, "SPFItemWorkflow", false)) SetActiveCount(ch, item, -1);
                         }

@@ -167,9 +167,25 @@ namespace SPFServerStandIn
             c.S.Sessions[session] = user.OBID;
             c.Add("SessionID", session);
             c.Container(new[] { user });
-            c.Add("ConfigurationQuery", null, c.Add("QueryConfigs")).SetAttribute("IncludeHigherConfiguration", "True");
-            c.Add("ConfigurationCreate");
+            // The user's default configuration, its item as the one level of each.
+            c.S.DefaultConfigs.TryGetValue(user.OBID, out var config);
+            var query = c.Add("ConfigurationQuery", null, c.Add("QueryConfigs"));
+            query.SetAttribute("IncludeHigherConfiguration", "True");
+            ConfigLevel(c, query, c.S.Find(config.Query));
+            ConfigLevel(c, c.Add("ConfigurationCreate"), c.S.Find(config.Create));
             c.Container(RolesOf(c.S, user), "Roles");
+        }
+
+        /// <summary>A configuration's level for an item, as 010's SPFConfigurationLevel reads it.</summary>
+        static void ConfigLevel(Ctx c, XmlElement configuration, SpfObject item)
+        {
+            if (item == null) return;
+            var level = c.Add("Level", null, configuration);
+            level.SetAttribute("DomainUID", item.Get("IObject", "DomainUID"));
+            level.SetAttribute("UID", item.UID);
+            level.SetAttribute("OBID", item.OBID);
+            level.SetAttribute("ClassDefinitionUID", item.ClassDef);
+            level.SetAttribute("Name", item.Name);
         }
 
         /// <summary>

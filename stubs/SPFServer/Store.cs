@@ -61,6 +61,8 @@ namespace SPFServerStandIn
         public readonly Dictionary<string, byte[]> Uploads = new Dictionary<string, byte[]>(StringComparer.OrdinalIgnoreCase);
         public readonly Dictionary<string, string> Sessions = new Dictionary<string, string>();
         public readonly Dictionary<string, string> ResetCodes = new Dictionary<string, string>();
+        /// <summary>Each user's default configuration (LoadConfigRoleSelectionData): the OBIDs of its query and create items.</summary>
+        public readonly Dictionary<string, (string Query, string Create)> DefaultConfigs = new Dictionary<string, (string Query, string Create)>();
         public string DefaultDomain = "RENVATECCore";
         int mintNextOBID;
 

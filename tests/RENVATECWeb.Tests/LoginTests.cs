@@ -26,8 +26,15 @@ namespace RENVATECWeb.Tests
             string[] captcha = browser.Get("GetValidateCode").ToObject<string[]>();
             Assert.StartsWith("data:image/png;base64,iVBOR", captcha[0]);
             Assert.Equal(5, captcha[1].Length);
-            Assert.Equal("admin", (string)browser.Login()["SPFLoginName"]);
+            JToken admin = browser.Login();
+            Assert.Equal("admin", (string)admin["SPFLoginName"]);
             Assert.True((bool)browser.Get("GetSessionState"));
+            // The roles' client methods give the permissions: the administrator all 32, a viewer only the views.
+            Assert.Equal(32, admin["Permissions"].Count());
+            Assert.True((bool)admin["CanFactoryCreate"]);
+            JToken viewer = new Browser(app).Login("operator", "operator");
+            Assert.Equal(9, viewer["Permissions"].Count());
+            Assert.Equal(new[] { false, true }, new[] { (bool)viewer["CanFactoryCreate"], (bool)viewer["CanFactoryView"] });
             Assert.Equal(new[] { "True", Resources.Controller_Logout }, browser.Get("Logout").ToObject<string[]>());
             Assert.Equal(HttpStatusCode.Unauthorized, browser.Send("api/Breeze/GetSessionState").StatusCode);
         }

@@ -50,8 +50,8 @@ namespace RENVATECWeb.Tests
             // CMM-02: 4 hours logged in of 24 a day (two days), 1.5 hours running.
             JToken rate = browser.Get("CreateMachineUsingRateChartData", ("machinesJson", Machines), From, To, ("workTime", "str24Hours"));
             JToken cmm2 = rate.Single(r => (string)r["Name"] == "CMM-02");
-            Assert.Equal(16.67, (double)cmm2["Data"], 2);
-            Assert.Equal(6.25, (double)cmm2["Data2"], 2);
+            Assert.Equal(8.33, (double)cmm2["Data"], 2);
+            Assert.Equal(3.12, (double)cmm2["Data2"], 2);
             Assert.Equal(2, browser.Get("CreateMachineUsingEffectiveChartData", ("machinesJson", Machines), From, To, ("workTime", "str24Hours")).Count());
             Assert.Equal(2, browser.Get("CreateMachinesOeeData", ("machinesJson", Machines), From, To).Count());
             JToken users = browser.Get("CreateUserRateChartData", ("usersJson", Users), From, To, ("workTimeUnit", "Hours"));
@@ -112,7 +112,9 @@ namespace RENVATECWeb.Tests
             Assert.Contains("<td>Housing check</td>", usage);
             Assert.Contains("calibration.txt", Browser.Text(browser.Send("api/Breeze/CreateMachineCalibrationResultsExcel?machineUID=MAC_1&startDate=2024-03-01T00:00:00Z&endDate=2024-03-10T00:00:00Z")));
             Assert.Contains("Edit program Housing check", Browser.Text(browser.Send("api/Breeze/LogDataToExcel?usersJson=" + System.Uri.EscapeDataString(Users) + "&startDate=2024-03-04T00:00:00Z&endDate=2024-03-06T00:00:00Z&keyword=")));
-            Assert.Contains("<table", Browser.Text(browser.Send("api/Breeze/CreateCompletedWorkflowsExcel?workflowName=*&startDate=2020-01-01&endDate=2030-01-01")));
+            // The completed workflow runs from its creation to its end (UTC, as the start date's offset says).
+            Assert.Contains("<td>Release</td><td>Review and release</td><td>admin</td><td>Product revision</td><td>Housing assembly A</td><td>2024-11-18 08:00</td><td>2024-11-20 10:00</td>",
+                Browser.Text(browser.Send("api/Breeze/CreateCompletedWorkflowsExcel?workflowName=*&startDate=2020-01-01T00:00:00%2B00:00&endDate=2030-01-01T00:00:00%2B00:00")));
             Assert.Equal("Report SN001: 12 dimensions in tolerance\n", Browser.Text(browser.Send("api/Breeze/GetFileUrl?modelUid=RPT_1&isReport=true")));
             Assert.Equal("Calibration result: passed\n", Browser.Text(browser.Send("api/Breeze/GetFileUrl?modelUid=CLR_1&isReport=false")));
         }
