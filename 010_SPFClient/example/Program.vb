@@ -52,9 +52,15 @@ Module Program
                     Sub(objEdit)
                         Console.WriteLine("  ServerForm '{0}': {1}/{2}, SSL {3}; SSL cleared", objEdit.Text, objEdit.WebHost, objEdit.WebDirectory, objEdit.SSL)
                         objEdit.SSL = False
-                        WhenShown(Of Form)(Sub(objMessage) Press(objMessage, "OK"))
+                        ' Validate shows a message only when the server answers; Mono's message box keeps its text in msgbox_text.
+                        Dim strShown As String = "none, the server was not validated"
+                        WhenShown(Of Form)(
+                            Sub(objMessage)
+                                strShown = CStr(objMessage.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(objMessage))
+                                Press(objMessage, "OK")
+                            End Sub)
                         Press(objEdit, "cmdValidate")
-                        Console.WriteLine("  MessageDialog after Validate: " & SPF.Client.Resources.SPFResources.GetString(SPF.Client.Resources.ArgusMessages.SPF_Common__ConnectionSuccessfulMessage))
+                        Console.WriteLine("  MessageDialog after Validate: " & strShown)
                         Press(objEdit, "cmdOK")
                     End Sub)
                 Press(objLogOn, "cmdEdit")

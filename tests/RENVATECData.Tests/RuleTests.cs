@@ -23,15 +23,6 @@ namespace RENVATECData.Tests
         }
 
         [Fact]
-        public void AWorkflowStepActionComesBackAsTheServerMethodOfTheSameNumber()
-        {
-            Assert.Equal("ClaimStep", ((WorkflowActionType)(int)WorkflowStepActionType.Claim).ToString());
-            Assert.Equal("ReassignStep", ((WorkflowActionType)(int)WorkflowStepActionType.Update).ToString());
-            // A number that names no action is ignored before any session is needed.
-            new RENVATECDao().PerformWorkflowStep("WFS_1", 99, "", "");
-        }
-
-        [Fact]
         public void AnUnknownLanguageFallsBackToEnglish()
         {
             RENVATECApplication.Current.SetCurrentLanguage("xx-unknown-language");

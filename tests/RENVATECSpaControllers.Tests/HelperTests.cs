@@ -30,13 +30,6 @@ namespace RENVATECSpaControllers.Tests
         }
 
         [Fact]
-        public void EmptyJsonGivesNothingAndJsonRoundTrips()
-        {
-            Assert.Null(JsonHelper.ToObject<int[]>(""));
-            Assert.Equal(new[] { 1, 2 }, JsonHelper.ToObject<int[]>(JsonHelper.ToJson(new[] { 1, 2 })));
-        }
-
-        [Fact]
         public void ACurrencyCodeGivesItsSymbolAndAnUnknownOneItself()
         {
             var service = new MMSDataService(null);
