@@ -463,7 +463,7 @@ namespace SPFServerStandIn
                 {
                     sent.Add(obj = Create(c.S, e));
                     created.AppendChild(c.S.ToXml(c.Doc, obj));
-                    if (obj.IsRel) ends.AddRange(new[] { "UID1", "UID2" }.Select(u => c.S.ByUID(obj.Get("IRel", u))));
+                    if (obj.IsRel) ends.AddRange(new[] { c.S.OtherEnd(obj, false), c.S.OtherEnd(obj, true) });
                 }
             }
             // The ends of the new relationships go back to be refreshed, so that the client

@@ -112,8 +112,7 @@ namespace RENVATECWeb.Tests
             Assert.Equal(new[] { "FAC_A" }, Of(browser.Get("GetProgramData", ("programUidOrName", "PRG_1"), ("programVersion", ""))["RENVATECFactoryProgramRels"], "RENVATECFactoryUID"));
 
             // An uploaded file attached to a program (its role written as the role's id) is found by its role.
-            var form = new System.Net.Http.MultipartFormDataContent { { new System.Net.Http.StringContent("G1 X5"), "Filedata", "extra.prg" } };
-            string path = (string)JObject.Parse(Browser.Text(browser.Send("HotTowel/Upload", form)))["path"];
+            string path = (string)SaveAndUploadTests.Upload(browser, "Upload", "Filedata", "extra.prg")["path"];
             JToken SetFiles(JArray list) => browser.Get("SetProgramData", ("programUID", "PRG_2"), ("programsFilesJson", list.ToString()), ("restoreFilesJson", "[]"), ("facotoriesJson", Factories("FAC_A", "FAC_B")));
             var shaft = new JObject { ["FileName"] = "shaft.prg", ["IsNew"] = false };
             Assert.True((bool)SetFiles(new JArray(shaft, new JObject { ["FileName"] = "extra.prg", ["IsNew"] = true, ["FilePathOnRENVATECServer"] = path }))["IsSuccess"]);

@@ -51,7 +51,7 @@ namespace RENVATECWeb.Tests
             Assert.Equal(Resources.Client_SaveFailure, (string)JObject.Parse(error.Message.Substring(4))["ExceptionMessage"]);
         }
 
-        private static JObject Upload(Browser browser, string action, string field, string fileName = "part.dfq")
+        internal static JObject Upload(Browser browser, string action, string field, string fileName = "part.dfq")
         {
             var form = new MultipartFormDataContent();
             if (field != null)
