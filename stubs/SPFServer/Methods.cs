@@ -139,6 +139,8 @@ namespace SPFServerStandIn
             if (!Handlers.TryGetValue(c.Method, out var handler))
                 throw new SpfFault(6101, "The server has no method '" + c.Method + "'.");
             c.SessionID = c.Text("SessionInfo/SessionID");
+            store.EffectivityDate = c.Text("SessionInfo/ApplyEffectivity") == "True" && !string.IsNullOrEmpty(c.Text("SessionInfo/EffectivityDate"))
+                ? c.Text("SessionInfo/EffectivityDate") : null;
             if (c.SessionID != null && store.Sessions.TryGetValue(c.SessionID, out var userOBID)) c.User = store.Find(userOBID);
             if (c.User == null && !Open.Contains(c.Method))
                 throw new SpfFault(6102, "Invalid or expired session; log in again.");
@@ -358,9 +360,12 @@ namespace SPFServerStandIn
                 c.Container(objects.SelectNodes("Object").Cast<XmlElement>().Select(e => c.S.Find(e.GetAttribute("OBID"))).Where(o => o != null));
         }
 
+        /// <summary>The live object of the UID in the domain; where none lives, the one of that UID that ended last.</summary>
         static void GetObjByUIDAndDomain(Ctx c)
         {
-            var hits = c.S.Live.Where(o => o.UID == c.Text("Criteria") && o.Get("IObject", "DomainUID") == c.Text("Domain")).ToList();
+            var all = c.S.All.Where(o => o.UID == c.Text("Criteria") && o.Get("IObject", "DomainUID") == c.Text("Domain")).ToList();
+            var hits = all.Where(o => !c.S.Ended(o)).ToList();
+            if (hits.Count == 0) hits = all.OrderByDescending(o => o.Get("IObject", "TerminationDate")).Take(1).ToList();
             if (hits.Count == 0) c.Exception(6953, "No object with UID '" + c.Text("Criteria") + "' in domain '" + c.Text("Domain") + "'.");
             c.Container(hits);
         }

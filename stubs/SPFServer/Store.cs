@@ -185,11 +185,21 @@ namespace SPFServerStandIn
         }
 
         public SpfObject ByUID(string uid) =>
-            uid == null ? null : All.FirstOrDefault(o => o.UID == uid && !o.Terminated);
+            uid == null ? null : All.FirstOrDefault(o => o.UID == uid && !Ended(o));
 
         public SpfObject Find(string obid) => obid != null && ByOBID.TryGetValue(obid, out var o) ? o : null;
 
-        public IEnumerable<SpfObject> Live => All.Where(o => !o.Terminated);
+        public IEnumerable<SpfObject> Live => All.Where(o => !Ended(o));
+
+        /// <summary>
+        /// The date the request reads as of (its session's EffectivityDate when ApplyEffectivity is
+        /// set), else null for now. The store keeps no history of values or of when seeded objects
+        /// began, so as of a date only the objects ended before it are left out.
+        /// </summary>
+        public string EffectivityDate;
+
+        public bool Ended(SpfObject o) => EffectivityDate == null ? o.Terminated
+            : string.CompareOrdinal(o.Get("IObject", "TerminationDate") ?? EndOfTime, EffectivityDate) < 0;
 
         /// <summary>The live relationships of a definition at one end of an object (End1 when plus is true).</summary>
         public IEnumerable<SpfObject> RelsOf(SpfObject obj, string defUID, bool plus) =>

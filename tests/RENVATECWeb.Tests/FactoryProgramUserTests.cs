@@ -134,6 +134,7 @@ namespace RENVATECWeb.Tests
             string roles = Of(browser.Get("GetRENVATECRoles"), "Name").Aggregate((a, b) => a + "," + b);
             Assert.Equal("RENVATECAdministrator,RENVATECAuthoringRole,RENVATECViewerRole", roles);
             Assert.Equal(new[] { "ROLE_Viewer" }, Of(browser.Get("GetUserRENVATECRoles", ("userUid", "USR_operator"))));
+            Assert.Empty(browser.Get("GetUserRENVATECRoles", ("userUid", "")));
 
             // Roles written and read back, then put back.
             string Json(params string[] uids) => new JArray(uids.Select(u => new JObject { ["UID"] = u })).ToString();

@@ -112,6 +112,8 @@ namespace RENVATECWeb.Tests
             Assert.Contains("<td>Housing check</td>", usage);
             Assert.Contains("calibration.txt", Browser.Text(browser.Send("api/Breeze/CreateMachineCalibrationResultsExcel?machineUID=MAC_1&startDate=2024-03-01T00:00:00Z&endDate=2024-03-10T00:00:00Z")));
             Assert.Contains("Edit program Housing check", Browser.Text(browser.Send("api/Breeze/LogDataToExcel?usersJson=" + System.Uri.EscapeDataString(Users) + "&startDate=2024-03-04T00:00:00Z&endDate=2024-03-06T00:00:00Z&keyword=")));
+            // The completed workflow's steps, as they stood when it ended, read in a session that has not listed it.
+            Assert.Equal(new[] { "Review" }, browser.Get("GetWorkflowSteps", ("workflowUid", "WF_HousingA_Release"), ("isCompletedWorkflow", true), ("isAllowEdit", false)).Select(s => (string)s["Name"]));
             // The completed workflow runs from its creation to its end (UTC, as the start date's offset says).
             Assert.Contains("<td>Release</td><td>Review and release</td><td>admin</td><td>Product revision</td><td>Housing assembly A</td><td>2024-11-18 08:00</td><td>2024-11-20 10:00</td>",
                 Browser.Text(browser.Send("api/Breeze/CreateCompletedWorkflowsExcel?workflowName=*&startDate=2020-01-01T00:00:00%2B00:00&endDate=2030-01-01T00:00:00%2B00:00")));

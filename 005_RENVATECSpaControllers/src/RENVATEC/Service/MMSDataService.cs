@@ -166,14 +166,14 @@ namespace RENVATEC.Service
         public IList<RENVATECRole> GetRENVATECRoles() => dao.GetRENVATECRoles();
 
         /// <summary>
-        /// The user's roles that are RENVATEC roles; null for an empty user UID.
+        /// The user's roles that are RENVATEC roles; none for an empty user UID.
         /// </summary>
         public IList<RENVATECRole> GetUserRENVATECRoles(string userUid)
         {
             IList<RENVATECRole> userRoles = dao.GetUserRoles(userUid);
             if (userRoles == null)
             {
-                return null;
+                return new List<RENVATECRole>();
             }
             var renvatecRoles = new HashSet<string>(dao.GetRENVATECRoles().Select(r => r.UID));
             return userRoles.Where(r => renvatecRoles.Contains(r.UID)).ToList();
