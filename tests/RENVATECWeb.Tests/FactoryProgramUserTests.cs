@@ -50,11 +50,17 @@ namespace RENVATECWeb.Tests
             Assert.Equal(new[] { "CMM-B1", "Gauge-B" }, Of(browser.Get("GetMachinesInFactoryTree", ("factoryUid", "FAC_B")), "Name"));
             Assert.True((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_3"), ("factoryUid", "SUB_A1"), ("newMachineName", "Gauge-01"))["IsSuccess"]);
             Assert.Equal(new[] { "MAC_2", "MAC_3" }, Of(browser.Get("GetMachinesInFactoryTree", ("factoryUid", "FAC_A"))).Where(m => m == "MAC_2" || m == "MAC_3"));
-            // The session that moved a machine reads its new place at once.
-            Assert.True((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_4"), ("factoryUid", "SUB_A1"), ("newMachineName", "CMM-03"))["IsSuccess"]);
-            Assert.Equal(new[] { "SUB_A1" }, Of(browser.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_4"))));
-            Assert.True((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_4"), ("factoryUid", "SUB_A1a"), ("newMachineName", "CMM-03"))["IsSuccess"]);
-            Assert.Equal(new[] { "SUB_A1", "SUB_A1a" }, Of(browser.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_4"))));
+            // A new session that moved a machine reads its new place at once, under a sub-factory
+            // that its session may have read and let go, in each of three sessions.
+            for (int round = 0; round < 3; round++)
+            {
+                var mover = Open();
+                Assert.Equal(new[] { "SUB_A1" }, Of(mover.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_3"))));
+                Assert.True((bool)mover.Get("RelocateMachineToFactory", ("machineUid", "MAC_3"), ("factoryUid", "SUB_A1a"), ("newMachineName", ""))["IsSuccess"]);
+                Assert.Equal(new[] { "SUB_A1", "SUB_A1a" }, Of(mover.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_3"))));
+                Assert.True((bool)mover.Get("RelocateMachineToFactory", ("machineUid", "MAC_3"), ("factoryUid", "SUB_A1"), ("newMachineName", ""))["IsSuccess"]);
+                Assert.Equal(new[] { "SUB_A1" }, Of(mover.Get("GetSubFactoryTreeByMachine", ("machineUid", "MAC_3"))));
+            }
             Assert.False((bool)browser.Get("RelocateMachineToFactory", ("machineUid", "MAC_X"), ("factoryUid", "FAC_A"), ("newMachineName", "x"))["IsSuccess"]);
 
             Assert.Equal(new[] { "", "CMM", "Gauge" }, browser.Get("GetMachineCategories").ToObject<string[]>());
