@@ -53,10 +53,7 @@ namespace SPFServerStandIn
             public void Reply(Ctx c)
             {
                 if (New.Count > 0) c.Container(New, "NewItems");
-                // The ends of the new relationships go back to be refreshed too, so that the client
-                // holds both ends when it links a new relationship to them.
-                var refresh = Updated.Concat(New.Where(o => o.IsRel).SelectMany(r => new[] { c.S.OtherEnd(r, false), c.S.OtherEnd(r, true) }))
-                    .Where(o => o != null && !New.Contains(o) && !Deleted.Contains(o)).Distinct().ToList();
+                var refresh = Updated.Concat(EndsOfNew(c.S, New)).Except(New).Except(Deleted).ToList();
                 if (refresh.Count > 0) c.Container(refresh, "RefreshItems");
                 if (Deleted.Count > 0) c.Container(Deleted, "DeletedItems");
             }

@@ -451,7 +451,7 @@ namespace SPFServerStandIn
             var updated = c.Add("UpdatedItems", null, success);
             var processed = c.Add("ProcessedInstructions", null, success);
             var sent = new List<SpfObject>();
-            var ends = new List<SpfObject>();
+            var made = new List<SpfObject>();
             foreach (var e in items)
             {
                 var obj = existing(e);
@@ -467,15 +467,20 @@ namespace SPFServerStandIn
                 else
                 {
                     sent.Add(obj = Create(c.S, e));
+                    made.Add(obj);
                     created.AppendChild(c.S.ToXml(c.Doc, obj));
-                    if (obj.IsRel) ends.AddRange(new[] { c.S.OtherEnd(obj, false), c.S.OtherEnd(obj, true) });
                 }
             }
-            // The ends of the new relationships go back to be refreshed, so that the client
-            // holds both ends when it links a new relationship to them.
-            var refresh = ends.Where(o => o != null && !sent.Contains(o)).Distinct().ToList();
+            var refresh = EndsOfNew(c.S, made).Except(sent).ToList();
             if (refresh.Count > 0) c.Container(refresh, "RefreshItems");
         }
+
+        /// <summary>
+        /// The ends of the new relationships among the objects. They go back to be refreshed, so
+        /// that the client holds both ends when it links a new relationship to them.
+        /// </summary>
+        static IEnumerable<SpfObject> EndsOfNew(Store s, IEnumerable<SpfObject> created) =>
+            created.Where(o => o.IsRel).SelectMany(r => new[] { s.OtherEnd(r, false), s.OtherEnd(r, true) }).Where(o => o != null);
 
         static SpfObject Create(Store s, XmlElement e)
         {
