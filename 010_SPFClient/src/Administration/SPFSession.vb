@@ -214,6 +214,9 @@ Namespace Administration
             ' Set up the current user.
             CurrentUserOBID = pdomUserXml.SelectSingleNode("/Reply/Container/*/ISPFLoginUser/parent::*/IObject/@OBID").Value
             mobjUser = CType(Me.MasterCollection(CurrentUserOBID).Interfaces("ISPFLoginUser"), ISPFLoginUser)
+            ' The master collection holds the user's object only weakly; the container keeps it alive
+            ' until mobjUser holds it.
+            GC.KeepAlive(oContainer)
 
             ' Create an object configuration object.
             mobjMultiConfigQuery = New SPFConfigurationCollection(Me, CType(pdomUserXml.SelectSingleNode("/Reply/QueryConfigs"), Xml.XmlElement))
