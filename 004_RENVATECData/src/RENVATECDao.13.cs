@@ -437,6 +437,10 @@ namespace RENVATEC.Data
             foreach (RENVATECLoginKindRecord loginRecord in loginKindRecords)
             {
                 IList<RENVATECInService> services = GetServices(loginRecord);
+                if (services == null)
+                {
+                    continue;
+                }
                 foreach (RENVATECInService service in services)
                 {
                     // This repeats the filter above, so only periods with both times set add to
