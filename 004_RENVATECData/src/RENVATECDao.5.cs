@@ -515,7 +515,11 @@ namespace RENVATEC.Data
                 // DeleteModel is given "Terminated", and the in-memory removal runs afterward.
                 DeleteModel(machine, "Terminated");
 
-                if (!string.IsNullOrEmpty(machine.RENVATECFactoryUID) && machine.RENVATECFactory == null &&
+                if (machine.RENVATECFactory != null)
+                {
+                    machine.RENVATECFactory.Delete(machine);
+                }
+                else if (!string.IsNullOrEmpty(machine.RENVATECFactoryUID) &&
                     this._currentRENVATECFactory != null)
                 {
                     this._currentRENVATECFactory.Delete(machine);
