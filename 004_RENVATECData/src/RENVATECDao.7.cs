@@ -682,7 +682,7 @@ namespace RENVATEC.Data
             Save(newProgram);
             UpdateProgramVersion(newProgram);
             SetProgramData(newProgram.UID, 
-                CopyRENVATECFilesFromProgram(program), 
+                CopyRENVATECFilesFromProgram(program) ?? new List<RENVATECFile>(), 
                 null,
                 new List<RENVATECFactory>{ _currentRENVATECFactory});
 
@@ -698,8 +698,8 @@ namespace RENVATEC.Data
 
         private List<RENVATECFile> CopyRENVATECFilesFromProgram(RENVATECProgram program)
         {
-            // A program without files returns null rather than an empty list. SetProgramData
-            // receives that null as its files list.
+            // A program without files returns null rather than an empty list. UpgradeProgram
+            // passes an empty list to SetProgramData in its place.
             if (program.RENVATECFiles == null)
             {
                 return null;
@@ -748,9 +748,8 @@ namespace RENVATEC.Data
             var restoreFilesStr = restoreFiles != null ?
                 restoreFiles.Select(p => p.FileName).ToList() : new List<string>();
 
-            // The files list is used without a null check, so a null list (for example from
-            // CopyRENVATECFilesFromProgram) throws here after the factory links have already been
-            // written.
+            // The files list is used without a null check, so a null list throws here after the
+            // factory links have already been written.
             foreach (var file in files)
             {
                 if (restoreFilesStr.Contains(file.FileName))
