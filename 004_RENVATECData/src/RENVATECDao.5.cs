@@ -594,10 +594,10 @@ namespace RENVATEC.Data
                     return null;
                 }
 
-                // GetFactoryByName is a fallback used only when switching factories leaves no
-                // current factory. The returned machine is then bound to the current factory.
+                // The current factory is reloaded when it is empty or holds a factory other than
+                // factoryName. The returned machine is then bound to the current factory.
                 this.SwitchToDefaultFactory(factoryName, true);
-                if (this._currentRENVATECFactory == null)
+                if (this._currentRENVATECFactory == null || this._currentRENVATECFactory.Name != factoryName)
                 {
                     this._currentRENVATECFactory = this.GetFactoryByName(factoryName);
                 }

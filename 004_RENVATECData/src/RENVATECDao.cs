@@ -977,9 +977,8 @@ namespace RENVATEC.Data
                 }
 
                 SwitchToDefaultFactory(factoryName, true);
-                // The cache is never reloaded here when it is already set. If it holds a different
-                // factory from factoryName, that other factory is returned.
-                if (_currentRENVATECFactory == null)
+                // The cache is reloaded when it is empty or holds a factory other than factoryName.
+                if (_currentRENVATECFactory == null || _currentRENVATECFactory.Name != factoryName)
                 {
                     _currentRENVATECFactory = GetFactoryByName(factoryName);
                 }
