@@ -515,9 +515,8 @@ namespace RENVATEC.Data
                 }
 
                 var plan = new MESInspectionPlan(objPlan);
-                // The match is on a substring of the comma separated tool type list, so a short
-                // tool type can match part of a longer entry.
-                if (plan.MESInspectionPlanToolType.Contains(toolType))
+                // The match is on a whole trimmed entry of the comma separated tool type list.
+                if (plan.MESInspectionPlanToolType.Split(',').Any(t => t.Trim() == toolType))
                 {
                     lstPlans.Add(plan);
                 }
