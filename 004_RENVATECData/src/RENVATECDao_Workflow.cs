@@ -429,6 +429,7 @@ namespace RENVATEC.Data
             }
 
             IObjectEnumerator objDicEnum = objDicStep.GetEnumerator();
+            var visitedStepUids = new HashSet<string>();
 
             // Walks the chain from only the first start step: the outer loop always breaks after
             // one pass, so any further first-step entries are ignored.
@@ -437,6 +438,10 @@ namespace RENVATEC.Data
                 ISPFWorkflowStep wflStep 
                     = (ISPFWorkflowStep)objDicEnum.Value.IObject.Interfaces["ISPFWorkflowStep"];
                 var wflStepObj = CreateRENVATECWorkflowStep(wflStep);
+                if (wflStep != null)
+                {
+                    visitedStepUids.Add(wflStep.IObject.UID);
+                }
                 // Contains guards against a step being added twice if the next-step chain revisits
                 // one; equality is whatever RENVATECWorkflowStep defines.
                 if (wflStepObj != null && !strcutWflStepCol.Contains(wflStepObj))
@@ -447,9 +452,9 @@ namespace RENVATEC.Data
                 ISPFWorkflowStep nextWflStep = RENVATECWorkflowManager.GetNextWFStep(wflStep,
                     ExpandRelationSource.UserAccessApplyingRelationshipEffectivity);
 
-                // Follows next-step links until none remains; the Contains check stops duplicates
-                // from being listed but does not end the loop by itself.
-                while (nextWflStep != null)
+                // Follows next-step links until none remains or a step already walked comes back;
+                // the Contains check stops duplicates from being listed.
+                while (nextWflStep != null && visitedStepUids.Add(nextWflStep.IObject.UID))
                 {
                     wflStep = nextWflStep;
                     wflStepObj = CreateRENVATECWorkflowStep(wflStep);
