@@ -169,6 +169,7 @@ namespace RENVATEC.Data
             RENVATECFactoryProductionRate = renvatecFactory.RENVATECFactoryProductionRate;
             RENVATECFactoryProductionCurrency = renvatecFactory.RENVATECFactoryProductionCurrency;
             RENVATECFactoryWorkingDaysPerWeek = renvatecFactory.RENVATECFactoryWorkingDaysPerWeek;
+            RENVATECFactoryCollectUserData = renvatecFactory.RENVATECFactoryCollectUserData;
         }
 
         /// <summary>
