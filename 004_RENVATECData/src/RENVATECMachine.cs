@@ -334,8 +334,10 @@ namespace RENVATEC.Data
             RENVATECMachineType = renvatecMachine.RENVATECMachineType;
             RENVATECMachineProductionRateFlag = renvatecMachine.RENVATECMachineProductionRateFlag;
             RENVATECMachineProductionRate = renvatecMachine.RENVATECMachineProductionRate;
-            // Only the stored mask is copied, not the day flags or RENVATECMachineWorkingDaysFlag.
+            // The stored mask and RENVATECMachineWorkingDaysFlag are copied, and the day flags are set from the mask.
             RENVATECMachineWorkingDaysPerWeek = renvatecMachine.RENVATECMachineWorkingDaysPerWeek;
+            RENVATECMachineWorkingDaysFlag = renvatecMachine.RENVATECMachineWorkingDaysFlag;
+            SetWorkingDaysSelected();
 
             RENVATECMachineSerialNumber = renvatecMachine.RENVATECMachineSerialNumber;
             RENVATECMachineHasCalibrationTask = renvatecMachine.RENVATECMachineHasCalibrationTask;
