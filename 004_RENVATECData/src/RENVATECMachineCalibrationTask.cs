@@ -53,18 +53,31 @@ namespace RENVATEC.Data
             get
             {
                 // Despite its name, this value is the number of milliseconds in one hour,
-                // 3,600,000. For "Days" it is multiplied by 24, so 2 days gives 172,800,000. Every
-                // other unit is counted in hours.
+                // 3,600,000. For "Days" it is multiplied by 24, so 2 days gives 172,800,000.
+                // "Weeks" is seven days, "Months" and "Years" are measured from the start date, and
+                // any other unit is counted in hours. Values beyond int range are capped at int.MaxValue.
                 double msPerDay = 1000 * 60 * 60;
 
 
                 if (this.RENVATECSchedulerTaskFrequencyUnit == "Days")
                 {
-                    return (int)(msPerDay * 24 * (double)this.RENVATECSchedulerTaskFrequency);
+                    return (int)Math.Min(msPerDay * 24 * (double)this.RENVATECSchedulerTaskFrequency, int.MaxValue);
+                }
+                else if (this.RENVATECSchedulerTaskFrequencyUnit == "Weeks")
+                {
+                    return (int)Math.Min(msPerDay * 24 * 7 * (double)this.RENVATECSchedulerTaskFrequency, int.MaxValue);
+                }
+                else if (this.RENVATECSchedulerTaskFrequencyUnit == "Months")
+                {
+                    return (int)Math.Min((this.RENVATECSchedulerStartDate.AddMonths(this.RENVATECSchedulerTaskFrequency) - this.RENVATECSchedulerStartDate).TotalMilliseconds, int.MaxValue);
+                }
+                else if (this.RENVATECSchedulerTaskFrequencyUnit == "Years")
+                {
+                    return (int)Math.Min((this.RENVATECSchedulerStartDate.AddYears(this.RENVATECSchedulerTaskFrequency) - this.RENVATECSchedulerStartDate).TotalMilliseconds, int.MaxValue);
                 }
                 else
                 {
-                    return (int)(msPerDay * (double)this.RENVATECSchedulerTaskFrequency);
+                    return (int)Math.Min(msPerDay * (double)this.RENVATECSchedulerTaskFrequency, int.MaxValue);
                 }
             }
         }
