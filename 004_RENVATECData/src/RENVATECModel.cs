@@ -164,7 +164,7 @@ namespace RENVATEC.Data
             string value = null;
             if (fromValue != null)
             {
-                value = fromValue.ToString();
+                value = Convert.ToString(fromValue, System.Globalization.CultureInfo.InvariantCulture);
             }
             // fromValue must be a DateTime here; the cast would throw on null.
             if(valueType == typeof(DateTime))

@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -104,6 +105,28 @@ namespace RENVATECData.Tests
             dao.RefreshFactoryData(null, true);
             Assert.Empty(machine.RENVATECLinkedIns);
             Assert.True(machine.FromLinkedInToPowerDown);
+        }
+
+        [Fact]
+        public void ANumberSavedWhereTheDecimalSeparatorIsACommaReadsBackTheSame()
+        {
+            RENVATECDao dao = server.Login("admin", "admin");
+            dao.SetCurrentFactory("Factory A");
+            RENVATECMachine machine = dao.RefreshFactoryData(null, false).RENVATECMachines.Single(m => m.Name == "CMM-03");
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                machine.RENVATECMachineStandardTime = 7.5;
+                dao.Update(machine);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
+            RENVATECDao reader = server.Login("admin", "admin");
+            reader.SetCurrentFactory("Factory A");
+            Assert.Equal(7.5, reader.RefreshFactoryData(null, false).RENVATECMachines.Single(m => m.UID == machine.UID).RENVATECMachineStandardTime);
         }
     }
 }
