@@ -22,7 +22,8 @@ namespace RENVATEC.Data
 
         /// <summary>
         /// Interval in milliseconds: "Days" uses 86,400,000 per unit, any other unit is treated as
-        /// hours, e.g. 3 hours gives 10,800,000. Int overflows above about 24 days.
+        /// hours, e.g. 3 hours gives 10,800,000. Above about 24 days the int range is exceeded, so
+        /// the interval is capped at int.MaxValue.
         /// </summary>
         public int RENVATECSchedulerInterval
         {
@@ -32,11 +33,11 @@ namespace RENVATEC.Data
 
                 if(RENVATECSchedulerTaskFrequencyUnit == "Days")
                 {
-                    return TASK_SCHEDUL_HOURS * 24 * RENVATECSchedulerTaskFrequency;
+                    return (int)Math.Min((long)TASK_SCHEDUL_HOURS * 24 * RENVATECSchedulerTaskFrequency, int.MaxValue);
                 }
                 else
                 {
-                    return TASK_SCHEDUL_HOURS * RENVATECSchedulerTaskFrequency;
+                    return (int)Math.Min((long)TASK_SCHEDUL_HOURS * RENVATECSchedulerTaskFrequency, int.MaxValue);
                 }
             }
         }
