@@ -151,7 +151,7 @@ namespace RENVATEC.Data
 				RENVATECReportSerialNo = result[6];
 
 				DateTime dateTime;
-				if (DateTime.TryParseExact(result[7], "yyyyMMddHHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out dateTime))
+				if (DateTime.TryParseExact(result[7].Split('.')[0], "yyyyMMddHHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, out dateTime))
 				{
 					CreationDate = dateTime;
 				}
