@@ -667,6 +667,7 @@ namespace RENVATEC.Data
             this.RENVATECUserUtilizations = new List<RENVATECUserUtilization>();
             this.RENVATECRoles = new List<RENVATECRole>();
             this.Permissions = new List<PermissionType>();
+            this.CadSettings = this.CadSettings ?? new CadUISettings();
         }
     }
 }
