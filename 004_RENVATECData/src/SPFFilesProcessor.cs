@@ -180,47 +180,48 @@ namespace RENVATEC.Data
                 request.ContentLength = length;
 
                 // Get request stream
-                Stream requestStream = request.GetRequestStream();
-
-                // Write the first part of the post buffer in the request stream.
-                requestStream.Write(postBuffer, 0, postBuffer.Length);
-
-                // Write the bytes of the file in the request stream.
-                using (FileStream fstream = new FileStream(info.FullName, FileMode.Open, FileAccess.Read))
+                using (Stream requestStream = request.GetRequestStream())
                 {
-                    // The file length is converted to int, so a file over int.MaxValue bytes
-                    // throws here.
-                    int fileLength = Convert.ToInt32(fstream.Length);
-                    int bytesRead = 0;
-                    byte[] buffer = new byte[4096 + 1];
+                    // Write the first part of the post buffer in the request stream.
+                    requestStream.Write(postBuffer, 0, postBuffer.Length);
 
-                    while (fileLength > 0)
+                    // Write the bytes of the file in the request stream.
+                    using (FileStream fstream = new FileStream(info.FullName, FileMode.Open, FileAccess.Read))
                     {
-                        // Keep reading while we don't have reached the end of the file
-                        if (fileLength > 4096)
-                        {
-                            // Reads are at most 4097 bytes, and the last read is sized to the
-                            // bytes left; the loop ends once every byte is written.
-                            buffer = new byte[4096 + 1];
-                        }
-                        else
-                        {
-                            buffer = new byte[fileLength];
-                        }
+                        // The file length is converted to int, so a file over int.MaxValue bytes
+                        // throws here.
+                        int fileLength = Convert.ToInt32(fstream.Length);
+                        int bytesRead = 0;
+                        byte[] buffer = new byte[4096 + 1];
 
-                        // Read from file
-                        bytesRead = fstream.Read(buffer, 0, buffer.Length);
+                        while (fileLength > 0)
+                        {
+                            // Keep reading while we don't have reached the end of the file
+                            if (fileLength > 4096)
+                            {
+                                // Reads are at most 4097 bytes, and the last read is sized to the
+                                // bytes left; the loop ends once every byte is written.
+                                buffer = new byte[4096 + 1];
+                            }
+                            else
+                            {
+                                buffer = new byte[fileLength];
+                            }
 
-                        // Write
-                        requestStream.Write(buffer, 0, bytesRead);
-                        // The count drops by what was actually read, so short reads just cause
-                        // another pass.
-                        fileLength -= bytesRead;
+                            // Read from file
+                            bytesRead = fstream.Read(buffer, 0, buffer.Length);
+
+                            // Write
+                            requestStream.Write(buffer, 0, bytesRead);
+                            // The count drops by what was actually read, so short reads just cause
+                            // another pass.
+                            fileLength -= bytesRead;
+                        }
                     }
-                }
 
-                // Write the bytes of the rest of the post buffer (in bytes) to the request stream.
-                requestStream.Write(endBoundaryBinary, 0, endBoundaryBinary.Length);
+                    // Write the bytes of the rest of the post buffer (in bytes) to the request stream.
+                    requestStream.Write(endBoundaryBinary, 0, endBoundaryBinary.Length);
+                }
 
                 // Get the response
                 HttpWebResponse responseRequest = (HttpWebResponse)request.GetResponse();
@@ -322,8 +323,8 @@ namespace RENVATEC.Data
             {
                 // Opening with FileShare.None fails when any other handle is open, and the empty
                 // catch then leaves fileInUse true.
-                fs = new FileStream(fileName, FileMode.Open, FileAccess.ReadWrite, FileShare.None);
-                fileInUse = !fs.CanWrite;
+                fs = new FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.None);
+                fileInUse = !fs.CanRead;
             }
             catch
             {
