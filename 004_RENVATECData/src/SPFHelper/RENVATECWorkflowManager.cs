@@ -930,7 +930,7 @@ namespace RENVATEC.Data.SPFHelper
 
 
         /// <summary>
-        /// The created objects stay in a local container that is neither returned nor committed.
+        /// The created objects are gathered in a local container, which is committed at the end.
         /// </summary>
         public static void UpdateWorkflowStepReceipients2(IObject pobjWFStep, List<IObject> objNewParticipants)
         {
@@ -986,6 +986,7 @@ namespace RENVATEC.Data.SPFHelper
                         objUpdateResults.CreateRel("SPFRecipientRole", objNewStepRecipient, objNewParticipant);
                     }
                 }
+                objUpdateResults.Commit();
             }
         }
 
