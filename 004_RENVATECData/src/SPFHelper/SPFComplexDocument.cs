@@ -80,8 +80,10 @@ namespace RENVATEC.Data.SPFHelper {
                         _documentRevision = docRevision;
                     }
                 }
-                // If every revision is superseded, the revision stays null and this line throws.
-                _documentVersion = _documentRevision.GetDocumentVersion();
+                // If every revision is superseded, the revision and version stay null.
+                if (_documentRevision != null) {
+                    _documentVersion = _documentRevision.GetDocumentVersion();
+                }
             }
         }
 
