@@ -151,7 +151,11 @@ namespace RENVATEC.Spa.Controllers
 
                         if (!myResponse.ContentType.ToLower().StartsWith("text/"))
                         {
-                            SaveBinaryFile(myResponse, uploadPath + filename);
+                            if (!SaveBinaryFile(myResponse, uploadPath + filename))
+                            {
+                                myResponse.Close();
+                                throw new IOException("Failed to save file " + filename);
+                            }
                         }
 
                         myResponse.Close();
@@ -210,8 +214,9 @@ namespace RENVATEC.Spa.Controllers
                     }
                 }
             }
-            catch
+            catch (Exception ex)
             {
+                logger.LogError(ex.Message, ex);
                 result = false;
             }
 
