@@ -405,7 +405,7 @@ namespace RENVATEC.Spa.Controllers
                     // derives from startDate, so the file shows the client's local time. The same
                     // offset is used for every row.
                     int offset = GetTimeZone(startDate);
-                    for (int i = 0; i < files.Count; i++)
+                    for (int i = 0; files != null && i < files.Count; i++)
                     {
                         // User and file names are HTML-encoded so that characters like < or &
                         // cannot break the table markup. The row number is the 1-based position in
