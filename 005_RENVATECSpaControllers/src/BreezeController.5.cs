@@ -259,7 +259,7 @@ namespace RENVATEC.Spa.Controllers
                 data.Append("<tr height=\"80\"><td colspan=\"8\" align=\"center\" style='font-size:40px'><b>" + Resources.Client_CompletedWorkflowReport + "</b></td></tr>");
                 data.Append("<tr height=\"40\" align=\"left\"><td style='background-color:#8DEEEE'>" + Resources.Client_Number + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_WorkflowName + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_Description + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_UserName + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_SourceType + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_SourceObject + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_StartTime + "</td><td style='background-color:#8DEEEE'>" + Resources.Client_EndTime + "</td></tr>");
 
-                for (int i = 0; i < datas.Count; i++)
+                for (int i = 0; datas != null && i < datas.Count; i++)
                 {
                     data.Append("<tr height=\"40\" align=\"left\"><td>" + (i + 1) + "</td><td>" + datas[i].Name + "</td><td>" + datas[i].Description + "</td><td>" + datas[i].CreationUser + "</td><td>" +
                         datas[i].RENVATECWorkflowObjectType + "</td><td>" + datas[i].RENVATECWorkflowObjectName + "</td><td>" +
