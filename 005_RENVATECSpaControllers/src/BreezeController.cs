@@ -174,6 +174,7 @@ namespace RENVATEC.Spa.Controllers
         }
         }
 
+        [SessionActionFilter]
         [HttpGet]
         public dynamic GetConfig(string key)
         {
@@ -194,6 +195,7 @@ namespace RENVATEC.Spa.Controllers
             }
         }
 
+        [SessionActionFilter]
         [HttpGet]
         public bool WriteConfig(string key, string val)
         {
@@ -473,9 +475,14 @@ namespace RENVATEC.Spa.Controllers
             {
                 logger.LogBreezeAPIEnter(methodNameBase);
 
+                string rootPath = Path.GetFullPath(System.Web.HttpContext.Current.Server.MapPath("~/"));
                 foreach (string file in directorys)
                 {
                     var dirinfo = new DirectoryInfo(file);
+                    if (!dirinfo.FullName.StartsWith(rootPath, StringComparison.OrdinalIgnoreCase))
+                    {
+                        throw new UnauthorizedAccessException("Directory is outside the application folder.");
+                    }
                     dirinfo.Delete(true);
                 }
 

@@ -1,11 +1,12 @@
 using System.Linq;
+using System.Net;
 using Newtonsoft.Json.Linq;
 using RENVATECStrings.Properties;
 using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Job 1: what the client reads when it starts, before a user logs in.</summary>
+    /// <summary>Job 1: what the client reads when it starts, before a user logs in, and the settings a user reads and writes once logged in.</summary>
     [Collection("web")]
     public class BootTests
     {
@@ -29,6 +30,7 @@ namespace RENVATECWeb.Tests
             string[] initial = ((string)browser.Get("GetRENVATECInitialData")).Split(',');
             Assert.Equal(new[] { "1.0.0.0", "False" }, new[] { initial[0], initial[5] });
             Assert.Equal("€", (string)browser.Get("GetCurrencySymbol", ("productionCurrency", "EUR")));
+            browser.Login();
             Assert.Equal("SPFServer", (string)browser.Get("GetConfig", ("key", "SiteName")));
         }
 
@@ -36,6 +38,10 @@ namespace RENVATECWeb.Tests
         public void ASettingWrittenIsReadBack()
         {
             var browser = new Browser(app);
+            // Without a session the settings are neither read nor written.
+            Assert.Equal(HttpStatusCode.Unauthorized, browser.Send("api/Breeze/WriteConfig?key=TestSetting&val=1").StatusCode);
+            Assert.Equal(HttpStatusCode.Unauthorized, browser.Send("api/Breeze/GetConfig?key=SiteName").StatusCode);
+            browser.Login();
             Assert.True((bool)browser.Get("WriteConfig", ("key", "TestSetting"), ("val", "2")));
             Assert.Equal("2", (string)browser.Get("GetConfig", ("key", "TestSetting")));
             Assert.Equal(JTokenType.Null, browser.Get("GetConfig", ("key", "NoSuchKey")).Type);
