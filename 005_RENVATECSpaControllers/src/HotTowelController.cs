@@ -16,6 +16,19 @@ namespace RENVATEC.Spa.Controllers
     {
         private readonly RENVATECLogger logger = new RENVATECLogger();
 
+        private static readonly string[] blockedExtensions =
+        {
+            ".aspx", ".asp", ".ashx", ".asmx", ".ascx", ".asax", ".axd", ".asa", ".cer",
+            ".cshtml", ".vbhtml", ".config", ".svc", ".master", ".soap", ".rem",
+            ".shtml", ".shtm", ".stm", ".php"
+        };
+
+        private static bool isBlockedExtension(string name)
+        {
+            var ext = System.IO.Path.GetExtension(name.TrimEnd('.', ' '));
+            return Array.Exists(blockedExtensions, e => string.Equals(e, ext, StringComparison.OrdinalIgnoreCase));
+        }
+
         /// <summary>
         /// Index
         /// </summary>
@@ -64,6 +77,10 @@ namespace RENVATEC.Spa.Controllers
                 {
                     var path = Server.MapPath(@"~/Uploads/" + Guid.NewGuid() + "/");
                     var name = System.IO.Path.GetFileName(Filedata.FileName);
+                    if (isBlockedExtension(name))
+                    {
+                        return Json(new { success = false, message = RENVATECStrings.Properties.Resources.Controller_FileUploadError }, JsonRequestBehavior.AllowGet);
+                    }
                     return processFile(Filedata, path, name);
                 }
                 catch (Exception ex)
