@@ -270,6 +270,8 @@ namespace QDAS
 
                 if (result != 0)
                 {
+                    session.FreeQuery(sessionHandle, queryHandle);
+
                     logger.LogExit(logHeaderStr);
 
                     return -1;
@@ -308,6 +310,9 @@ namespace QDAS
                 // int.Parse throws on a non-numeric key, which lands in the catch path.
                 string partId = partDoc.Descendants("KFieldList").First().Attribute("key").Value;
 
+                session.FreeQuery(sessionHandle, queryHandle);
+                session.FreeFilter(sessionHandle, filterHandle);
+
                 logger.LogExit(logHeaderStr);
 
                 return int.Parse(partId);
@@ -344,6 +349,9 @@ namespace QDAS
 
             Dictionary<string, QDASCharacteristic> characteristics = new Dictionary<string, QDASCharacteristic>();
 
+            int queryHandle = -1;
+            int filterHandle = -1;
+
             try
             {
                 logger.LogEnter(logHeaderStr);
@@ -356,7 +364,6 @@ namespace QDAS
                     return null;
                 }
 
-                int queryHandle;
                 const int result = 0;
 
                 // CreateQuery
@@ -374,7 +381,6 @@ namespace QDAS
 
                 string viewName = "<PartCharList><Part key='" + partID + "'/></PartCharList>";
 
-                int filterHandle;
                 halerr = session.CreateFilter(sessionHandle, 3, 0, val, 129, out filterHandle);
 
                 halerr = session.AddFilterToQuery(sessionHandle, queryHandle, filterHandle, 2, 0, 0);
@@ -383,6 +389,9 @@ namespace QDAS
 
                 if (halerr != result)
                 {
+                    session.FreeQuery(sessionHandle, queryHandle);
+                    session.FreeFilter(sessionHandle, filterHandle);
+
                     logger.LogExit(logHeaderStr);
 
                     return null;
@@ -440,6 +449,7 @@ namespace QDAS
                 }
 
                 session.FreeQuery(sessionHandle, queryHandle);
+                session.FreeFilter(sessionHandle, filterHandle);
 
                 logger.LogExit(logHeaderStr);
 
@@ -447,6 +457,16 @@ namespace QDAS
             }
             catch (Exception)
             {
+                if (queryHandle != -1)
+                {
+                    session.FreeQuery(sessionHandle, queryHandle);
+                }
+
+                if (filterHandle != -1)
+                {
+                    session.FreeFilter(sessionHandle, filterHandle);
+                }
+
                 Disconnect();
 
                 logger.LogExit(logHeaderStr);
