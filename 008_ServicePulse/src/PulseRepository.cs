@@ -185,11 +185,12 @@ namespace Service.Pulse
 				// Loop trough the unique sensor types and find out the list of unqiue states
 				List<string> distinctSensorTypes = sensorsList.Select(o => o.SensorType).Distinct().ToList();
 				// An empty list throws here before any type is summarized; the machine-level state
-				// is taken from the first sensor as given, not the lowest one.
+				// is taken from the sensor with the lowest state, as for each type below.
+				PulseSensor machineSensor = sensorsList.OrderBy(i => i.SensorState).First();
 				PulseTypeStates machinePulseStates = new PulseTypeStates()
 															{
-																MachinePulseState = sensorsList[0].SensorState,
-																MachineStateColor = sensorsList[0].SensorStateColor
+																MachinePulseState = machineSensor.SensorState,
+																MachineStateColor = machineSensor.SensorStateColor
 															};
 				
 				foreach (string distinctSensorType in distinctSensorTypes)
