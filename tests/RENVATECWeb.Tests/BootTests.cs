@@ -6,7 +6,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Job 1: what the client reads when it starts, before a user logs in, and the settings a user reads and writes once logged in.</summary>
+    /// <summary>What the client reads when it starts, before a user logs in, and the settings a user reads and writes once logged in.</summary>
     [Collection("web")]
     public class BootTests
     {

@@ -5,7 +5,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Jobs 3, 4 and 5: factories and machines, measurement routines, users and roles.</summary>
+    /// <summary>Factories and machines, measurement routines, users and roles.</summary>
     [Collection("web")]
     public class FactoryProgramUserTests
     {

@@ -3,7 +3,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Job 15: the HotTowel page, the site's default route.</summary>
+    /// <summary>The HotTowel page, the site's default route.</summary>
     [Collection("web")]
     public class IndexTests
     {

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Job 2: login, session heartbeat, captcha, logout, lock and password reset.</summary>
+    /// <summary>Login, session heartbeat, captcha, logout, lock and password reset.</summary>
     [Collection("web")]
     public class LoginTests
     {

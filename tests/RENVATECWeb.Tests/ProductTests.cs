@@ -4,7 +4,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Job 7: products, parts and inspection plans, against the products in the SPF stand-in's data.</summary>
+    /// <summary>Products, parts and inspection plans, against the products in the SPF stand-in's data.</summary>
     [Collection("web")]
     public class ProductTests
     {

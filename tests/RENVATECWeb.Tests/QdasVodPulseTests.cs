@@ -11,7 +11,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Jobs 8, 9 and 10: Q-DAS, VOD frames and Pulse, over the Q-DAS, DataServer and Pulse broker stand-ins.</summary>
+    /// <summary>Q-DAS, VOD frames and Pulse, over the Q-DAS, DataServer and Pulse broker stand-ins.</summary>
     [Collection("web")]
     public class QdasVodPulseTests
     {

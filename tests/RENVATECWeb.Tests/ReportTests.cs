@@ -4,7 +4,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Job 6: reports, charts and exports, computed from the stand-in's seeded records of 4 and 5 March 2024.</summary>
+    /// <summary>Reports, charts and exports, computed from the stand-in's seeded records of 4 and 5 March 2024.</summary>
     [Collection("web")]
     public class ReportTests
     {

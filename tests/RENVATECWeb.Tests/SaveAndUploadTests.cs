@@ -7,7 +7,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Jobs 13 and 14: the Breeze save bundle, the HotTowel uploads and DeleteFilesOnIIS.</summary>
+    /// <summary>The Breeze save bundle, the HotTowel uploads and DeleteFilesOnIIS.</summary>
     [Collection("web")]
     public class SaveAndUploadTests
     {

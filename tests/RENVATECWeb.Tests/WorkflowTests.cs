@@ -5,7 +5,7 @@ using Xunit;
 
 namespace RENVATECWeb.Tests
 {
-    /// <summary>Jobs 11 and 12: workflow templates with their lookups, and workflows at run time.</summary>
+    /// <summary>Workflow templates with their lookups, and workflows at run time.</summary>
     [Collection("web")]
     public class WorkflowTests
     {
