@@ -7,7 +7,7 @@ set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 source "$ROOT/scripts/ports.env"
 RUN_DIR=${RUN_DIR:-/tmp/renvatec-web}
-SITE="$ROOT/005_RENVATECSpaControllers/src"
+SITE="$ROOT/RENVATECSpaControllers/src"
 "$ROOT/scripts/stop.sh" >/dev/null 2>&1 || true
 mkdir -p "$RUN_DIR/nginx" && chmod 755 "$RUN_DIR"
 cd "$ROOT"
@@ -20,7 +20,7 @@ build() {
         touch "$2"
     fi
 }
-build 005_RENVATECSpaControllers/src/RENVATECSpaControllers.csproj "$SITE/bin/RENVATECSpaControllers.dll"
+build RENVATECSpaControllers/src/RENVATECSpaControllers.csproj "$SITE/bin/RENVATECSpaControllers.dll"
 
 # Runs a program in the background in the run folder, keeping its output and pid there.
 run() {

@@ -102,7 +102,7 @@ namespace RENVATECWeb.Tests
             Assert.EndsWith("housing.prg", download[2]);
             JToken files = browser.Get("DownloadProgramFiles", ("programUID", "PRG_1"));
             Assert.True((bool)files["IsSuccess"]);
-            Assert.StartsWith(Path.Combine(WebApp.Root, "005_RENVATECSpaControllers", "src", "Uploads"), (string)files["Message"]);
+            Assert.StartsWith(Path.Combine(WebApp.Root, "RENVATECSpaControllers", "src", "Uploads"), (string)files["Message"]);
             Assert.Equal("MOVE X10 Y20\nMEASURE CIRCLE D=12.5\n", File.ReadAllText(Path.Combine((string)files["Message"], "housing.prg")));
             Directory.Delete((string)files["Message"], true);
 

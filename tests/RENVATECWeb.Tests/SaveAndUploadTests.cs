@@ -65,7 +65,7 @@ namespace RENVATECWeb.Tests
         public void UploadsAreStoredUnderTheSiteUploadsFolder()
         {
             var browser = new Browser(app);
-            string uploads = Path.Combine(WebApp.Root, "005_RENVATECSpaControllers", "src", "Uploads");
+            string uploads = Path.Combine(WebApp.Root, "RENVATECSpaControllers", "src", "Uploads");
             // A browser of Windows may send the file's whole path as its name.
             JObject file = Upload(browser, "Upload", "Filedata", @"C:\Users\me\part.dfq");
             JObject dfq = Upload(browser, "QDASDFQUpload", "Filename");

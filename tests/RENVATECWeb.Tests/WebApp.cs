@@ -23,7 +23,7 @@ namespace RENVATECWeb.Tests
         public static readonly string Root = FindRoot();
         public readonly string RunDir = Path.Combine(Path.GetTempPath(), "renvatec-web");
         public readonly Uri Address;
-        private readonly string webConfig = Path.Combine(Root, "005_RENVATECSpaControllers", "src", "Web.config");
+        private readonly string webConfig = Path.Combine(Root, "RENVATECSpaControllers", "src", "Web.config");
         private readonly string webConfigText;
 
         public WebApp()
