@@ -84,7 +84,9 @@ Public MustInherit Class PPMDTOBase
             lcolPropertyAttributes = New List(Of XAttribute)
 
             For Each kvpProperty As KeyValuePair(Of String, String) In pcolProperties
-                lcolPropertyAttributes.Add(New XAttribute(kvpProperty.Key, kvpProperty.Value))
+                If kvpProperty.Value IsNot Nothing Then
+                    lcolPropertyAttributes.Add(New XAttribute(kvpProperty.Key, kvpProperty.Value))
+                End If
             Next
         End If
         Return lcolPropertyAttributes
