@@ -111,9 +111,9 @@ Public Module XmlExtensions
             End If
 
             For Each lnodInterface As XmlNode In pnodDTOObjectXml.ChildNodes
-                ' Whitespace text nodes between interface elements are skipped so they do not
+                ' Non-element child nodes (whitespace, text, comments) are skipped so they do not
                 ' become interfaces.
-                If lnodInterface.NodeType <> XmlNodeType.Whitespace Then
+                If lnodInterface.NodeType = XmlNodeType.Element Then
                     Select Case lnodInterface.Name
                         Case "IObject"
                             lobjDTO.AddInterface(lnodInterface.Name)
