@@ -109,9 +109,9 @@ Namespace Dialogs.SPEDialog.Classes
                 mstrLocation = pstrStackFrame.Substring(pstrStackFrame.IndexOf("at ") + 3)
             End If
             If blnParseMethod Then
-                ' Throws ArgumentOutOfRangeException when the location has no "(". The
-                ' three-argument constructor checks for this.
-                mstrLocation = mstrLocation.Substring(0, mstrLocation.LastIndexOf("("c)) & "()"
+                ' Arguments are cut only when a "(" is present, as in the three-argument
+                ' constructor.
+                If Not mstrLocation.LastIndexOf("("c) < 0 Then mstrLocation = mstrLocation.Substring(0, mstrLocation.LastIndexOf("("c)) & "()"
                 mstrMethodName = mstrLocation.Substring(mstrLocation.LastIndexOf("."c) + 1)
             End If
             If pobjException IsNot Nothing Then mobjSPFItemException = New SPFItemException(pobjException)
