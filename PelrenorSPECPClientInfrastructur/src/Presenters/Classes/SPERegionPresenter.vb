@@ -65,7 +65,7 @@ Namespace Presenters.Classes
                 DirectCast(View, FrameworkElement).DataContext = ViewModel
 
                 Dim mstrViewName As String
-                If RegionManager IsNot Nothing AndAlso RegionManager.Regions(pstrRegionName) IsNot Nothing Then
+                If RegionManager IsNot Nothing AndAlso RegionManager.Regions.ContainsRegionWithName(pstrRegionName) Then
                     ' The view name is the contract name of IViewModelType followed by the view
                     ' ID. For example, ID "2" appends "2" to the contract name. Prism rejects a
                     ' second view under the same name in one region, so showing the same view
