@@ -140,6 +140,9 @@ Namespace Presenters.Classes
                 Microsoft.Practices.Prism.Regions.RegionManager.SetRegionManager(View, Nothing)
                 Microsoft.Practices.Prism.Regions.RegionManager.UpdateRegions()
 
+                RemoveHandler RegionManager.Regions.CollectionChanged, AddressOf HandleWindowRegionChanged
+                RemoveHandler ViewModel.RequestClose, AddressOf View.Close
+
                 If Not View Is Nothing Then
                     View.DataContext = Nothing
                     ' With the Closing handler gone, this close cannot be vetoed.
