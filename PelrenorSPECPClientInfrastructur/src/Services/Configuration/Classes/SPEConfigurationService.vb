@@ -80,7 +80,7 @@ Namespace Services.Configuration.Classes
             ' the server names.
             SetRoamingUserSetting(Of String)("SelectedServerName", pobjServer.Name)
 
-            If (mobjServers.IndexOf(pobjServer) > -1) Then
+            If (Servers.IndexOf(pobjServer) > -1) Then
                 ' Replacing the item with itself raises a Replace change, which makes
                 ' UpdateServerConfig save the whole server list.
                 mobjServers(mobjServers.IndexOf(pobjServer)) = pobjServer
