@@ -126,7 +126,7 @@ Namespace Administration
                 ElseIf OBID = other.OBID Then
                     If QueryConfig > other.QueryConfig Then
                         lngreturn = 1
-                    Else
+                    ElseIf QueryConfig < other.QueryConfig Then
                         lngreturn = -1
                     End If
                 End If
