@@ -319,9 +319,7 @@ Namespace Administration
                 ' Windows user.
                 objWebProxy.BypassProxyOnLocal = True
                 objWebProxy.UseDefaultCredentials = True
-                ' DefaultWebProxy is process-wide, so every later WebRequest in the process uses
-                ' this proxy too.
-                WebRequest.DefaultWebProxy = objWebProxy
+                ' Applied to this request only, so the process-wide DefaultWebProxy is left as is.
 
                 'Create a web request to the AuthorisationServer on the relevant Server ...
                 Dim objHttpWebRequest As HttpWebRequest = CType(WebRequest.Create(Me.StartURL), HttpWebRequest)
@@ -406,6 +404,10 @@ Namespace Administration
                         Return False
 
                     End If
+
+                Finally
+
+                    If objHttpWebResponse IsNot Nothing Then objHttpWebResponse.Close()
 
                 End Try
 
