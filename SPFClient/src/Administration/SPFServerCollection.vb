@@ -37,9 +37,11 @@ Public Class SPFServerCollection
             Return CType(InnerList.Item(index), SPFServer)
         End Get
         Set(ByVal Value As SPFServer)
-            ' Writes through InnerList, so the insert and remove hooks never run: no
-            ' back-reference is set and Changed is not raised.
+            ' Writes through InnerList, so the insert and remove hooks never run: the
+            ' back-reference is set and Changed is raised here instead.
+            If Value IsNot Nothing Then Value.SPFServerCollection = Me
             InnerList.Item(index) = Value
+            OnChange()
         End Set
     End Property
 
