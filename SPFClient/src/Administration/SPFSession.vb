@@ -1760,7 +1760,7 @@ Namespace Administration
 
             CType(node.AppendChild(Me.SPFConnection.GeneralXMLDocument.CreateElement("OrigMethodName")), Xml.XmlElement).InnerText = pstrOriginalMethodName
 
-            CType(node.AppendChild(Me.SPFConnection.GeneralXMLDocument.CreateElement("UserName")), Xml.XmlElement).InnerText = "superuser"
+            CType(node.AppendChild(Me.SPFConnection.GeneralXMLDocument.CreateElement("UserName")), Xml.XmlElement).InnerText = Me.User.IObject.Name
 
             CType(node.AppendChild(Me.SPFConnection.GeneralXMLDocument.CreateElement("CalledFrom")), Xml.XmlElement).InnerText = Me.SPFConnection.CalledFrom
 
@@ -4472,7 +4472,7 @@ Namespace Administration
             mobjShortcutMethods.Clear()
             mobjShortcutRelations.Clear()
 
-            OnCallServerToCaptureIDefs(parrIDef)
+            GetShortCutsForIDefs(parrIDef)
         End Sub
 
         ''' <summary>
