@@ -46,7 +46,7 @@ Namespace Administration
         End Property
         Public Property SelectedItem() As SPFSession
             Get
-                If Me.SelectedIndex <> -1 Then
+                If mintSelectedIndex >= 0 AndAlso mintSelectedIndex < MyBase.InnerList.Count Then
                     Return CType(MyBase.InnerList.Item(mintSelectedIndex), SPFSession)
                 Else
                     Return Nothing
@@ -69,7 +69,18 @@ Namespace Administration
         End Function
 
         Public Sub Remove(ByVal pobjSession As SPFSession)
+            Dim intIndex As Integer = MyBase.InnerList.IndexOf(pobjSession)
             MyBase.InnerList.Remove(pobjSession)
+            If intIndex <> -1 Then
+                If intIndex < mintSelectedIndex Then
+                    mintSelectedIndex -= 1
+                ElseIf intIndex = mintSelectedIndex Then
+                    If mintSelectedIndex >= MyBase.InnerList.Count Then
+                        mintSelectedIndex = MyBase.InnerList.Count - 1
+                    End If
+                    OnSelectedIndexChange(EventArgs.Empty)
+                End If
+            End If
         End Sub
         Public Function IndexOf(ByVal pobjSession As SPFSession) As Integer
             Return MyBase.InnerList.IndexOf(pobjSession)
