@@ -1089,7 +1089,7 @@ Namespace Administration
 			Dim objComplexObjects As IObjectDictionary
 
 			Dim objObject As Schema.Interface.IObject = pobjObjectInCache
-			strRelDef = strFrom.Substring(0, strFrom.IndexOf("_"))
+			strRelDef = strFrom.Substring(0, strFrom.LastIndexOf("_"))
 			If strFrom.EndsWith("_12") Then
 				objRelationships = objObject.GetEnd1Relationships.GetRels(strRelDef, eRelationshipSource)
 			ElseIf strFrom.EndsWith("_21") Then
@@ -1246,6 +1246,7 @@ Namespace Administration
 					Else
 						objStartingObject = objRel.GetEnd1
 					End If
+					If objStartingObject Is Nothing Then Continue For
 
 					Dim objRelDict As IRelDictionary = OnManuallyExpandEdgeDef(objStartingObject, parrEdgePathSegments, pintEdgeDefSegmentPointer + 1)
 					If objRelDict IsNot Nothing AndAlso objRelDict.Count > 0 Then
