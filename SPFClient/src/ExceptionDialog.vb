@@ -173,9 +173,12 @@ Partial Public Class ExceptionDialog
                 ' overwriting. The document has no XML declaration node, so the file starts
                 ' with the SPFErrors element.
                 objStreamWriter = New System.IO.StreamWriter(objSaveFileDialog.FileName, False)
-                objStreamWriter.Write(ConvertExceptionsToXML.OuterXml.ToString)
-                objStreamWriter.Flush()
-                objStreamWriter.Close()
+                Try
+                    objStreamWriter.Write(ConvertExceptionsToXML.OuterXml.ToString)
+                    objStreamWriter.Flush()
+                Finally
+                    objStreamWriter.Close()
+                End Try
 
                 ' Yes opens the saved file in the program associated with its extension. The
                 ' default button is No.
@@ -438,6 +441,7 @@ Partial Public Class ExceptionDialog
             ' always attached to the first listed frame.
             strTraceStack = pobjException.StackTrace.Trim.Split(Environment.NewLine.ToCharArray)
             Dim i As Integer = 0
+            Dim intInsertAt As Integer = 0
 
             ' An empty trace yields one placeholder frame that carries the exception, with
             ' "Unknown" as method name. i is still 0, so an insert puts it at the top. A
@@ -454,17 +458,18 @@ Partial Public Class ExceptionDialog
 
                         If Not pobjTreeNode Is Nothing Then
                             If blnHaveAlreadyAddedException Then
-                                pobjTreeNode.Nodes.Insert(i, objSPFItemStack)
+                                pobjTreeNode.Nodes.Insert(intInsertAt, objSPFItemStack)
                             Else
                                 pobjTreeNode.Nodes.Add(objSPFItemStack)
                             End If
                         Else
                             If blnHaveAlreadyAddedException Then
-                                tvwExceptions.Nodes.Insert(i, objSPFItemStack)
+                                tvwExceptions.Nodes.Insert(intInsertAt, objSPFItemStack)
                             Else
                                 tvwExceptions.Nodes.Add(objSPFItemStack)
                             End If
                         End If
+                        intInsertAt += 1
 
                     End If
                 Next
@@ -580,15 +585,23 @@ Partial Public Class ExceptionDialog
 
         End With
 
-        ' Only root-level nodes are read, and each tag is treated as an SPFItemStack.
+        ' Only root-level nodes, or the children of untagged per-exception roots, are read,
+        ' and each tag is treated as an SPFItemStack.
         ' Exceptions and parameters reach the XML through each item's own ConvertToXML, not
         ' through the child tree nodes.
         If tvwExceptions.Nodes.Count <> 0 Then
             For Each objTreeNode As TreeNode In tvwExceptions.Nodes
-                objSPFItemStack = objTreeNode.Tag
-                ' Each ConvertToXML builds its node in its own XmlDocument. A node from
-                ' another document must be imported before it can be appended here.
-                objXMLElement.AppendChild(objXMLDoc.ImportNode(objSPFItemStack.ConvertToXML, True))
+                If objTreeNode.Tag Is Nothing Then
+                    For Each objChildNode As TreeNode In objTreeNode.Nodes
+                        objSPFItemStack = objChildNode.Tag
+                        objXMLElement.AppendChild(objXMLDoc.ImportNode(objSPFItemStack.ConvertToXML, True))
+                    Next
+                Else
+                    objSPFItemStack = objTreeNode.Tag
+                    ' Each ConvertToXML builds its node in its own XmlDocument. A node from
+                    ' another document must be imported before it can be appended here.
+                    objXMLElement.AppendChild(objXMLDoc.ImportNode(objSPFItemStack.ConvertToXML, True))
+                End If
             Next
         End If
 
@@ -1194,8 +1207,10 @@ Partial Public Class ExceptionDialog
             For Each objParameter As SPFException.SPFParameter In mobjParameters
 
                 objTreeNode = New TreeNode(objParameter.Info)
-                objTreeNode.ImageIndex = pobjImageList.GetImageIndex(SPFImageList.IconSize.SMALL, "Parameter")
-                objTreeNode.SelectedImageIndex = objTreeNode.ImageIndex
+                If Not pobjImageList Is Nothing Then
+                    objTreeNode.ImageIndex = pobjImageList.GetImageIndex(SPFImageList.IconSize.SMALL, "Parameter")
+                    objTreeNode.SelectedImageIndex = objTreeNode.ImageIndex
+                End If
                 ' Parameter nodes carry the owning SPFItemException as their tag, so selecting
                 ' one shows that exception's details.
                 objTreeNode.Tag = pobjItemException
