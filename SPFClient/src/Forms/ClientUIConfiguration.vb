@@ -80,16 +80,17 @@ Public Class ClientUIConfiguration
         Get
             ' Loaded on first read and cached until RefreshFileTypes clears it.
             If Me.mobjFileTypes Is Nothing Then
-                Me.mobjFileTypes = New SPF.Client.Schema.Collection.ISPFFileTypeDictionary(Me.SPFClientWinUI.SPFSession)
+                Dim objNewFileTypes As SPF.Client.Schema.Collection.ISPFFileTypeDictionary = New SPF.Client.Schema.Collection.ISPFFileTypeDictionary(Me.SPFClientWinUI.SPFSession)
                 Dim objFileTypes As SPF.Client.Schema.Collection.IObjectDictionary
                 objFileTypes = Me.SPFClientWinUI.SPFSession.GetObjectsByName("*", "ISPFFileType")
                 Dim objEnumerator As SPF.Client.Schema.Collection.IObjectEnumerator
                 objEnumerator = objFileTypes.GetEnumerator
                 While objEnumerator.MoveNext
                     If objEnumerator.Value.Interfaces.Contains("ISPFFileType") Then
-                        Call Me.mobjFileTypes.Add(objEnumerator.Value)
+                        Call objNewFileTypes.Add(objEnumerator.Value)
                     End If
                 End While
+                Me.mobjFileTypes = objNewFileTypes
 
             End If
             Return Me.mobjFileTypes
@@ -130,6 +131,7 @@ Public Class ClientUIConfiguration
         Me.SPFClientWinUI.SPFSession.InstantiateContainer(Me.mdomClientInfo.SelectSingleNode("/Reply/UserPrefs"))
         Me.mobjFormPurposes = Me.SPFClientWinUI.SPFSession.InstantiateObjects(Me.mdomClientInfo.SelectNodes("/Reply/FormPurposes/*"))
         If Me.mdomClientInfo.SelectNodes("/Reply/IncludesRelDefs/*").Count > 0 Then
+            Me.SPFClientWinUI.SPFSession.IncludesRelDefs.Clear()
             Me.SPFClientWinUI.SPFSession.IncludesRelDefs.AddRange(Me.SPFClientWinUI.SPFSession.InstantiateObjects(Me.mdomClientInfo.SelectNodes("/Reply/IncludesRelDefs/*")))
         End If
 
