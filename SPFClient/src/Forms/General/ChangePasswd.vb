@@ -205,9 +205,9 @@ Public Class ChangePasswd
             'User Item Password #917970
             'Confirm the old password
             If mstrType = "ChangeUserPassword" Then
-                ' The old password is trimmed before hashing, so leading or trailing spaces typed
-                ' in it are ignored.
-                If SecurityUtilities.CreateHashFromPassword(txtOldPasswd.Text.Trim) <> Me.SPFWindowsClient.SPFSession.User.SPFPassword Then
+                ' The old password is hashed untrimmed, as the new one is, so leading or trailing
+                ' spaces typed in it count.
+                If SecurityUtilities.CreateHashFromPassword(txtOldPasswd.Text) <> Me.SPFWindowsClient.SPFSession.User.SPFPassword Then
                     mintAttempts = mintAttempts + 1
                     ' Attempts are counted across clicks and reset only in the constructor, so the
                     ' third wrong old password in one showing of the dialog closes it.
@@ -232,10 +232,10 @@ Public Class ChangePasswd
             ElseIf mstrType = "ChangeSpecifiedUser" Then
                 'ElseIf added for the #916644-Item specific password change                    
                 If (mblnCheckPreviousPassword AndAlso (SecurityUtilities.CreateHashFromPassword(txtOldPasswd.Text.Trim) <> mstrCurrentPassword) AndAlso mblnCurrentValueHashed) _
-                    OrElse Not (txtOldPasswd.Text.Trim = mstrCurrentPassword OrElse mblnCurrentValueHashed) Then
-                    ' A try fails when checking is on, the stored value is hashed and the hash of
-                    ' the trimmed entry differs, or when the stored value is plain and the trimmed
-                    ' entry differs from it.
+                    OrElse (mblnCheckPreviousPassword AndAlso Not (txtOldPasswd.Text.Trim = mstrCurrentPassword OrElse mblnCurrentValueHashed)) Then
+                    ' A try fails when checking is on and either the stored value is hashed and the
+                    ' hash of the trimmed entry differs, or the stored value is plain and the
+                    ' trimmed entry differs from it.
                     mintAttempts = mintAttempts + 1
                     If mintAttempts >= 3 Then
                         MessageDialog.Show(6022, True, MessageBoxButtons.OK, MessageBoxIcon.Warning)
