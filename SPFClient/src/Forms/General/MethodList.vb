@@ -77,14 +77,16 @@ Partial Public Class MethodList
 
     ''' <summary>
     ''' The button's designer result of Cancel is applied before this handler runs, so setting OK
-    ''' last means any failure, such as no focused row in an empty list, leaves the result at
+    ''' last means any failure, such as no row in an empty list, leaves the result at
     ''' Cancel.
     ''' </summary>
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Try
             Me.Hide()
 
-            mobjMethod = ListView1.FocusedItem.Tag
+            Dim objItem As ListViewItem = ListView1.FocusedItem
+            If objItem Is Nothing Then objItem = ListView1.SelectedItems(0)
+            mobjMethod = objItem.Tag
             Me.DialogResult = DialogResult.OK
         Catch ex As Exception
             ExceptionDialog.ShowException(ex, Me.SPFWindowsClient)
