@@ -171,14 +171,13 @@ Namespace Forms
 
             Dim lobjFileType As typFileType
 
-            ' Cached entries are matched on extension alone, ignoring case; pEnumSize is not
-            ' compared, so a hit returns whatever index was stored when that extension was first
-            ' seen.
+            ' Cached entries are matched on extension, ignoring case, and on pEnumSize, so a hit
+            ' returns the index stored for that extension in the requested size list.
             If Not mtypFileTypes Is Nothing Then ' Search the file types
 
                 For Each lobjFileType In mtypFileTypes
                     ' Search the extensions
-                    If lobjFileType.Ext.ToUpper = pobjFileInfo.Extension.ToUpper() Then
+                    If lobjFileType.Ext.ToUpper = pobjFileInfo.Extension.ToUpper() AndAlso lobjFileType.Size = pEnumSize Then
                         Return lobjFileType.ImageIndex
                     End If
 
@@ -222,10 +221,11 @@ Namespace Forms
                 Case IconSize.SMALL
                     mobjSImageList.Images.Add(lobjicon)
             End Select
+            If Not lobjicon Is Nothing Then lobjicon.Dispose()
 
             ' Extension was not available
             If mtypFileTypes Is Nothing Then
-                ' The array grows by one slot per new extension, and the new entry always goes
+                ' The array grows by one slot per new extension and size, and the new entry always goes
                 ' into the last slot.
                 ReDim mtypFileTypes(0)
             Else
@@ -236,6 +236,7 @@ Namespace Forms
             With lobjFileType
                 .Ext = pobjFileInfo.Extension
                 .Filename = pobjFileInfo.FullName
+                .Size = pEnumSize
 
                 Select Case pEnumSize
                     Case IconSize.LARGE
@@ -388,15 +389,18 @@ Namespace Forms
                         ' For the time being
                         Return 0
                     Finally
+                        If Not newWebClient Is Nothing Then newWebClient.Dispose()
                         newWebClient = Nothing
                     End Try
                 End If
+                Dim lintAddedIndex As Integer = 0
                 If System.IO.File.Exists(strImagePath) Then
                     Try
                         With New System.IO.FileInfo(strImagePath)
                             ' A zero-length file is skipped rather than loaded.
                             If .Length > 0 Then
                                 mobjImageList.Images.Add(System.Drawing.Image.FromFile(strImagePath))
+                                lintAddedIndex = mobjImageList.Images.Count - 1
                             Else
                                 ' The file may be corrupt - no sense in throwing the exceptio
                                 Tracing.Info(TracingTypes.COMMON_WIN_UI, ": SPFCommonWinUI.SPFImageList.RetrieveImageThenAddToImageList.1 - Image file is not valid: " & pstrImageName)
@@ -409,7 +413,7 @@ Namespace Forms
                 Else
                     Tracing.Info(TracingTypes.COMMON_WIN_UI, ": SPFCommonWinUI.SPFImageList.RetrieveImageThenAddToImageList.1 - Image file not found " & pstrImageName)
                 End If
-                Return mobjImageList.Images.Count - 1
+                Return lintAddedIndex
             End Function
 
             Private Function IsInsideBitmapsDirectory(ByVal pstrPath As String) As Boolean
@@ -489,6 +493,7 @@ Namespace Forms
             Public Ext As String
             Public Filename As String
             Public ImageIndex As Integer
+            Public Size As IconSize
         End Structure
 
     End Class
