@@ -21,7 +21,7 @@ Namespace Global.SPF.Utilities
 				For Each lnodLevel As System.Xml.XmlNode In lnodLevels
 					Dim lobjAttr As Xml.XmlAttribute = lnodLevel.Attributes("Name")
 					If Not lobjAttr Is Nothing Then
-						lnodQueryLevels = lnodSessionInfoConfigQuery.SelectNodes("Level[@Name='" & lobjAttr.Value & "']")
+						lnodQueryLevels = lnodSessionInfoConfigQuery.SelectNodes("Level[@Name=" & XPathLiteral(lobjAttr.Value) & "]")
 						If lnodQueryLevels.Count = 0 Then
 							' ImportNode is needed because the level node belongs to a different
 							' XmlDocument than the request.
@@ -84,7 +84,14 @@ Namespace Global.SPF.Utilities
 			lnodBOData.Attributes.Append(lobjAttr)
 			lobjAttr = pdomBOPackage.CreateAttribute("o")
 			lobjAttr.Value = ""
+			lnodBOData.Attributes.Append(lobjAttr)
 		End Sub
+
+		Private Shared Function XPathLiteral(ByVal pstrValue As String) As String
+			If Not pstrValue.Contains("'") Then Return "'" & pstrValue & "'"
+			If Not pstrValue.Contains("""") Then Return """" & pstrValue & """"
+			Return "concat('" & pstrValue.Replace("'", "',""'"",'") & "')"
+		End Function
 
 		Public Shared Function LicensedTo() As String
 			' An empty cache means not yet read. A missing key or a swallowed exception therefore
