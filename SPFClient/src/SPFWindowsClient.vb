@@ -269,8 +269,8 @@ Public Class SPFWindowsClient
         mobjEventAggregator = pobjEventAggregator
         Result = SPFWindowsClientResult.Exit
         mblnIsClosing = False
-        ' This assigns the field directly, so the setter's Changed handlers are not attached here.
-        mobjSPFSession = pobjSession
+        ' This assigns through the property, so the setter's Changed handlers are attached here.
+        SPFSession = pobjSession
         mobjClientUIConfiguration = pobjClientUIConfiguration
 
         LoadConfiguration()
@@ -298,8 +298,7 @@ Public Class SPFWindowsClient
     Public Sub Close()
 
         ' The flag is set before Closing is raised, so a Close called from a Closing handler is
-        ' ignored. It is not reset when the close is cancelled. Later Close calls do nothing until
-        ' Show runs again.
+        ' ignored. It is reset when the close is cancelled, so a later Close can try again.
         If Not IsClosing Then
 
             mblnIsClosing = True
@@ -328,6 +327,8 @@ Public Class SPFWindowsClient
 
                 OnClose(New ClientConfigurationEventArgs(objUtility))
 
+            Else
+                mblnIsClosing = False
             End If
         End If
     End Sub
