@@ -41,8 +41,9 @@ Namespace Schema.Collection
                         objColumnSet = MyBase.ItemByName(Name)
                     End If
                 End If
-                ' If the request reported exceptions, objColumnSet is still Nothing, and reading
-                ' Interfaces throws here.
+                ' If the request reported exceptions, objColumnSet is still Nothing, and the
+                ' failure is raised here.
+                If objColumnSet Is Nothing Then Throw New SPFException(6398, Name)
                 Dim csi As ISPFColumnSet = DirectCast(objColumnSet.Interfaces("ISPFColumnSet"), ISPFColumnSet)
 
                 Return csi
@@ -71,6 +72,7 @@ Namespace Schema.Collection
 
                     End If
                 End If
+                If objColumnSet Is Nothing Then Throw New SPFException(6398, uid)
                 Dim csi As ISPFColumnSet = CType(objColumnSet.Interfaces("ISPFColumnSet"), ISPFColumnSet)
                 Return csi
             End Get
@@ -78,7 +80,7 @@ Namespace Schema.Collection
 
         Public Property [Default]() As ISPFColumnSet
             Get
-                mobjDefault = Item("CS_SPFObject")
+                If mobjDefault Is Nothing Then mobjDefault = Item("CS_SPFObject")
                 Return mobjDefault
             End Get
             Set(ByVal value As ISPFColumnSet)
