@@ -97,7 +97,9 @@ Public Class ISPFDocVersionDictionary
         'Adding the local host name
         lobjServerRequest.AddQueryElement("LocalHostName", System.Environment.MachineName)
         'Adding the UID of the to be used CheckOut method
-        lobjServerRequest.AddQueryElement("MethodUID", pobjMethod.IObject.UID)
+        If Not pobjMethod Is Nothing Then
+            lobjServerRequest.AddQueryElement("MethodUID", pobjMethod.IObject.UID)
+        End If
 
         'Adding the Flag to show the hidden files
         lobjServerRequest.AddQueryElement("ShowHiddenFiles", lblnShowHiddenFiles.ToString)
