@@ -564,7 +564,7 @@ Namespace Schema.Collection
         End Function
 
         Public Function ExpandFileNestedStructureAndValidate(ByVal pstrNestedLevel As String, ByVal pstrColumnSet As String) As StructuredObjectCollection
-            Return ExpandFileNestedStructure(pstrNestedLevel, pstrColumnSet, False, False)
+            Return ExpandFileNestedStructureAndValidate(pstrNestedLevel, pstrColumnSet, False, False)
         End Function
 
         Public Function ExpandFileNestedStructureAndValidate(ByVal pstrNestedLevel As String, ByVal pstrColumnSet As String, ByVal pblnShowCyclicObject As Boolean, ByVal pblnAddMultiConfigs As Boolean) As StructuredObjectCollection
