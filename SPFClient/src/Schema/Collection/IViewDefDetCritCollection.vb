@@ -78,17 +78,16 @@ Namespace Schema.Collection
 			Dim objEnumerator As IObjectEnumerator = GetEnumerator()
 			While objEnumerator.MoveNext
 				objViewDefCrit = CType(objEnumerator.Value.Interfaces("IViewDefDetCrit"), IViewDefDetCrit)
-				' Only the first entry loses its joining word. A 3-character prefix is cut when
-				' its text contains "OR", and a 4-character prefix when it contains "AND". For
-				' example, "OR Name = A" then "AND Size > 2" gives "Name = A, AND Size > 2".
+				' Only the first entry loses its joining word. A leading "OR " or "AND " is cut
+				' from its text. For example, "OR Name = A" then "AND Size > 2" gives "Name = A, AND Size > 2".
 				If strValue = "" Then
 					' If this DisplayAs is "", strValue stays empty, so the next entry is also
 					' treated as the first.
 					strValue = objViewDefCrit.DisplayAs
-					If strValue.ToUpper.IndexOf("OR") > -1 Then
+					If strValue.ToUpper.StartsWith("OR ") Then
 						strValue = strValue.Substring(3, strValue.Length - 3)
 					End If
-					If strValue.ToUpper.IndexOf("AND") > -1 Then
+					If strValue.ToUpper.StartsWith("AND ") Then
 						strValue = strValue.Substring(4, strValue.Length - 4)
 					End If
 				Else
