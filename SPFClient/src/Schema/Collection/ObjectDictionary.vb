@@ -164,7 +164,7 @@ Namespace Schema.Collection
                 End Select
             End Get
             Set(ByVal Value As IObject)
-                Item(searchType, searchValue) = Value
+                ReplaceItem(Item(searchType, searchValue), Value)
             End Set
 
         End Property
@@ -210,7 +210,7 @@ Namespace Schema.Collection
                 End If
             End Get
             Set(ByVal Value As IObject)
-                Item(index) = Value
+                ReplaceItem(Item(index), Value)
 
             End Set
 
@@ -241,7 +241,7 @@ Namespace Schema.Collection
 
             End Get
             Set(ByVal Value As SPF.Client.Schema.Interface.IObject)
-                Item(uid) = Value
+                ReplaceItem(Item(uid), Value)
 
             End Set
 
@@ -301,10 +301,35 @@ Namespace Schema.Collection
 
             End Get
             Set(ByVal Value As IObject)
-                ItemByObid(obid) = Value
+                ReplaceItem(ItemByObid(obid), Value)
             End Set
 
         End Property
+
+        ''' <summary>
+        ''' Replaces an existing object (if any) with the supplied one, keeping its sorted position
+        ''' </summary>
+        ''' <param name="pobjExisting"></param>
+        ''' <param name="pobjValue"></param>
+        ''' <remarks></remarks>
+        Private Sub ReplaceItem(ByVal pobjExisting As IObject, ByVal pobjValue As IObject)
+            Dim lintIndex As Integer = -1
+
+            If pobjExisting IsNot Nothing Then
+                If Sorted Then lintIndex = InnerArrayList.IndexOf(pobjExisting)
+                Remove(pobjExisting)
+            End If
+
+            If pobjValue IsNot Nothing Then
+                Add(pobjValue)
+                If Sorted AndAlso lintIndex >= 0 AndAlso InnerArrayList.Count > 0 _
+                    AndAlso InnerArrayList(InnerArrayList.Count - 1) Is pobjValue Then
+                    InnerArrayList.RemoveAt(InnerArrayList.Count - 1)
+                    InnerArrayList.Insert(lintIndex, pobjValue)
+                End If
+            End If
+
+        End Sub
 
 
         ''' <summary>
