@@ -112,7 +112,11 @@ Public Class ISPFColumnItem
                     ' cut, so values A and B give "A,B".
                     For Each ssc As DictionaryEntry In objComponents
                         objdePropertyValue = GetPropertyFromObj(ssc.Value, SPFCIPropertyDefUID)
-                        strResult &= objdePropertyValue.DisplayValue & ","
+                        If objdePropertyValue Is Nothing Then
+                            strResult &= ","
+                        Else
+                            strResult &= objdePropertyValue.DisplayValue & ","
+                        End If
                     Next
                     strResult = strResult.Substring(0, strResult.Length - 1)
                 End If
