@@ -476,8 +476,12 @@ Public Class ISPFDisplayItem
             Next
         Else
             ' A single entry is cut by the OBID's length without checking its prefix. A stored
-            ' value shorter than the OBID, including blank, throws ArgumentOutOfRangeException.
-            lstrValue = lstrValue.Substring(pstrRelatedOBID.Length)
+            ' value shorter than the OBID, including blank, gives an empty string.
+            If lstrValue.Length >= pstrRelatedOBID.Length Then
+                lstrValue = lstrValue.Substring(pstrRelatedOBID.Length)
+            Else
+                lstrValue = ""
+            End If
         End If
 
         Return lstrValue
