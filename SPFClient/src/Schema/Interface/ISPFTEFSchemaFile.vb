@@ -145,6 +145,7 @@ Public Class ISPFTEFSchemaFile
         ' nothing and return False, which callers turn into 16053.
         Dim blnSuccess As Boolean = False
         Dim strDBName As String = pstrEDSOutputFile
+        Dim objEDSPMSWriter As XmlTextWriter = Nothing
         Try
             Dim objPlants As IObjectDictionary = pobjToolInformation.Items("ISPFPlant")
             Dim lngCount As Long = objPlants.Count
@@ -154,7 +155,7 @@ Public Class ISPFTEFSchemaFile
                 Dim objPlant As IObject = objPlants.Item(0)
 
                 '** Instantiate writer object.
-                Dim objEDSPMSWriter As New XmlTextWriter(strDBName, System.Text.Encoding.UTF8)
+                objEDSPMSWriter = New XmlTextWriter(strDBName, System.Text.Encoding.UTF8)
 
                 '** Instantiate objects to be used
                 Dim strPlantId As String
@@ -251,6 +252,12 @@ Public Class ISPFTEFSchemaFile
         Catch ex As Exception
             ' Any failure is traced with the target path and then passed on to the caller.
             Tracing.Info(TracingTypes.ClientProcessing, String.Concat("Error creating the .eds session file at location:", strDBName))
+            If Not objEDSPMSWriter Is Nothing Then
+                Try
+                    objEDSPMSWriter.Close()
+                Catch
+                End Try
+            End If
             Throw ex
         End Try
         Return blnSuccess
