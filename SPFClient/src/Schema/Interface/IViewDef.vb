@@ -151,11 +151,11 @@ Namespace Schema.Interface
         ''' <summary>
         ''' Splits saved criteria text into one string per criterion. A criterion ends at the first
         ''' comma after its "||", so commas in the values stay inside it. For example,
-        ''' "=|a,b||AND,&gt;|7||" gives "=|a,b||AND" and "&gt;|7||". The result is Nothing when the
+        ''' "=|a,b||AND,&gt;|7||" gives "=|a,b||AND" and "&gt;|7||". The result is empty when the
         ''' text has no "||", and any text after the last comma that has no "||" is dropped.
         ''' </summary>
         Private Function SplitReportDetailCriteria(ByVal pstrSPFRptDetCriteria As String) As String()
-            Dim larrCriteria As String() = Nothing
+            Dim larrCriteria As String() = New String() {}
             Dim liCriteriaCount As Integer = 0
             Dim llngIdx As Integer = 0
             Dim llngIdxHld As Integer = 0
