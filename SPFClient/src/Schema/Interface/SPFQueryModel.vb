@@ -400,7 +400,7 @@ Namespace Schema.Interface
             Do While oEnumerator.MoveNext
                 oStep = CType(oEnumerator.Value.Interfaces("ISPFObjectWorkflowStep"), ISPFObjectWorkflowStep)
                 bLastStep = False
-                If intCount = oFirstSteps.Count Then
+                If intCount = oFirstSteps.Count - 1 Then
                     bLastStep = True
                 End If
                 oStep.CalculateStepDates(bLastStep)
@@ -578,7 +578,7 @@ Namespace Schema.Interface
                 Do While oNextStepEnum.MoveNext
                     oStep = CType(oNextStepEnum.Value.Interfaces("ISPFObjectWorkflowStep"), ISPFObjectWorkflowStep)
                     bLastStep = False
-                    If intCount = GetNextSteps.Count Then
+                    If intCount = GetNextSteps.Count - 1 Then
                         bLastStep = True
                     End If
                     oStep.CalculateStepDates(bLastStep)
@@ -598,9 +598,9 @@ Namespace Schema.Interface
             Dim strOffset As String = pobjDate.GetOffset()
             Dim oSPFDate As SPFDate = pobjDate
             Dim dtServer As Date
-            ' This compares only the date part of the local value with the full server value, so
+            ' This compares only the date parts of the local and server values, so
             ' the shift happens only when the local date differs from the server date.
-            If pobjDate.LocalDate.Date.CompareTo(pobjDate.ServerDate) <> 0 Then
+            If pobjDate.LocalDate.Date.CompareTo(pobjDate.ServerDate.Date) <> 0 Then
                 dtServer = pobjDate.ServerDate.AddHours(-CDbl(strOffset))
                 oSPFDate = SPFDate.CreateServer(dtServer)
             End If
