@@ -45,7 +45,7 @@ Public Class AttributeCollection
     Public ReadOnly Property IsSynchronized() As Boolean Implements ISmartAttributeCollection.IsSynchronized
 
         Get
-            Return True
+            Return False
         End Get
 
     End Property
@@ -53,7 +53,7 @@ Public Class AttributeCollection
     Public ReadOnly Property SyncRoot() As Object Implements ISmartAttributeCollection.SyncRoot
 
         Get
-            Return Nothing
+            Return Me
         End Get
 
     End Property
@@ -194,7 +194,11 @@ Public Class AttributeCollection
                 ReDim mobjInterfaces(mobjParentCollection.ParentObject.Interfaces.Count - 1)
                 mobjParentCollection.ParentObject.Interfaces.CopyTo(mobjInterfaces, 0)
                 mintInterfaceCounter = 0
-                mobjEnumerator = CType(mobjInterfaces(mintInterfaceCounter).Value, SPF.Client.Schema.Model.InterfaceBase).Properties.GetEnumerator
+                If mobjInterfaces.Length = 0 Then
+                    mobjEnumerator = mobjInterfaces.GetEnumerator
+                Else
+                    mobjEnumerator = CType(mobjInterfaces(mintInterfaceCounter).Value, SPF.Client.Schema.Model.InterfaceBase).Properties.GetEnumerator
+                End If
             End If
 
             Return mobjEnumerator
