@@ -221,7 +221,7 @@ Namespace Schema.Model
 
         Public Property IsReadOnly() As Boolean Implements SmartComponentModel.ISmartAttribute.IsReadOnly
             Get
-                Return False
+                Return True
             End Get
             Set(ByVal Value As Boolean)
 
