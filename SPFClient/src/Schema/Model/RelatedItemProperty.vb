@@ -113,6 +113,7 @@ Namespace Schema.Model
             Dim objContainer As SPF.Client.Schema.Collection.ContainerObjectDictionary = DirectCast(Me.GetInterface().IObject.Container, SPF.Client.Schema.Collection.ContainerObjectDictionary)
             If objContainer Is Nothing Then
                 MyBase.SetValue(value)
+                Exit Sub
             End If
             ' A name with no pick-list entry leads to the deferred branch below instead of
             ' creating a relationship.
@@ -129,13 +130,18 @@ Namespace Schema.Model
             If Me.mobjSourceObject Is Nothing Then
                 If objCurrentFKEntry IsNot Nothing Then
                     If String.IsNullOrEmpty(Me.mstrRelDefUID) Then
-                        Me.mstrRelDefUID = Me.mstrCurrRelUID
+                        Dim objKnownRel As SPF.Client.Schema.Interface.IObject = objContainer.Item(Me.mstrCurrRelUID)
+                        If objKnownRel IsNot Nothing Then
+                            Me.mstrRelDefUID = CType(objKnownRel.Interfaces("IRel"), SPF.Client.Schema.Interface.IRel).DefUID
+                        End If
                     End If
                     objCurrRel = Me.GetMatchingRelFromContainer(objContainer, Me.GetInterface().IObject, objCurrentFKEntry.IObject, Me.mstrRelDefUID)
                     If objCurrRel Is Nothing Then
                         objCurrRel = Me.GetMatchingRelFromDictionary(objContainer.ItemsUnderChange, Me.GetInterface().IObject, objCurrentFKEntry.IObject, Me.mstrRelDefUID)
                     End If
-                    Me.mstrCurrRelUID = objCurrRel.IObject.UID
+                    If objCurrRel IsNot Nothing Then
+                        Me.mstrCurrRelUID = objCurrRel.IObject.UID
+                    End If
                 End If
                 ' The relationship's owning end is reused for the new relationship. Its definition
                 ' UID replaces mstrRelDefUID so the new relationship has the same type.
@@ -171,8 +177,14 @@ Namespace Schema.Model
                 End If
             End If
             If objValueFKEntry IsNot Nothing Then
-                ' The owning end is always passed first and the picked entry second.
-                Dim objNewRel As SPF.Client.Schema.Interface.IRel = objContainer.CreateRel(Me.mstrRelDefUID, objEnd, objValueFKEntry)
+                ' The owning end is passed on its own side of the relationship and the picked entry
+                ' on the other.
+                Dim objNewRel As SPF.Client.Schema.Interface.IRel = Nothing
+                If Me.mblnIsEnd1OfRelationship Then
+                    objNewRel = objContainer.CreateRel(Me.mstrRelDefUID, objEnd, objValueFKEntry)
+                Else
+                    objNewRel = objContainer.CreateRel(Me.mstrRelDefUID, objValueFKEntry, objEnd)
+                End If
                 If objNewRel IsNot Nothing Then
                     If objCurrRel IsNot Nothing Then
                         ' The new relationship keeps the replaced one's ContainerID when that ID
@@ -186,7 +198,9 @@ Namespace Schema.Model
                     End If
                 End If
                 objContainer.Add(objValueFKEntry)
-                Me.mstrCurrRelUID = objNewRel.IObject.UID
+                If objNewRel IsNot Nothing Then
+                    Me.mstrCurrRelUID = objNewRel.IObject.UID
+                End If
                 ' Later changes will remove this relationship rather than terminate it. The source
                 ' object is cleared because the relationship now carries the owning end.
                 Me.mblnReplacedValue = True
