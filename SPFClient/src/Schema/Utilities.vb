@@ -287,7 +287,7 @@ Namespace Schema
             ' When End1 has a container object, the rel is given that same container.
             If Not pobjEnd1.Container Is Nothing Then
                 pobjIRel.IObject.Container = pobjEnd1.Container
-            ElseIf Not pobjEnd2.Children Is Nothing Then
+            ElseIf Not pobjEnd2.Container Is Nothing Then
                 pobjIRel.IObject.Container = pobjEnd2.Container
             End If
         End Sub
