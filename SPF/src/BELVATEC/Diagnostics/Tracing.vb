@@ -462,9 +462,9 @@ Public Class Tracing
                 ' When an inner exception exists it replaces the outer one in the message, and the
                 ' outer exception's text is not written.
                 If pobjException.InnerException Is Nothing Then
-                    WriteLoggingTrace(pobjException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
+                    WriteLoggingTrace(pobjException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 1, 0, TraceEventType.[Error], Nothing, lobjExtProperties)
                 Else
-                    WriteLoggingTrace(pobjException.InnerException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
+                    WriteLoggingTrace(pobjException.InnerException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 1, 0, TraceEventType.[Error], Nothing, lobjExtProperties)
                 End If
             Else
                 For Each lintCurrentRow In lintRowNumToDump
@@ -472,9 +472,9 @@ Public Class Tracing
                         SPF.Utilities.SQLUtilities.WriteSQL(pobjCommand, lintCurrentRow).Replace(vbCrLf, "")
 
                     If pobjException.InnerException Is Nothing Then
-                        WriteLoggingTrace(pobjException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
+                        WriteLoggingTrace(pobjException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 1, 0, TraceEventType.[Error], Nothing, lobjExtProperties)
                     Else
-                        WriteLoggingTrace(pobjException.InnerException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 4, 0, TraceEventType.Verbose, Nothing, lobjExtProperties)
+                        WriteLoggingTrace(pobjException.InnerException.ToString & "-" & lstrSQLCommand, pobjType.ToString, 1, 0, TraceEventType.[Error], Nothing, lobjExtProperties)
                     End If
                 Next
             End If
@@ -854,6 +854,7 @@ Public Class Tracing
         ' and is not passed through the listener. With neither listener present, the line goes to
         ' every registered listener through Trace.WriteLine.
         lstrSource = pobjType.ToString() + "fileOut"
+        SyncLock mobjSyncLock
         If System.Diagnostics.Trace.Listeners(lstrSource) IsNot Nothing Then
             lstrBaseSource = ""
             If mobjListenerFilePath.ContainsKey(lstrSource) Then
@@ -880,6 +881,7 @@ Public Class Tracing
             System.Diagnostics.Trace.WriteLine(lstrOutputLine.ToString)
 
         End If
+        End SyncLock
 
     End Sub
 
