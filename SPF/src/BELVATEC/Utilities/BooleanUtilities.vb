@@ -28,6 +28,7 @@ Public Class BooleanUtilities
     ''' Maps the same texts to 1 and all others to 0.
     ''' </summary>
     Public Shared Function ConvertToBooleanAsInteger(ByVal pstrValue As String) As Integer
+        If pstrValue Is Nothing Then Return ConvertToBooleanAsInteger(False)
         If pstrValue.ToUpper = "TRUE" Or
                 pstrValue.ToUpper = "+" Or
                 pstrValue.ToUpper = "1" Then
