@@ -105,9 +105,9 @@ Public Class UploadTransaction
                 pstrTargetURL = Path.Combine(lstrURL, "spffileservice.svc").Replace(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)
             End If
             Dim lobjUri = New System.Uri(pstrTargetURL)
-            ' Replace swaps every occurrence of the scheme text, not just the prefix. The port
+            ' Only the leading scheme is swapped. The port
             ' stays whatever the URL carried.
-            pstrTargetURL = pstrTargetURL.ToLower().Replace(lobjUri.Scheme, Uri.UriSchemeNetTcp)
+            pstrTargetURL = Uri.UriSchemeNetTcp & pstrTargetURL.ToLower().Substring(lobjUri.Scheme.Length)
         End If
 
         ' Get the time out for the request.
@@ -267,7 +267,7 @@ Public Class UploadTransaction
             lobjRequest.SendChunked = True
 
             ' Write data
-            Dim postDataLength As Long = postHeader.Length + lobjFile.Length + postFooter.Length
+            Dim postDataLength As Long = postHeader.Length + New FileInfo(lstrCompressedFile).Length + postFooter.Length
             lobjRequest.ContentLength = postDataLength
 
             Using myRequestStream As Stream = lobjRequest.GetRequestStream()
@@ -320,6 +320,8 @@ Public Class UploadTransaction
                             If lobjResponseXml.GetElementsByTagName("ERROR").Count > 0 Then
                                 Dim lobjInnerException As New Exception("File upload failed.")
                                 Throw New Exception(lobjResponseXml.GetElementsByTagName("ERROR").Item(0).InnerText.ToString(), lobjInnerException)
+                            Else
+                                Throw New Exception("File upload failed.")
                             End If
                         End If
                     End If
