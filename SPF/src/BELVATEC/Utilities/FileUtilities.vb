@@ -37,7 +37,7 @@ Public Class FileUtilities
         ' once we have downloaded the file
         ' push the file on to the PackFileToString
         ' function
-        Return PackFileToString(New FileInfo(lstrTempFileSavePath))
+        Return PackFileToString(New FileInfo(lstrTempFileSavePath), True)
 
     End Function
 
@@ -74,6 +74,10 @@ Public Class FileUtilities
 
         ' close the file stream
         lobjCompressedFileStream.Close()
+
+        ' remove the temporary compressed file and its folder
+        IO.File.Delete(lstrCompressedFilePath)
+        IO.Directory.Delete(IO.Path.GetDirectoryName(lstrCompressedFilePath))
 
         ' return a the byte array as base64 string
         Return Convert.ToBase64String(lbytCompressedFileBytes)
@@ -225,6 +229,7 @@ Public Class FileUtilities
         If IsFileCompressed(pstrUnCompressedFileSourcePath) Then
             Tracing.Info(TracingTypes.Core, "Source file is already compressed, copying source file to target path.")
             File.Copy(pstrUnCompressedFileSourcePath, pstrCompressedFileTargetPath)
+            If pblnDeleteSourceFile Then File.Delete(pstrUnCompressedFileSourcePath)
         Else
             Try
                 ' 3) open the uncompressed file
@@ -527,11 +532,12 @@ Public Class FileUtilities
                         ReDim lbytChunk((lintSizeCheck - lintPosition) - 1)
                     End If
 
-                    lgzipCompressedFileStream.Read(lbytChunk, 0, lbytChunk.Length)
+                    lintChunkSize = lgzipCompressedFileStream.Read(lbytChunk, 0, lbytChunk.Length)
+                    If lintChunkSize = 0 Then Exit While
 
-                    pobjOuputStream.Write(lbytChunk, 0, lbytChunk.Length)
+                    pobjOuputStream.Write(lbytChunk, 0, lintChunkSize)
 
-                    lintPosition += lbytChunk.Length
+                    lintPosition += lintChunkSize
 
                 End While
 
@@ -903,7 +909,7 @@ Public Class FileUtilities
             Tracing.Info(TracingTypes.Connectivity, "Downloading file from '" & pstrFileDownloadURL & "' to '" & lstrFileSavePath & "'.")
 
             ' attempt to download the file into the helper path
-            lobjWebClient = New WebClient
+            lobjWebClient = New TimeoutWebClient(lintTimeOut)
             lobjWebClient.CachePolicy = New System.Net.Cache.RequestCachePolicy(System.Net.Cache.RequestCacheLevel.NoCacheNoStore)
             lobjWebClient.Credentials = System.Net.CredentialCache.DefaultCredentials
             lobjWebClient.Proxy = System.Net.WebRequest.DefaultWebProxy
@@ -1019,6 +1025,24 @@ Public Class FileUtilities
 
 #End Region
 
+
+    Private Class TimeoutWebClient
+        Inherits WebClient
+
+        Private ReadOnly mintTimeOut As Integer
+
+        Public Sub New(ByVal pintTimeOut As Integer)
+            mintTimeOut = pintTimeOut
+        End Sub
+
+        Protected Overrides Function GetWebRequest(ByVal address As Uri) As WebRequest
+            Dim lobjRequest As WebRequest = MyBase.GetWebRequest(address)
+            If lobjRequest IsNot Nothing Then lobjRequest.Timeout = mintTimeOut
+            Dim lobjHttpRequest As HttpWebRequest = TryCast(lobjRequest, HttpWebRequest)
+            If lobjHttpRequest IsNot Nothing Then lobjHttpRequest.ReadWriteTimeout = mintTimeOut
+            Return lobjRequest
+        End Function
+    End Class
 
 End Class
 End Namespace
