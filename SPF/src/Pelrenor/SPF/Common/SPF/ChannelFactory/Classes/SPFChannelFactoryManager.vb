@@ -161,7 +161,11 @@ Namespace Pelrenor.SPF.Common.SPF.ChannelFactory.Classes
         '''     The handler accepts a <see cref="T:System.EventArgs" /> object and closes the channel factory.
         ''' </remarks>
         Private Sub OnFactoryFaulted(ByVal pobjSender As Object, ByVal e As EventArgs)
-            RemoveFactory(DirectCast(pobjSender, System.ServiceModel.ChannelFactory))
+            Try
+                RemoveFactory(DirectCast(pobjSender, System.ServiceModel.ChannelFactory))
+            Catch objException As CommunicationException
+                ' The factory has been aborted and evicted; nothing more to do in the event handler.
+            End Try
         End Sub
 
         ''' <summary>
@@ -203,10 +207,12 @@ Namespace Pelrenor.SPF.Common.SPF.ChannelFactory.Classes
 
                 ' The key is read back from the factory itself, so it matches the URI the factory
                 ' was stored under. If the entry is already gone, nothing is removed.
-                If mobjFactories.ContainsKey(objEndpointAddress) Then
-                    'Now remove from the collection
-                    mobjFactories.Remove(objEndpointAddress)
-                End If
+                SyncLock mobjSyncObject
+                    If mobjFactories.ContainsKey(objEndpointAddress) Then
+                        'Now remove from the collection
+                        mobjFactories.Remove(objEndpointAddress)
+                    End If
+                End SyncLock
             End Try
         End Sub
 
