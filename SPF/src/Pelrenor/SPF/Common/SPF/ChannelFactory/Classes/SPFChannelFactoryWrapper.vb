@@ -157,7 +157,8 @@ Namespace Pelrenor.SPF.Common.SPF.ChannelFactory.Classes
             strServiceUrl = pstrServerUrl
 
             If pstrServiceName.EndsWith(".svc", StringComparison.CurrentCultureIgnoreCase) = False Then
-                strServiceUrl += Convert.ToString("/") & pstrServiceName & ".svc"
+                If strServiceUrl.EndsWith("/") = False Then strServiceUrl += Convert.ToString("/")
+                strServiceUrl += pstrServiceName & ".svc"
             Else
                 If strServiceUrl.EndsWith("/") = False Then
                     strServiceUrl = strServiceUrl + "/"
