@@ -108,7 +108,13 @@ Namespace Pelrenor.SPF.Common.SPF.ChannelFactory.Classes
                     If Not DirectCast(mobjChannel, IClientChannel).State = CommunicationState.Faulted Then
                         ' Close throws on a faulted channel, which is why that state is aborted
                         ' instead.
-                        DirectCast(DirectCast(mobjChannel, IClientChannel), ICommunicationObject).Close()
+                        Try
+                            DirectCast(DirectCast(mobjChannel, IClientChannel), ICommunicationObject).Close()
+                        Catch ex As CommunicationException
+                            DirectCast(mobjChannel, IClientChannel).Abort()
+                        Catch ex As TimeoutException
+                            DirectCast(mobjChannel, IClientChannel).Abort()
+                        End Try
                     Else
                         DirectCast(mobjChannel, IClientChannel).Abort()
                     End If
