@@ -11,7 +11,9 @@ Namespace SPF.Common.FTR.Contracts.Types
     Public Class FTRServiceException
 
 #Region "Private Variables"
+        <DataMember(Name:="Message")> _
         Private mstrMessage As String
+        <DataMember(Name:="InnerException")> _
         Private mstrInnerException As String
 #End Region
 
@@ -36,7 +38,6 @@ Namespace SPF.Common.FTR.Contracts.Types
         ''' <summary>
         ''' The property used to get the error description.
         ''' </summary>
-        <DataMember()> _
         Public ReadOnly Property Message() As String
             Get
                 Return mstrMessage
@@ -46,7 +47,6 @@ Namespace SPF.Common.FTR.Contracts.Types
         ''' <summary>
         ''' The property used to get the exception message.
         ''' </summary>
-        <DataMember()> _
         Public ReadOnly Property InnerException() As String
             Get
                 Return mstrInnerException
