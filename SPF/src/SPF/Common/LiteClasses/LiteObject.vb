@@ -297,7 +297,7 @@ Namespace SPF.Common.LiteClasses
 
                 lobjIDefProps = New CustomConcurrentDictionary(Of String, String)
 
-                InterfaceAndProperties.TryAdd(pstrIDef, lobjIDefProps)
+                If Not InterfaceAndProperties.TryAdd(pstrIDef, lobjIDefProps) Then lobjIDefProps = Nothing
 
             End If
 
@@ -311,7 +311,7 @@ Namespace SPF.Common.LiteClasses
 
                     ' TryUpdate with Nothing as the comparison value succeeds only while the
                     ' stored value is still the placeholder.
-                    InterfaceAndProperties.TryUpdate(pstrIDef, lobjIDefProps, Nothing)
+                    If Not InterfaceAndProperties.TryUpdate(pstrIDef, lobjIDefProps, Nothing) Then InterfaceAndProperties.TryGetValue(pstrIDef, lobjIDefProps)
 
                 End If
 
@@ -523,7 +523,7 @@ Namespace SPF.Common.LiteClasses
                 ' earlier.
                 If objInterfaceAndProperties.Key = "IObject" Then
                     lxelInterface = lxelIObject
-                ElseIf objInterfaceAndProperties.Key = "ISchemaObj" Then
+                ElseIf objInterfaceAndProperties.Key = "ISchemaObj" AndAlso lxelISchema IsNot Nothing Then
                     lxelInterface = lxelISchema
                 Else
                     lxelInterface = lxdoDoc.CreateElement(objInterfaceAndProperties.Key)
@@ -534,9 +534,7 @@ Namespace SPF.Common.LiteClasses
                 If Not objInterfaceAndProperties.Value Is Nothing Then
                     For Each objPropValuePair As KeyValuePair(Of String, String) In objInterfaceAndProperties.Value
 
-                        If Not pblnAllProperties AndAlso Not ExcludeProperty(objPropValuePair.Key) Then
-                            lxelInterface.SetAttribute(objPropValuePair.Key, objPropValuePair.Value)
-                        Else
+                        If pblnAllProperties OrElse Not ExcludeProperty(objPropValuePair.Key) Then
                             lxelInterface.SetAttribute(objPropValuePair.Key, objPropValuePair.Value)
                         End If
 
