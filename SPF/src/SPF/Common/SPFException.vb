@@ -9,6 +9,7 @@ Namespace SPF.Common
         Inherits System.ApplicationException
 
         Private Shared mobjException As Exception
+        Private Shared ReadOnly mobjResourceLock As New Object()
 
         Public Sub New(ByVal pintClientNumber As Integer, ByVal pintServerNumber As Integer)
             Me.New(pintClientNumber, pintServerNumber, Nothing, Nothing)
@@ -25,11 +26,16 @@ Namespace SPF.Common
 
         Public Sub New(ByVal pintClientNumber As Integer, ByVal pintServerNumber As Integer, ByVal pstrParameters() As String, ByRef pobjInnerException As Exception)
             ' This lookup must come first, because it sets the ResourceType checked below.
-            Dim lstrMessage As String = SPFResources.GetString(pintClientNumber, pintServerNumber)
+            Dim lstrMessage As String
+            Dim leResourceType As SPFResources.eResourceTypes
+            SyncLock mobjResourceLock
+                lstrMessage = SPFResources.GetString(pintClientNumber, pintServerNumber)
+                leResourceType = SPFResources.ResourceType
+            End SyncLock
 
-            If SPFResources.ResourceType = SPFResources.eResourceTypes.CLIENT Then
+            If leResourceType = SPFResources.eResourceTypes.CLIENT Then
                 Throw New SPF.Client.SPFException(pintClientNumber, pstrParameters, pobjInnerException)
-            ElseIf SPFResources.ResourceType = SPFResources.eResourceTypes.SERVER Then
+            ElseIf leResourceType = SPFResources.eResourceTypes.SERVER Then
                 Throw New SPF.Server.SPFException(pintServerNumber, lstrMessage, pstrParameters, pobjInnerException)
             End If
         End Sub
