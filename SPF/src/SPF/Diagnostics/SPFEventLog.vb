@@ -14,7 +14,7 @@ Namespace SPF.Diagnostics
         ''' </summary>
         Public Shared Function WriteError(ByVal pstrEntry As String) As Boolean
             Try
-                Dim objLogger As New EventLog
+                Using objLogger As New EventLog
                 Dim enumWriteType As EventLogEntryType
 
                 enumWriteType = EventLogEntryType.Error
@@ -27,6 +27,7 @@ Namespace SPF.Diagnostics
                 objLogger.Source = APPLICATIONNAME
 
                 objLogger.WriteEntry(pstrEntry, enumWriteType)
+                End Using
 
                 Return True
             Catch ex As Exception
