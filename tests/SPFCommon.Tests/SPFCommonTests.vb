@@ -97,5 +97,16 @@ Public Class DateAndNumberTests
         Assert.False(NumberFormat.SplitUoM("abc", lstrNumber, lstrUoM, NumberStyles.Float, CultureInfo.InvariantCulture))
     End Sub
 
+    <Fact>
+    Public Sub AGroupedNumberKeepsItsValueInAnotherCulture()
+        Dim lobjCulture As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            Assert.Equal("1.234,999", NumberFormat.ToCurrentCulture_NumberFormat("1,234.999", "Double", True))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = lobjCulture
+        End Try
+    End Sub
+
 End Class
 

@@ -69,13 +69,13 @@ Namespace SPF
         Public Shared Function ToInvariantCulture_NumberFormat(pstrValue As String, pstrScopedBy As String, pblnIncludeThousandSeparator As Boolean) As String
             ToInvariantCulture_NumberFormat = String.Empty
 
-            Select Case pstrScopedBy.ToUpper
+            Select Case pstrScopedBy.ToUpperInvariant
                 Case "UOMLISTTYPE", "DOUBLE", "DOUBLETYPE"
                     Dim pdblValue As Double = 0
                     Dim pstrUnParsedValue As String = pstrValue
                     Dim pstrNumberPart As String = pstrValue
                     Dim pstrUoMPart As String = ""
-                    If pstrScopedBy.ToUpper = "UOMLISTTYPE" Then
+                    If pstrScopedBy.ToUpperInvariant = "UOMLISTTYPE" Then
                         Dim blnSplitUoMResult As Boolean = False
                         ' The ByRef arguments are positional: pstrUnParsedValue receives the
                         ' re-rendered number and pstrNumberPart the text before parsing.
@@ -108,13 +108,13 @@ Namespace SPF
         Public Shared Function ToCurrentCulture_NumberFormat(pstrValue As String, pstrScopedBy As String, pblnIncludeThousandSeparator As Boolean) As String
             ToCurrentCulture_NumberFormat = String.Empty
 
-            Select Case pstrScopedBy.ToUpper
+            Select Case pstrScopedBy.ToUpperInvariant
                 Case "UOMLISTTYPE", "DOUBLE", "DOUBLETYPE"
                     Dim pdblValue As Double = 0
                     Dim pstrUnParsedValue As String = pstrValue
                     Dim pstrNumberPart As String = pstrValue
                     Dim pstrUoMPart As String = ""
-                    If pstrScopedBy.ToUpper = "UOMLISTTYPE" Then
+                    If pstrScopedBy.ToUpperInvariant = "UOMLISTTYPE" Then
                         Dim blnSplitUoMResult As Boolean = False
                         blnSplitUoMResult = SplitUoM(pstrValue, pstrUnParsedValue, pstrUoMPart, NumberFormat.NumberStyles(pblnIncludeThousandSeparator), CultureInfo.InvariantCulture, pstrNumberPart)
                         If blnSplitUoMResult = False Then
@@ -142,7 +142,7 @@ Namespace SPF
             'Note this function will aslo strip leading 0, or trialing zeros after '.'
             If pstrNumber.Contains(FromNumberFormat.NumberGroupSeparator) Then
                 Dim pblnResult As Boolean = False
-                If pstrScopedBy.ToUpper = "INTEGER" Or pstrScopedBy.ToUpper = "INTTYPE" Then
+                If pstrScopedBy.ToUpperInvariant = "INTEGER" Or pstrScopedBy.ToUpperInvariant = "INTTYPE" Then
                     'Group handling for Integer
                     Dim pintValue As Integer = 0
 
@@ -166,7 +166,7 @@ Namespace SPF
                         ' The typed fraction digits are reused because "N" rounds to
                         ' NumberDecimalDigits, which is 2 for the invariant culture.
                         pstrTrailing = pstrNumber.Split(FromNumberFormat.NumberDecimalSeparator.ToCharArray)(1)
-                        Return pdblValue.ToString("N", ToNumberFormat).Split(ToNumberFormat.NumberDecimalSeparator.ToCharArray)(0) & ToNumberFormat.NumberDecimalSeparator & pstrTrailing
+                        Return Math.Truncate(pdblValue).ToString("N", ToNumberFormat).Split(ToNumberFormat.NumberDecimalSeparator.ToCharArray)(0) & ToNumberFormat.NumberDecimalSeparator & pstrTrailing
                     End If
                 End If
             Else
@@ -291,7 +291,7 @@ Namespace SPF
             If String.IsNullOrEmpty(pstrNumber) Then Return False
 
             If pstrNumber.Contains(pobjNumberFormat.NumberGroupSeparator) Then
-                Dim pstrNumberOutput As String = pdblNumber.ToString("N", pobjNumberFormat)
+                Dim pstrNumberOutput As String = Math.Truncate(pdblNumber).ToString("N", pobjNumberFormat)
                 If pstrNumber.Split(pobjNumberFormat.NumberDecimalSeparator.ToCharArray)(0) <> pstrNumberOutput.Split(pobjNumberFormat.NumberDecimalSeparator.ToCharArray)(0) Then
                     'Grouping is wrong
                     Return False
