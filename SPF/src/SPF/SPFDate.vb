@@ -267,7 +267,7 @@ Public Class SPFDate
             Return String.Empty
         Else
             If pobjFormatInformation Is Nothing Then pobjFormatInformation = DateTimeFormatInfo.CurrentInfo
-            Return ServerDate.ToString(pobjFormatInformation.ShortDatePattern)
+            Return LocalDate().ToString(pobjFormatInformation.ShortDatePattern)
         End If
     End Function
 
@@ -394,13 +394,13 @@ Public Class SPFDate
         datToDatE = mobjServerDate.AddHours(CDbl(GetOffset()))
 
         Dim ursDatefrom As DateTime
-        ursDatefrom = New DateTime(datToDatE.Year, datToDatE.Month, datToDatE.Day, datToDatE.Hour, datToDatE.Minute, datToDatE.Second, 0)
-        ursDatefrom = ursDatefrom.AddHours(CDbl(GetOffset()))
+        ursDatefrom = New DateTime(datToDatE.Year, datToDatE.Month, datToDatE.Day, 0, 0, 0, 0)
+        ursDatefrom = ursDatefrom.AddHours(-CDbl(GetOffset()))
 
         Dim ursDateTo As DateTime
-        ' The upper bound is 23:59:59.999 of the day of datToDatE, then shifted by the offset.
+        ' The upper bound is 23:59:59.999 of the day of datToDatE, then shifted back by the offset.
         ursDateTo = New DateTime(datToDatE.Year, datToDatE.Month, datToDatE.Day, 23, 59, 59, 999)
-        ursDateTo = ursDateTo.AddHours(CDbl(GetOffset()))
+        ursDateTo = ursDateTo.AddHours(-CDbl(GetOffset()))
 
         Return GetOffsetQuerySQL(ursDatefrom, ursDateTo)
 
@@ -425,8 +425,9 @@ Public Class SPFDate
             ' This reads the .DEFAULT profile under HKEY_USERS, not the current user. If the key
             ' is missing, OpenSubKey returns Nothing, GetValue then throws, and the catch returns
             ' "".
-            Dim u As RegistryKey = Registry.Users.OpenSubKey(".DEFAULT\Control Panel\International") ' Gets the key
-            Return CStr(u.GetValue("sShortDate"))
+            Using u As RegistryKey = Registry.Users.OpenSubKey(".DEFAULT\Control Panel\International") ' Gets the key
+                Return CStr(u.GetValue("sShortDate"))
+            End Using
         Catch ex As Exception
             Return ""
         End Try
@@ -434,8 +435,9 @@ Public Class SPFDate
     Private Function GetTimeFormat() As String
 
         Try
-            Dim u As RegistryKey = Registry.Users.OpenSubKey(".DEFAULT\Control Panel\International") ' Gets the key
-            Return CStr(u.GetValue("sTimeFormat"))
+            Using u As RegistryKey = Registry.Users.OpenSubKey(".DEFAULT\Control Panel\International") ' Gets the key
+                Return CStr(u.GetValue("sTimeFormat"))
+            End Using
         Catch ex As Exception
             Return ""
         End Try
@@ -485,10 +487,11 @@ Public Class SPFDate
     End Function
 
     Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
-        ' Return Nothing in an Integer function yields 0, so Nothing or a non-SPFDate compares as
-        ' equal. Dates are compared as local values in the current time zone.
-        If obj Is Nothing OrElse Not TypeOf (obj) Is SPFDate Then Return Nothing
-        Return LocalDate().CompareTo(DirectCast(obj, SPFDate).LocalDate())
+        ' Nothing sorts before any date. Return Nothing in an Integer function yields 0, so a
+        ' non-SPFDate compares as equal. Dates are compared by their server (UTC) values.
+        If obj Is Nothing Then Return 1
+        If Not TypeOf (obj) Is SPFDate Then Return Nothing
+        Return ServerDate.CompareTo(DirectCast(obj, SPFDate).ServerDate)
     End Function
 End Class
 End Namespace
