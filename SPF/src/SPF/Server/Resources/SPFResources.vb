@@ -172,7 +172,7 @@ Namespace SPF.Server.Resources
                     Next
 
                     '// try to create none cached version
-                    objResourceManager = New ResourceManager(DEFAULT_RESOURCE, objAssembly)
+                    objResourceManager = New ResourceManager(pstrResourceName, objAssembly)
                     ' Cached before the probe so a failed probe can remove it. A ResourceManager
                     ' loads lazily, so constructing it proves nothing.
                     mobjResourceManagers.Add(strResourceName, objResourceManager)
@@ -246,6 +246,9 @@ Namespace SPF.Server.Resources
 
         Public Shared Sub Clear()
             mobjResourceManager = Nothing
+            SyncLock mobjThreadLock
+                mobjResourceManagers.Clear()
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -268,7 +271,6 @@ Namespace SPF.Server.Resources
         Private Shared Function SearchForString(ByVal pstrKey As String, _
                                                 ByVal pobjCurrentCulture As CultureInfo) As String
             Dim objEnumerator As IEnumerator
-            objEnumerator = mobjResourceManagers.GetEnumerator
             Dim objResourceManager As ResourceManager
 
             ' Set return value to empty.
@@ -278,6 +280,8 @@ Namespace SPF.Server.Resources
             Dim objDictionaryEntry As DictionaryEntry
 
 
+            SyncLock mobjThreadLock
+            objEnumerator = mobjResourceManagers.GetEnumerator
             While objEnumerator.MoveNext
 
                 '// get the first from the array
@@ -334,6 +338,7 @@ Namespace SPF.Server.Resources
                 End If
 
             End While
+            End SyncLock
 
             Return strReturn
 
