@@ -123,9 +123,9 @@ Namespace SPF.Utilities
                 pstrTargetLocation = Me.FileDownloadToPath
             End If
 
-            Tracing.Info(TracingTypes.General, "Calling DownloadFile() to download file from " & Me.FileDownloadURL & " to target location " & pstrTargetLocation)
+            Tracing.Info(TracingTypes.General, "Calling DownloadFile() to download file from " & strSource & " to target location " & pstrTargetLocation)
 
-            FileUtilities.DownloadFile(Me.FileDownloadURL, pstrTargetLocation)
+            FileUtilities.DownloadFile(strSource, pstrTargetLocation)
         End Sub
 
         Public Sub Download()
