@@ -55,7 +55,7 @@ Namespace SPF.Utilities
         Public Shared Function WriteParamsAsString(ByVal value As IDbCommand) As String
             Dim lstrResult As String
 
-            If value.CommandText.Contains("INSERT INTO DATAOBJPR(OBID,OBJOBID") Then
+            If Debugger.IsAttached AndAlso value.CommandText.Contains("INSERT INTO DATAOBJPR(OBID,OBJOBID") Then
                 Debugger.Break()
             End If
 
