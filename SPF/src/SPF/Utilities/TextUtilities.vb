@@ -14,11 +14,11 @@ Namespace SPF.Utilities
         ''' <returns>The mapped string including any specified values is successful, or an empty string
         ''' if mapping should not occur.</returns>
         ''' <remarks>An argument index (if present) must start with a '$' character followed by a series of decimal dgits.
-        ''' Argument index zero refers to the first argument value provided, one refers to the second argument value and so on.
+        ''' Argument index one refers to the first argument value provided, two refers to the second argument value and so on.
         ''' Use double '$' characters to specify a literal '$' within the string. Examples show string and arguments
         ''' before the string to be mapped, and the results show the mapped string.
-        ''' Example: I have $0, do you have $1? {"pens", "paper"} = 'I have pens, do you have paper?'
-        ''' Example: What about $$$0? {"$50"} = 'What about $50?'
+        ''' Example: I have $1, do you have $2? {"pens", "paper"} = 'I have pens, do you have paper?'
+        ''' Example: What about $$$1? {"50"} = 'What about $50?'
         ''' Example: I have $4 and $9! - There are no elements for which to map $4, $9, results in an empty string.
         ''' Example: I have $2 and $1443! - If at least one element in the array should not be mapped, no mapping occurs.
         ''' </remarks>
@@ -96,10 +96,10 @@ Namespace SPF.Utilities
                             'Reset the value of index
                             blnHaveEncounteredDollar = True
                             intIndexValue = 0
-                            ' A '$' straight after the placeholder starts a new one, so "$1$2"
-                            ' maps both. Any other character becomes the first pending literal
-                            ' character.
-                            blnHaveProcessedDigit = If(blnEndOfString = False AndAlso arrChars(intCharIndex) = "$"c, True, False)
+                            ' A '$' straight after a placeholder with digits starts a new one, so "$1$2"
+                            ' maps both. Any other character, or a '$' straight after a lone '$',
+                            ' becomes the first pending literal character.
+                            blnHaveProcessedDigit = If(blnEndOfString = False AndAlso arrChars(intCharIndex) = "$"c AndAlso intStartIndex > 1, True, False)
                             intStartIndex = 1
                             intLastIndexValue = intCharIndex
                         End If
@@ -136,8 +136,7 @@ Namespace SPF.Utilities
 
                 ' No text was written, so either no placeholder ended (return the string
                 ' unchanged) or every placeholder mapped to nothing (return "", as "$4" with no
-                ' values does). Otherwise the mapped text is passed through once more without
-                ' values, and text with no '$' comes back unchanged.
+                ' values does). Otherwise the mapped text is returned.
                 If (objMappedStringBuilder Is Nothing) Then
                     If (Not blnHaveEncounteredDollar) Then
                         ' No '$s' were encountered and no replacements parameters, so return entire string.
@@ -148,7 +147,7 @@ Namespace SPF.Utilities
                     End If
                 Else
                     'Build a string from our formed string 
-                    Return ReplaceDollarPlaceholders(objMappedStringBuilder.ToString)
+                    Return objMappedStringBuilder.ToString
                 End If
             End If
             ' Nothing or an empty string is returned as given.
@@ -183,10 +182,12 @@ Namespace SPF.Utilities
                     lstrLine = lstrLine & lstrChar
 
                 Else
-                    ' Every character other than an ASCII letter or digit becomes '%' plus its
-                    ' character code in hex, without zero padding. A space (32) gives "%20", but a
-                    ' tab (9) gives "%9".
-                    lstrLine = lstrLine & "%" & Hex(Asc(lstrChar))
+                    ' Every character other than an ASCII letter or digit becomes '%' plus each of
+                    ' its UTF-8 bytes as two hex digits. A space (32) gives "%20", and a
+                    ' tab (9) gives "%09".
+                    For Each lbytChar As Byte In Encoding.UTF8.GetBytes(lstrChar)
+                        lstrLine = lstrLine & "%" & lbytChar.ToString("X2")
+                    Next
                 End If
 
             Next
@@ -205,14 +206,14 @@ Namespace SPF.Utilities
             Dim lstrKeyword As String = ""
             Dim lstrText As String = lstrValue
 
-            ' The first keyword in this order that occurs anywhere, even inside a word, is used.
+            ' The first keyword in this order that occurs as a separate word is used.
             ' "FRIENDS" contains "ENS", but it is not a separate word there, so the value falls
             ' through to plain sentence case, "Friends".
-            If lstrText.IndexOf("ENS") > -1 Then
+            If HasKeyword(lstrText, "ENS") Then
                 lstrKeyword = "ENS"
-            ElseIf lstrText.IndexOf("FTR") > -1 Then
+            ElseIf HasKeyword(lstrText, "FTR") Then
                 lstrKeyword = "FTR"
-            ElseIf lstrText.IndexOf("API") > -1 Then
+            ElseIf HasKeyword(lstrText, "API") Then
                 lstrKeyword = "API"
             End If
 
@@ -227,7 +228,8 @@ Namespace SPF.Utilities
                 ElseIf lstrText.EndsWith(" " & lstrKeyword) Then
                     Return lstrText.Substring(0, 1).ToUpper & lstrText.Substring(1, (lstrText.Length - (lstrKeyword.Length + 1))).ToLower & lstrText.Substring(lstrText.IndexOf(lstrKeyword), lstrKeyword.Length).ToUpper
                 ElseIf lstrText.IndexOf(" " & lstrKeyword & " ") > -1 Then
-                    Return lstrText.Substring(0, 1).ToUpper & lstrText.Substring(1, lstrText.IndexOf(lstrKeyword) - 1).ToLower & lstrText.Substring(lstrText.IndexOf(lstrKeyword), lstrKeyword.Length).ToUpper & lstrText.Substring(lstrText.IndexOf(lstrKeyword) + lstrKeyword.Length).ToLower
+                    Dim lintKeywordIndex As Integer = lstrText.IndexOf(" " & lstrKeyword & " ") + 1
+                    Return lstrText.Substring(0, 1).ToUpper & lstrText.Substring(1, lintKeywordIndex - 1).ToLower & lstrText.Substring(lintKeywordIndex, lstrKeyword.Length).ToUpper & lstrText.Substring(lintKeywordIndex + lstrKeyword.Length).ToLower
                 Else
                     ' With no keyword, the first character is upper case and the rest lower, e.g.
                     ' "HELLO WORLD" gives "Hello world".
@@ -240,6 +242,10 @@ Namespace SPF.Utilities
         Private Shared Function IsAlphaNum(ByVal lstrInput As String) As Boolean
             ' Only ASCII letters and digits count, so accented letters do not.
             Return InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890", lstrInput) <> 0
+        End Function
+
+        Private Shared Function HasKeyword(ByVal pstrText As String, ByVal pstrKeyword As String) As Boolean
+            Return pstrText = pstrKeyword OrElse pstrText.StartsWith(pstrKeyword & " ") OrElse pstrText.EndsWith(" " & pstrKeyword) OrElse pstrText.IndexOf(" " & pstrKeyword & " ") > -1
         End Function
 
         ''' <summary>
@@ -291,7 +297,7 @@ Namespace SPF.Utilities
             Inherits Uri
 
             Public Sub New(ByVal uriString As String)
-                MyBase.New(uriString)
+                MyBase.New(uriString, UriKind.RelativeOrAbsolute)
             End Sub
 
             Public Function EscapeString(ByVal str As String) As String
