@@ -48,7 +48,7 @@ Public Class ConfigurationAttribute
     ''' </summary>
     Public Shared Function HasConfigurationAttribute(ByVal pobjProperty As PropertyInfo, ByRef rstrXPath As String) As Boolean
         ' See if the property has custom attributes.
-        Dim objObject() As Object = pobjProperty.GetCustomAttributes(GetType(ConfigurationAttribute), True)
+        Dim objObject() As Object = Attribute.GetCustomAttributes(pobjProperty, GetType(ConfigurationAttribute), True)
         If objObject.Length = 1 Then
             rstrXPath = CType(objObject(0), ConfigurationAttribute).ConfigAttribute
             Return True
