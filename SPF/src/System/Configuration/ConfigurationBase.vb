@@ -236,7 +236,15 @@ Public MustInherit Class ConfigurationBase
             ' a save during load.
             mtypConfigurationState = ConfigurationStates.Opening
             ' Retrieve data from the file.
-            Dim objNode As XmlNode = XMLDocument.SelectSingleNode("/configuration")
+            Dim strRootXPath As String = ""
+            ConfigurationAttribute.HasConfigurationAttribute(Me.GetType(), strRootXPath)
+            If strRootXPath = "" Then
+                strRootXPath = "configuration"
+            End If
+            Dim objNode As XmlNode = XMLDocument.SelectSingleNode("/" & strRootXPath)
+            If objNode Is Nothing Then
+                objNode = XMLDocument.SelectSingleNode("/configuration")
+            End If
             ' Covers a loaded file that has no configuration root.
             If objNode Is Nothing Then
                 objNode = XMLDocument.AppendChild(XMLDocument.CreateElement("configuration"))
@@ -258,7 +266,7 @@ Public MustInherit Class ConfigurationBase
             If Not mobjXMLDocument.InnerXml.Contains(pstrTagToAdd) Then
                 Dim tag = mobjXMLDocument.CreateElement(pstrTagToAdd)
                 tag.SetAttribute("dir", "")
-                mobjXMLDocument.SelectSingleNode("configuration").AppendChild(tag)
+                mobjXMLDocument.DocumentElement.AppendChild(tag)
                 result = True
             End If
         Catch ex As Exception
@@ -305,6 +313,7 @@ Public MustInherit Class ConfigurationBase
     Protected Overridable Sub OnClose(ByVal e As EventArgs)
         If State = ConfigurationStates.Open Then
             OnSave(EventArgs.Empty)
+            mtypConfigurationState = ConfigurationStates.Closed
         End If
     End Sub
 
