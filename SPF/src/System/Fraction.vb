@@ -94,8 +94,8 @@ Public Class Fraction
     ''' Cross-multiplied sum, reduced afterwards. For example, 1/2 + 1/3 = (3+2)/6 = 5/6.
     ''' </summary>
     Public Shared Operator +(ByVal a As Fraction, ByVal b As Fraction) As Fraction
-        Dim num As Decimal = CDec(a.num * b.den) + CDec(b.num * a.den)
-        Dim den As Decimal = CDec(a.den * b.den)
+        Dim num As Decimal = CDec(a.num) * CDec(b.den) + CDec(b.num) * CDec(a.den)
+        Dim den As Decimal = CDec(a.den) * CDec(b.den)
         Return New Fraction(num, den)
     End Operator
 
@@ -108,8 +108,8 @@ Public Class Fraction
     End Operator
 
     Public Shared Operator -(ByVal a As Fraction, ByVal b As Fraction) As Fraction
-        Dim num As Decimal = CDec(a.num * b.den) - CDec(b.num * a.den)
-        Dim den As Decimal = CDec(a.den * b.den)
+        Dim num As Decimal = CDec(a.num) * CDec(b.den) - CDec(b.num) * CDec(a.den)
+        Dim den As Decimal = CDec(a.den) * CDec(b.den)
         Return New Fraction(num, den)
     End Operator
 
@@ -139,8 +139,8 @@ Public Class Fraction
     ''' The denominator here is zero only when b is zero.
     ''' </summary>
     Public Shared Operator /(ByVal a As Fraction, ByVal b As Fraction) As Fraction
-        Dim num As Decimal = CDec(a.num * b.den)
-        Dim den As Decimal = CDec(a.den * b.num)
+        Dim num As Decimal = CDec(a.num) * CDec(b.den)
+        Dim den As Decimal = CDec(a.den) * CDec(b.num)
         If Decimal.Compare(den, Decimal.Zero) = 0 Then
             Throw New DivideByZeroException()
         Else
@@ -160,8 +160,8 @@ Public Class Fraction
     ''' Each part is raised through Double. For example, (2/3)^2 = 4/9.
     ''' </summary>
     Public Shared Operator ^(ByVal a As Fraction, ByVal b As Integer) As Fraction
-        Dim num As Decimal = CDec(System.Math.Pow(a.num, b))
-        Dim den As Decimal = CDec(System.Math.Pow(a.den, b))
+        Dim num As Decimal = CDec(System.Math.Pow(If(b < 0, a.den, a.num), System.Math.Abs(b)))
+        Dim den As Decimal = CDec(System.Math.Pow(If(b < 0, a.num, a.den), System.Math.Abs(b)))
         Return New Fraction(num, den)
     End Operator
 
