@@ -16,7 +16,7 @@ Public Class ProcessLog
         mblnIncludeDateTime = pblnIncludeDateTime
         ' MyBase.Write skips the override, so the header never gets a timestamp.
         MyBase.Write("Progress Log File - " & mstrProcessName & " - " & pstrFullPath)
-        MyBase.Write("")
+        MyBase.Write(NewLine)
     End Sub
 
     Public Overrides Sub Write(ByVal pstrOutput As String)
