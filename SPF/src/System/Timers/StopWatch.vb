@@ -29,8 +29,10 @@ Public Class StopWatch
     End Sub
 
     Public Sub [Stop]()
-        mobjDateStop = Date.Now
-        mobjTimeSpan = mobjTimeSpan.Add(mobjDateStop.Subtract(mobjDateStart))
+        If mobjDateStop = Nothing Then
+            mobjDateStop = Date.Now
+            mobjTimeSpan = mobjTimeSpan.Add(mobjDateStop.Subtract(mobjDateStart))
+        End If
     End Sub
 
     ''' <summary>
@@ -40,8 +42,10 @@ Public Class StopWatch
     Public Sub Pause()
 
         mblnIsPaused = True
-        mobjDateStop = Date.Now
-        mobjTimeSpan = mobjTimeSpan.Add(mobjDateStop.Subtract(mobjDateStart))
+        If mobjDateStop = Nothing Then
+            mobjDateStop = Date.Now
+            mobjTimeSpan = mobjTimeSpan.Add(mobjDateStop.Subtract(mobjDateStart))
+        End If
 
     End Sub
 
@@ -79,12 +83,12 @@ Public Class StopWatch
     End Sub
 
     ''' <summary>
-    ''' TimeSpan.Milliseconds is only the 0–999 component, so 1.5 seconds shows as 500.
+    ''' TimeSpan.TotalMilliseconds is the whole duration, so 1.5 seconds shows as 1500.
     ''' </summary>
     Public Sub WriteToDebugWarning(pstrOperation As String)
 
         Tracing.Warning(TracingTypes.Performance,
-                        pstrOperation & ": " & Me.TimeSpan.Milliseconds.ToString(),
+                        pstrOperation & ": " & Me.TimeSpan.TotalMilliseconds.ToString(),
                         ToString())
 
     End Sub
