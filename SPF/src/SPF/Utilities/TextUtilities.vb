@@ -301,7 +301,7 @@ Namespace SPF.Utilities
             End Sub
 
             Public Function EscapeString(ByVal str As String) As String
-                Return String.Empty
+                Return Uri.EscapeString(str)
             End Function
 
         End Class
