@@ -955,6 +955,7 @@ Public Class Tracing
         lstrOutputLine.Append(pobjTraceArgs.Duration)
 
         lstrSource = pobjTracingType.ToString() + "fileOut"
+        SyncLock mobjSyncLock
         If System.Diagnostics.Trace.Listeners(lstrSource) IsNot Nothing Then
             lstrBaseSource = ""
             If mobjListenerFilePath.ContainsKey(lstrSource) Then
@@ -979,6 +980,7 @@ Public Class Tracing
             System.Diagnostics.Trace.WriteLine(lstrOutputLine.ToString)
 
         End If
+        End SyncLock
 
     End Sub
 
