@@ -369,9 +369,7 @@ Namespace Administration
                     mintAuthorisationAttemptCnt = 1
                     Tracing.Info(TracingTypes.ApplicationWarning, Date.Now.ToString & ": ServerClasses.SPFServer.IsAuthenticated.5 -  Successfully authenticated server " & Me.Name & ". URL identifying server and ping.html page is " & StartURL)
 
-                    ' True here, since GetResponse returned. The response is closed so that its
-                    ' connection goes back to the pool; open ones block later requests.
-                    objHttpWebResponse.Close()
+                    ' True here, since GetResponse returned. The response is closed in Finally.
                     Return objHttpWebRequest.HaveResponse
 
                     'If it is a WebException - derive the message and throw a custom SPFException ....
@@ -407,6 +405,8 @@ Namespace Administration
 
                 Finally
 
+                    ' The response is closed so that its connection goes back to the pool; open ones
+                    ' block later requests.
                     If objHttpWebResponse IsNot Nothing Then objHttpWebResponse.Close()
 
                 End Try
