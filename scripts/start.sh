@@ -15,7 +15,7 @@ cd "$ROOT"
 grep -q "127.0.0.1:$SPF_PORT\"" "$SITE/Web.config" || { echo "Web.config does not name SPF_PORT $SPF_PORT of scripts/ports.env" >&2; exit 1; }
 # Builds a project when its output is missing or older than a source of the repository.
 build() {
-    if [ ! -f "$2" ] || [ -n "$(find 0*/src stubs -newer "$2" \( -name '*.cs' -o -name '*.vb' -o -name '*proj' -o -name '*.xml' \) -not -path '*/obj/*' -not -path '*/bin/*' -print -quit)" ]; then
+    if [ ! -f "$2" ] || [ -n "$(find */src stubs -newer "$2" \( -name '*.cs' -o -name '*.vb' -o -name '*proj' -o -name '*.xml' \) -not -path '*/obj/*' -not -path '*/bin/*' -print -quit)" ]; then
         dotnet build -v q -nologo "$1" >"$RUN_DIR/build.log" 2>&1 || { echo "build of $1 failed, see $RUN_DIR/build.log" >&2; return 1; }
         touch "$2"
     fi
