@@ -168,13 +168,13 @@ Public Class FileUtilities
         ' create new sid for 'Everyone' group
         SI = New Principal.SecurityIdentifier(Principal.WellKnownSidType.WorldSid, Nothing)
 
-        ' add new rule to file
-        FS.AddAccessRule(New AccessControl.FileSystemAccessRule(SI, AccessControl.FileSystemRights.FullControl, AccessControl.AccessControlType.Allow))
+        ' add new rule to file: everyone may read it, but not alter or replace it
+        FS.AddAccessRule(New AccessControl.FileSystemAccessRule(SI, AccessControl.FileSystemRights.Read, AccessControl.AccessControlType.Allow))
 
         ' protect the file from inheritance, keeping the inherited rules
         FS.SetAccessRuleProtection(True, True)
 
-        ' ensure that everyone can access this file 
+        ' ensure that everyone can read this file 
         ' even if it has to be moved manually!
         IO.File.SetAccessControl(pstrUnpackedFilePath, FS)
 
