@@ -248,10 +248,27 @@ Public Class ExceptionsMachineTests
     End Sub
 
     <Fact>
+    Public Sub AServerExceptionInsideAThrownOneKeepsItsFramesInOrderAheadOfTheOuterFrames()
+        Dim objException As Exception = Nothing
+        ' Lines of the server's text may be separated by more than one line break.
+        Dim strBreak As String = Environment.NewLine & Environment.NewLine
+        Try
+            Throw New InvalidOperationException("outer", New Global.SPF.Server.SerializableException("server failed",
+                "   at Plant.Routines.Load()" & strBreak & "   at Plant.Routines.Check()" & strBreak & "   at Plant.Service.Run()"))
+        Catch exc As InvalidOperationException
+            objException = exc
+        End Try
+        Dim objFrames = New ExceptionsMachine(objException).ExceptionsXML.DocumentElement.ChildNodes.Cast(Of XmlElement)().ToList()
+        Assert.Equal({"Load()", "Check()", "Run()", "AServerExceptionInsideAThrownOneKeepsItsFramesInOrderAheadOfTheOuterFrames"}, objFrames.Select(Function(x) x.GetAttribute("Method")))
+    End Sub
+
+    <Fact>
     Public Sub AServerExceptionWithoutStackTextGetsOnePlaceholderFrame()
-        Dim objFrames = New ExceptionsMachine(New Global.SPF.Server.SerializableException("lost", "")).ExceptionsXML.DocumentElement.ChildNodes
-        Assert.Equal(1, objFrames.Count)
-        Assert.Equal("Unknown", DirectCast(objFrames(0), XmlElement).GetAttribute("Method"))
+        For Each strStackTrace As String In {"", Nothing}
+            Dim objFrames = New ExceptionsMachine(New Global.SPF.Server.SerializableException("lost", strStackTrace)).ExceptionsXML.DocumentElement.ChildNodes
+            Assert.Equal(1, objFrames.Count)
+            Assert.Equal("Unknown", DirectCast(objFrames(0), XmlElement).GetAttribute("Method"))
+        Next
     End Sub
 
     <Fact>

@@ -92,9 +92,10 @@ Namespace Dialogs.SPEDialog.Classes
             End If
 
             If pobjException.GetType().Name.Contains("SPFServerException") OrElse pobjException.GetType().FullName.Contains("SPF.Server.SerializableException") Then
-                ' These exceptions carry their frames only as text. Splitting on CR and LF
-                ' separately leaves an empty entry between lines, which the check below skips.
-                Dim strExceptions As String() = pobjException.StackTrace.Trim().Split(System.Environment.NewLine.ToCharArray())
+                ' These exceptions carry their frames only as text, which may be missing. Splitting
+                ' on CR and LF separately would leave an empty entry between lines; these are
+                ' dropped, so each frame's index is its place among the frames.
+                Dim strExceptions As String() = If(pobjException.StackTrace, "").Trim().Split(System.Environment.NewLine.ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                 Dim intCount As Integer = 0
 
                 If pobjException.StackTrace <> "" Then
