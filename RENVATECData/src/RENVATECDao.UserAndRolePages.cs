@@ -625,7 +625,8 @@ namespace RENVATEC.Data
         /// <summary>
         /// Gets roles with managed roles.
         /// </summary>
-        private void GetRolesWithManagedRoles()
+        /// <returns>Each role followed by its managed child roles; empty when no roles are defined.</returns>
+        private IList<RENVATECRole> GetRolesWithManagedRoles()
         {
             Type type = MethodInfo.GetCurrentMethod().ReflectedType;
             string loggerAPI = string.Format(RENVATECStrings.Properties.Resources.RENVATECLoggerAPIBaseFormat, (object)(type != (Type)null ? type.FullName : string.Empty), (object)MethodBase.GetCurrentMethod().Name);
@@ -636,12 +637,12 @@ namespace RENVATEC.Data
                 // Get structured role objects.
                 StructuredObjectCollection structuredRoles = RENVATECGetRoles();
 
-                // A null or empty role set ends the method early, with only a log entry.
+                // A null or empty role set ends the method early with an empty list.
                 if (structuredRoles == null || structuredRoles.Count == 0)
                 {
                     logger.LogInfo("[LOG INFO RETURN] No user roles defined.");
                     logger.LogExit(loggerAPI);
-                    return;
+                    return new List<RENVATECRole>();
                 }
 
                 // Init.
@@ -662,6 +663,7 @@ namespace RENVATEC.Data
                 }
 
                 logger.LogExit(loggerAPI);
+                return roleList;
             }
             catch (Exception exp)
             {
