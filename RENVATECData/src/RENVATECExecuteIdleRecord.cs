@@ -96,9 +96,12 @@ namespace RENVATEC.Data
         /// <returns>True for success. False otherwise.</returns>
         public override bool CopyTo(IObject obj)
         {
-            // Only the base properties are written. The idle times and the record link are read
-            // from the store but never written back here.
+            // The base properties and the idle times are written. The record link is read from
+            // the store but never written back here.
             bool changed = base.CopyTo(obj);
+
+            changed |= SetPropertyValue(obj, "IMMSExecuteIdleRecord", "RENVATECExecuteIdleStartTime", typeof(DateTime), RENVATECExecuteIdleStartTime);
+            changed |= SetPropertyValue(obj, "IMMSExecuteIdleRecord", "RENVATECExecuteIdleEndTime", typeof(DateTime), RENVATECExecuteIdleEndTime);
 
             return changed;
         }
