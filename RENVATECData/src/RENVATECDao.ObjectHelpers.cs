@@ -772,13 +772,14 @@ namespace RENVATEC.Data
         private static void ResizeImage(string i_Filename, int imageWidth)
         {
             // The whole file is read into memory before decoding, so the source file is not held
-            // open by the decoded image and can be overwritten by the Save below.
+            // open by the decoded image and can be overwritten by the Save below. The picture is
+            // copied while its stream is still open, since a decoded image reads from its stream.
             byte[] data = File.ReadAllBytes(i_Filename);
             Image image;
             using (var mem = new MemoryStream())
             {
                 mem.Write(data, 0, data.Length);
-                image = Image.FromStream(mem);
+                using (Image decoded = Image.FromStream(mem)) image = new Bitmap(decoded);
             }
             // Height keeps the aspect ratio with integer division, e.g. a 1400x1050 picture at
             // width 350 gives 350*1050/1400 = 262. The result always has the requested width, so
