@@ -753,6 +753,8 @@ namespace RENVATEC.Data
             if (i_WorkflowStep != null && i_WorkflowStep.Interfaces.Contains("ISPFWorkflowStep") && i_WorkflowStep.Interfaces.Contains("ISPFObjectWorkflowStep"))
             {
                 i_WorkflowStep.Interfaces["ISPFObjectWorkflowStep"].Properties["SPFStepTargetDate"].SetValue(SPFDate.CreateServer(i_NewTarget));
+                i_WorkflowStep.Interfaces["ISPFObjectWorkflowStep"].Properties["SPFPlannedDate"].SetValue(SPFDate.CreateServer(i_NewPlanned));
+                i_WorkflowStep.Interfaces["ISPFWorkflowStep"].Properties["SPFStepDuration"].SetValue(i_NewDuration);
 
                 // The changed step node is wrapped in a Container element and sent through the
                 // InternalLoader request.
