@@ -72,6 +72,26 @@ Public Class FileUtilitiesTests
 
 End Class
 
+Public Class ConfigurationTests
+
+    Private Class PlainSettings
+        Inherits Global.System.Configuration.ConfigurationBase
+    End Class
+
+    <Fact>
+    Public Sub AReadOnlySettingsFileIsNotWrittenOnOpenSaveOrClose()
+        Dim lstrPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
+        Dim lstrText As String = "<configuration><kept dir=""x"" /></configuration>"
+        File.WriteAllText(lstrPath, lstrText)
+        Dim objSettings As New PlainSettings With {.FilePath = lstrPath, .IsReadOnly = True}
+        objSettings.Open()
+        objSettings.Save()
+        objSettings.Close()
+        Assert.Equal(lstrText, File.ReadAllText(lstrPath))
+    End Sub
+
+End Class
+
 Public Class DateAndNumberTests
 
     <Fact>

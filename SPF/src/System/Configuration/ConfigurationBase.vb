@@ -189,13 +189,13 @@ Public MustInherit Class ConfigurationBase
                 If Not FilePath.Contains("../Settings.xml") Then
                     'Add the nodes if not already there
                     Dim res = AddTagToSettings("Browsed")
-                    'Save only if there were changes
-                    If res Then mobjXMLDocument.Save(FilePath)
+                    'Save only if there were changes, and never over a read-only file
+                    If res AndAlso Not IsReadOnly Then mobjXMLDocument.Save(FilePath)
                 End If
                 Dim result = AddTagToSettings("Exported")
 
-                'Save only if there were changes
-                If result Then mobjXMLDocument.Save(FilePath)
+                'Save only if there were changes, and never over a read-only file
+                If result AndAlso Not IsReadOnly Then mobjXMLDocument.Save(FilePath)
             Else
                 ' New file: the default nodes are saved first, then read back like a loaded file.
                 Try
@@ -278,10 +278,10 @@ Public MustInherit Class ConfigurationBase
 
     ''' <summary>
     ''' Builds a new document from the current property values only. Nodes in the file that no
-    ''' property maps to are not written back.
+    ''' property maps to are not written back. A read-only configuration is never written.
     ''' </summary>
     Protected Overridable Sub OnSave(ByVal e As EventArgs)
-        If State = ConfigurationStates.Open Then
+        If State = ConfigurationStates.Open AndAlso Not IsReadOnly Then
 
             ' Create a new configuration document.
             mobjXMLDocument = New XmlDocument
