@@ -258,4 +258,22 @@ Public Class SPFClientTests
         Assert.Equal("P1", nodContainer.SelectSingleNode("Container[@UpdatesOnly='True']/Pump/IObject/@OBID").Value)
     End Sub
 
+    <Fact>
+    Public Sub TheLatestValueOfAConsolidatedSetComesFromTheLastUpdatedObject()
+        Dim objSession As SPFSession = LogIn()
+        Dim objDoc As New XmlDocument
+        objDoc.LoadXml(PumpXml.Replace("P1", "P2").Replace("PU1", "PU2").Replace("P-101", "A-100").Replace("2024/02/01", "2024/05/01").Replace("Stages=""3""", "Stages=""5"""))
+        Dim objDictionary As New ObjectDictionary(objSession)
+        objDictionary.Add(LoadPump(objSession))
+        objDictionary.Add(objSession.InstantiateObject(objDoc.DocumentElement))
+        objDictionary.Sort("IObject", "Name")
+
+        Dim objLatest As SPF.SmartComponentModel.ISmartAttribute = objDictionary.GetLatestPropertyValueForConsolidatedSet("Stages")
+
+        Assert.Equal("5", objLatest.DisplayValue)
+        Assert.Equal(Drawing.Color.Yellow, objLatest.BackColor)
+        ' The dictionary is sorted back by name.
+        Assert.Equal("A-100", objDictionary.Item(0).Name)
+    End Sub
+
 End Class

@@ -1221,9 +1221,9 @@ Namespace Schema.Collection
         ''' <remarks></remarks>
         Public Function GetLatestPropertyValueForConsolidatedSet(ByVal pstrPropertyDefUID As String) As ISmartAttribute Implements IObjectDictionary.GetLatestPropertyValueForConsolidatedSet
             ' Needs at least one object, since Item(0) on the empty sorted list throws
-            ' ArgumentOutOfRangeException. Sort("IObject", "LastUpdatedDate") builds its comparer
-            ' only when none is set, so an existing comparer decides the order. The closing Sort()
-            ' reuses whichever comparer is set, and the dictionary stays sorted on return.
+            ' ArgumentOutOfRangeException. The objects are ordered by LastUpdatedDate whatever
+            ' comparer was set before. The closing sort goes back to that earlier comparer, or
+            ' keeps the date order when there was none, and the dictionary stays sorted on return.
             Dim lobjProperty As Model.Property
             Dim lobjObject As IObject
             Dim lobjConsolidatedObject As IObject
@@ -1231,9 +1231,10 @@ Namespace Schema.Collection
             Dim lobjInterface As Model.IInterface
             Dim lobjAttribute As ISmartAttribute
             Dim lstrPreviousValue As String
+            Dim lobjPreviousComparer As IComparer = Comparer
 
             'sort most recent 1 st
-            Sort("IObject", "LastUpdatedDate")
+            Sort(New ClassComparer("IObject", "LastUpdatedDate"))
 
             ' The first object in sorted order supplies the session and class definition of the
             ' locally created object.
@@ -1271,7 +1272,7 @@ Namespace Schema.Collection
             lobjEnumerator = Nothing
 
             'sort back
-            Sort()
+            Sort(If(lobjPreviousComparer, Comparer))
             'return the orphaned framework property
             Return lobjProperty
 
