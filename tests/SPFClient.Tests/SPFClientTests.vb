@@ -276,4 +276,16 @@ Public Class SPFClientTests
         Assert.Equal("A-100", objDictionary.Item(0).Name)
     End Sub
 
+    <Fact>
+    Public Sub ACompareResultsAttributesAreEnumeratedAsSmartAttributes()
+        Dim objDoc As New XmlDocument
+        objDoc.LoadXml("<Property Name=""Stages"" Value1=""3"" Value2=""4""/>")
+        Dim objEnumerator As SPF.SmartComponentModel.ISmartAttributeEnumerator = New ComparePropertiesResult(objDoc.DocumentElement, Nothing).Attributes.GetEnumerator()
+        Dim lstAttributes As New List(Of String)
+        While objEnumerator.MoveNext()
+            lstAttributes.Add(objEnumerator.Attribute.DisplayName & "=" & objEnumerator.Attribute.DisplayValue)
+        End While
+        Assert.Equal({"Name=Stages", "Value1=3", "Value2=4"}, lstAttributes)
+    End Sub
+
 End Class
