@@ -14,6 +14,11 @@ Namespace Schema.Model
         Private mblnExpandEnd1s As Boolean = False
         Private mobjRelDef As SPF.Client.Schema.Interface.IRelDef = Nothing
         Private mobjSourceObject As SPF.Client.Schema.Interface.IObject = Nothing
+        ''' <summary>
+        ''' The source object given at construction. The path walk always starts here, while
+        ''' mobjSourceObject moves on to the common object of the path.
+        ''' </summary>
+        Private mobjOrigSourceObject As SPF.Client.Schema.Interface.IObject = Nothing
         Private mobjRels As SPF.Client.Schema.Collection.IRelDictionary = Nothing
         Private mobjOrigItems As SPF.Client.Schema.Collection.IObjectDictionary = Nothing
         Private mobjEntries As SPF.Client.Schema.Collection.IObjectDictionary = Nothing
@@ -60,6 +65,7 @@ Namespace Schema.Model
             mblnExpandEnd1s = pblnExpandEnd1s
             mobjRelDef = pobjRelDef
             Me.mobjSourceObject = pobjSource
+            Me.mobjOrigSourceObject = pobjSource
             Me.mobjRels = pobjOrigRels
             Me.mobjOrigItems = pobjOrigItems
             marrPathDefs = parrPathDefs
@@ -187,7 +193,7 @@ Namespace Schema.Model
                 ' marrPathDefs must not be Nothing when no client-side relationships are found.
                 If marrPathDefs.Length > 3 Then
                     Dim coll As New SPF.Client.Schema.Collection.ObjectDictionary(mobjSourceObject.SPFSession)
-                    coll.Add(mobjSourceObject)
+                    coll.Add(mobjOrigSourceObject)
                     objColl.AddRange(OnPartExpandColumnItemForRels(coll, marrPathDefs, 0))
                 Else
                     If mobjOrigItems.Count > 0 Then
