@@ -3505,8 +3505,9 @@ Namespace Schema.Interface
         Public Sub IfObjectOutOfDateThenRefreshIt(ByVal pobjQueryConfig As SPF.Client.Configuration.SPFConfiguration)
 
             ' Only objects that are not already flagged out of date are checked here. The server's
-            ' LastUpdatedDate is compared with the cached one, and on a difference this object, or
-            ' each complex object, is refreshed from the same reply node.
+            ' LastUpdatedDate is compared with the cached one, and on a difference this object is
+            ' refreshed from the reply node. The reply holds only this object, so the other complex
+            ' objects are not refreshed from it.
             If Me.IsOutOfDate = False Then
 
 
@@ -3542,7 +3543,7 @@ Namespace Schema.Interface
                             Me.RefreshOutOfDateObject(Me, pstrLastUpdatedDate, pnodItem, pobjQueryConfig)
                         Else
                             For Each pde As DictionaryEntry In pcolComplexObjects
-                                Me.RefreshOutOfDateObject(DirectCast(pde.Value, IObject), pstrLastUpdatedDate, pnodItem, pobjQueryConfig)
+                                If DirectCast(pde.Value, IObject).OBID = Me.OBID Then Me.RefreshOutOfDateObject(DirectCast(pde.Value, IObject), pstrLastUpdatedDate, pnodItem, pobjQueryConfig)
                             Next
                         End If
 
