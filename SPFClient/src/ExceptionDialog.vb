@@ -435,11 +435,12 @@ Partial Public Class ExceptionDialog
 
             Dim strTraceStack() As String
 
+            ' A server exception that was never thrown has no trace text and reads as empty.
             ' Splitting on both characters of NewLine leaves an empty entry between the two
             ' halves of each line break, and the blank check below skips these. Trim runs
             ' first, so entry 0 is never blank when the trace has text, and the exception is
             ' always attached to the first listed frame.
-            strTraceStack = pobjException.StackTrace.Trim.Split(Environment.NewLine.ToCharArray)
+            strTraceStack = If(pobjException.StackTrace, "").Trim.Split(Environment.NewLine.ToCharArray)
             Dim i As Integer = 0
             Dim intInsertAt As Integer = 0
 
