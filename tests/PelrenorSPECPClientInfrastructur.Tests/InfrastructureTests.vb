@@ -131,7 +131,8 @@ Public Class DialogTests
     <Fact>
     Public Sub ACancelledDialogStillCopiesTheNameBack()
         Dim objOpen As ISPEOpenDialogService = Container().GetExportedValue(Of ISPEOpenDialogService)()
-        objOpen.Directory = Path.GetTempPath()
+        ' An empty folder of its own: Mono's file dialog can hang on closing while it draws thumbnails of pictures in the folder.
+        objOpen.Directory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
         objOpen.FileName = "missing.xml"
         AcceptNextDialog("Cancel")
         Assert.Equal(DialogResult.Cancel, objOpen.Browse())
