@@ -59,12 +59,12 @@ Namespace SPF.SmartComponents
 	''' Wraps the base enumerator and adds a typed Attribute. Attribute throws if the current item
 	''' is not an ISmartAttribute.
 	''' </summary>
-	Private Class SmartAttributeEnumerator
+	Public Class SmartAttributeEnumerator
 		Implements ISmartAttributeEnumerator
 
 		Private mobjEnumerator As IEnumerator
 
-		Friend Sub New(ByVal pobjEnumerator As IEnumerator)
+		Public Sub New(ByVal pobjEnumerator As IEnumerator)
 			mobjEnumerator = pobjEnumerator
 		End Sub
 

@@ -154,41 +154,8 @@ Namespace Schema.Model
         End Property
 
         Public Function GetEnumerator() As ISmartAttributeEnumerator Implements ISmartAttributeCollection.GetEnumerator
-            Return New CompareResultAttributeEnumerator(InnerList.GetEnumerator())
+            Return New SPF.SmartComponents.SmartAttributeCollectionBase.SmartAttributeEnumerator(InnerList.GetEnumerator())
         End Function
-
-        ''' <summary>
-        ''' Wraps the list's enumerator and gives its current item as an ISmartAttribute.
-        ''' </summary>
-        Private Class CompareResultAttributeEnumerator
-            Implements ISmartAttributeEnumerator
-
-            Private mobjEnumerator As IEnumerator
-
-            Public Sub New(ByVal pobjEnumerator As IEnumerator)
-                mobjEnumerator = pobjEnumerator
-            End Sub
-
-            Public ReadOnly Property Attribute() As ISmartAttribute Implements ISmartAttributeEnumerator.Attribute
-                Get
-                    Return DirectCast(mobjEnumerator.Current, ISmartAttribute)
-                End Get
-            End Property
-
-            Public ReadOnly Property Current() As Object Implements IEnumerator.Current
-                Get
-                    Return mobjEnumerator.Current
-                End Get
-            End Property
-
-            Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-                Return mobjEnumerator.MoveNext()
-            End Function
-
-            Public Sub Reset() Implements IEnumerator.Reset
-                mobjEnumerator.Reset()
-            End Sub
-        End Class
 
     End Class
 
